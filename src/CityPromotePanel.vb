@@ -1,0 +1,126 @@
+''' <summary>
+''' 都市を宣伝するとか
+''' </summary>
+Partial Public Class CityPromotePanel
+    Inherits ListPanelBase
+
+    Sub New(ByVal w As PictureBox)
+        MyBase.New(w)
+        _listTitle = "宣伝リスト"
+
+        With OkButton
+            .Text = "宣伝する"
+            .Visible = True
+            .Enabled = False
+        End With
+
+        List.UseCheckBoxes = True
+
+        GraphicsHelpers.AddTextBlock(_messages, "都市を宣伝", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "fix")
+
+        GraphicsHelpers.AddTextBlock(_messages, "命令書を一枚消費します", -10000, "", "", 20, 550, 300, 20, StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
+
+    End Sub
+
+    'このdialogで使う値
+    Private MP As Integer
+    Private hid As Integer
+
+    ''' <summary>
+    ''' Stops with an alert when the player has no order. Otherwise every checked city is promoted
+    ''' and one order is spent for the whole batch.
+    ''' </summary>
+    Private Sub ExecutePromote() Handles MyBase.OkClicked
+
+        If [Shared].Player.HasOrder() = False Then
+            Me.ShowAlert("命令書が足りません", False, "はい", False)
+
+            Return
+        End If
+
+        For I = 0 To List.LastRowIndex
+            If List(I) = True Then
+                Dim ct As Integer = CInt(List.GetCellByHeader(I, "ID"))
+                [Shared].Player.PromoteCity(ct)
+
+            End If
+        Next
+
+
+        [Shared].Player.UseOrders(1)
+
+        RaiseBack()
+        Dismiss()
+    End Sub
+
+    Private Sub clickRow(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowSelected
+
+    End Sub
+
+    Private Sub clickRow2(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.CellHovered
+        '選択した、し低いを押せるか、決定
+        With OkButton
+            .Enabled = False
+
+        End With
+
+        ' MP becomes the summed promote cost of the checked rows and hid their count. For example,
+        ' two checked cities costing 30 and 50 give MP 80 and hid 2.
+        MP = 0
+        hid = 0
+        For I = 0 To List.LastRowIndex
+            If List(I) = True Then
+                Dim c As Integer = CInt(List.GetCellByHeader(I, "ID"))
+                MP += [Shared].Player.GetPromoteCost(c)
+                hid += 1
+            End If
+
+        Next
+
+
+        ' OK needs MP above 0 and Funds of at least MP, so nothing checked, or a total cost of 0,
+        ' leaves it disabled.
+        If MP > 0 AndAlso [Shared].Player.Funds >= MP Then
+            OkButton.Enabled = True
+
+        End If
+        drawCMGC(0)
+
+
+    End Sub
+
+#Region "描画"
+    Private Sub Panel_Activated() Handles MyBase.Activated
+    End Sub
+#End Region
+
+
+#Region "初期化"
+    Public Sub ShowCityList()
+
+
+        ' The totals are reset so a sum from an earlier open does not enable OK.
+        hid = 0
+        MP = 0
+        ResetList()
+
+        drawCMGC(0)
+
+        Dim cities As ArrayList = [Shared].Player.GetPromotableCities()
+
+        If cities.Count > 0 Then
+            ShowList(cities, [Shared].Texts.GetWindowList(_listTitle))
+
+
+        Else
+            'ないとき
+            GraphicsHelpers.AddTextBlock(_messages, "宣伝できる都市がありません", -10000, "", "", Me.OriginX, Me.OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
+
+            drawCMGC(0)
+
+        End If
+    End Sub
+#End Region
+
+
+End Class

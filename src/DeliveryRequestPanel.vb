@@ -1,0 +1,48 @@
+Public Class DeliveryRequestPanel
+    Inherits ListPanelBase
+
+    Private fRequestId As Integer
+
+    Private Sub DrawInfo(Optional ByVal arg_num As Integer = 0)
+        Using g As Graphics = CreateOverlayGraphics(True, 50)
+        End Using
+        Refresh()
+    End Sub
+    Public Sub LoadDeliveryRequests()
+        Call ResetList()
+        Call DrawInfo()
+        Dim items As ArrayList = [Shared].Stats.fad()
+        If items.Count > 0 Then
+            Call ShowList(items, [Shared].Texts.abq(_listTitle))
+        End If
+    End Sub
+    Public Sub New(ByVal arg_bmp As PictureBox)
+        MyBase.New(arg_bmp, "", "")
+        _listTitle = "納品依頼リスト"
+        With OkButton
+            .Text = "納品する"
+            .Visible = True
+            .Enabled = False
+        End With
+        GraphicsHelpers.AddTextBlock(_messages, "納品依頼", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "fix")
+        GraphicsHelpers.AddTextBlock(_messages, "命令書を一枚消費します", -10000, "", "", 20, 550, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
+    End Sub
+    Private Sub Me_CellHovered(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.CellHovered
+        fRequestId = 0
+        OkButton.Enabled = False
+        If List(index) Then
+            fRequestId = CInt(List.aio(index, "ID"))
+            OkButton.Enabled = [Shared].Stats.faf(fRequestId)
+        End If
+    End Sub
+    Private Sub Me_OkClicked() Handles Me.OkClicked
+        If [Shared].Player.eth() Then
+            Dim message As String = [Shared].Stats.fag(fRequestId)
+            ebs(message, False, "はい", False)
+            Call RaiseBack()
+            Call Dismiss()
+        Else
+            ebs("命令書がありません", False, "はい", False)
+        End If
+    End Sub
+End Class

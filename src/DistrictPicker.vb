@@ -1,0 +1,84 @@
+Imports System.Drawing
+Partial Public Class DistrictPicker
+    Inherits ListPanelBase
+
+    'ID
+    Private kubw_ID As Integer
+
+    ''決定時イベント
+    Public Event DistrictChanged As DistrictChangedHandler
+
+    ''選択区画の再描画
+    Private Sub subRefSentakSelect(Optional ByVal idTT As Integer = 0)
+        Dim g As Graphics = CreateOverlayGraphics(True, 50)
+        '-------------------------------
+        '       選択区画描画
+        '-------------------------------
+        subDraw選択中の場所の描画(g, idTT)
+        g.Dispose()
+        MyBase.Refresh()
+    End Sub
+
+    '区画リストをセットする
+    Public Sub ShowDistricts()
+        'リストを更新
+        ResetList()
+        '選択欄再描画
+        subRefSentakSelect(0)
+
+        ' No message is drawn for an empty district list, unlike the other pickers.
+        ShowList([Shared].Population.getList_区画リスト(), [Shared].Texts.getTagData("区画リスト"))
+    End Sub
+
+    Public Sub New(ByVal pic対象ピクチャボックス As PictureBox)
+        MyBase.New(pic対象ピクチャボックス, "", "")
+
+        kubw_ID = 0
+
+        With OkButton
+            .Text = "選択"
+            .Visible = True
+            .Enabled = False
+        End With
+        GraphicsHelpers.AddTextBlock(_messages, "区画選択", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "fix")
+    End Sub
+    ''リストが有効になった際のイベント
+    Private Sub subEventListRedraw() Handles MyBase.Activated
+        ' Re-marks the last hovered district when the list becomes active again.
+        subRefSentakSelect(kubw_ID)
+    End Sub
+    'リストオブジェクトが操作されたときの反応
+    '-----------------------------
+    ''リスト選択後イベント
+    Private Sub subEvent_DoubleClick(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowSelected
+        ' A double-click only moves the marker; the id that OK sends comes from the hover handler.
+        subRefSentakSelect(CInt(Me.List.getTag(id, "ID")))
+    End Sub
+    ''選択状態の変更イベント
+    Private Sub subEvent_Selectchange(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.CellHovered
+        kubw_ID = 0
+        OkButton.Enabled = False
+        If Me.List(id) = True Then
+            kubw_ID = CInt(Me.List.getTag(id, "ID"))
+
+            ' OK is enabled only when the population covers the district's required staff. For
+            ' example, a district needing 30 is allowed at population 30 but not at 29.
+            If [Shared].Events.getKubw(kubw_ID).int必須人員 <= [Shared].Player.int人口 Then
+                OkButton.Enabled = True
+            Else
+                OkButton.Enabled = False
+            End If
+        Else
+            OkButton.Enabled = False
+
+            kubw_ID = 0
+        End If
+    End Sub
+    '---------------------------------------------------------
+    Private Sub subEvent_Kettei() Handles MyBase.OkClicked
+        RaiseEvent DistrictChanged(kubw_ID)
+        Dismiss()
+    End Sub
+
+    Public Delegate Sub DistrictChangedHandler(ByVal value As Integer)
+End Class

@@ -1,0 +1,80 @@
+Partial Public Class TownScreen
+    'キーボードの押下で発生する
+    Private Sub Disp_KeyDown(sender As Object, e As KeyEventArgs) Handles Disp.KeyDown
+        HandleKeyDown(e)
+        '送り元で対応すべきだが、ここで対応
+        e.Handled = True
+        e.SuppressKeyPress = True
+    End Sub
+    Public Sub HandleKeyPress(e As KeyPressEventArgs)
+        e.Handled = True
+        Select Case ActionFlag
+        End Select
+    End Sub
+    ''' <summary>
+    ''' キー操作
+    ''' </summary>
+    Public Sub HandleKeyDown(e As KeyEventArgs)
+        Application.DoEvents()
+        e.Handled = True
+        Select Case ActionFlag
+            Case LabelTables.MapScale.Town
+                If MenuEnabled Then
+                    Select Case e.KeyCode
+                        Case Keys.B, Keys.I, Keys.K, Keys.L, Keys.O, Keys.P, Keys.U, Keys.V, Keys.Y
+                        Case Keys.Space, Keys.N
+                            Dim pBlock As Integer = 0
+                            Dim pArea As Integer = [Shared].Military.FindIdleUnit(pBlock)
+                            If pArea > 0 Then
+                                ShowArea(pArea, pBlock)
+                            End If
+                        Case Keys.M
+                            Dim pArea As Integer = 0
+                            Dim pBlock As Integer = 0
+                            If [Shared].Kingdom.FindAlertArea(pArea, pBlock) Then
+                                ShowArea(pArea, pBlock)
+                            End If
+                        Case Keys.J
+                            Dim pArea As Integer = 0
+                            Dim pBlock As Integer = 0
+                            If [Shared].Kingdom.FindEventArea(pArea, pBlock) Then
+                                ShowArea(pArea, pBlock)
+                            End If
+                        Case Keys.H
+                            Dim pArea As Integer = 0
+                            Dim pBlock As Integer = 0
+                            If [Shared].Kingdom.FindTaskArea(pArea, pBlock) Then
+                                ShowArea(pArea, pBlock)
+                            End If
+                        Case Keys.Q
+                            ExecuteCommand(LabelTables.MenuCommand.Area)
+                        Case Keys.W
+                            ExecuteCommand(LabelTables.MenuCommand.District)
+                        Case Keys.E
+                            ExecuteCommand(LabelTables.MenuCommand.Workshop)
+                        Case Keys.R
+                            ExecuteCommand(LabelTables.MenuCommand.Factory)
+                        Case Keys.T
+                            ExecuteCommand(LabelTables.MenuCommand.Horse)
+                        Case Keys.A
+                            ExecuteCommand(LabelTables.MenuCommand.Negotiate)
+                        Case Keys.S
+                            ExecuteCommand(LabelTables.MenuCommand.Regulation)
+                        Case Keys.D
+                            ExecuteCommand(LabelTables.MenuCommand.Exchange)
+                        Case Keys.F
+                            ExecuteCommand(LabelTables.MenuCommand.Information)
+                        Case Keys.G
+                            ExecuteCommand(LabelTables.MenuCommand.NextTurn)
+                        Case Keys.Z
+                            ExecuteCommand(LabelTables.MenuCommand.Save)
+                        Case Keys.X
+                            ExecuteCommand(LabelTables.MenuCommand.Load)
+                        Case Keys.C
+                            ExecuteCommand(LabelTables.MenuCommand.Setting)
+                    End Select
+                End If
+            Case LabelTables.MapScale.Area, LabelTables.MapScale.Scene
+        End Select
+    End Sub
+End Class

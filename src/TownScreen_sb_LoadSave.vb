@@ -1,0 +1,3 @@
+Partial Public Class TownScreen
+    Private WithEvents fSaveLoad As SaveLoadScreen
+End Class
