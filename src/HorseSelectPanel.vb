@@ -44,7 +44,7 @@ Public Class HorseSelectPanel
     End Sub
     Public Sub LoadHorses(Optional ByVal arg_house As Integer = 0, Optional ByVal arg_num As Integer = 0, _
                         Optional ByVal arg_unittype As Integer = 0, Optional ByVal arg_army As Integer = 0, Optional ByVal arg_race As Integer = 0, _
-                        Optional ByVal arg_option As HorseRanch.HorseFilter = HorseRanch.HorseFilter.All)
+                        Optional ByVal arg_option As HorseRanch.HorseFilter = HorseRanch.HorseFilter.AllHorses)
         fHouse = arg_house
         Call ResetList()
         Call s駐馬()
