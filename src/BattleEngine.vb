@@ -55,7 +55,7 @@ Partial Public Class BattleEngine
 
             戦闘画面の描画(e)
 
-            ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Battle, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
+            ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Formation, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
             ScreenPainter.DrawBattleUnits(e, 敵キャラコレクション, 主人公情報, 0, Nothing, 0)
             処理時間(処理トーン, e)
 
@@ -89,7 +89,7 @@ Partial Public Class BattleEngine
                         MiscTools.DrawTextWithOutline(e, "モンスターの不意打ちを防いだ", UiFonts.UiFont24Bold, 1, 0, 300, 1280, 200, Color.Red, Color.Yellow, StringAlignment.Center, StringAlignment.Center)
                         処理時間(処理トーン, e)
                         戦闘画面の描画(e)
-                        ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Battle, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
+                        ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Formation, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
                         ScreenPainter.DrawBattleUnits(e, 敵キャラコレクション, 主人公情報, 0, Nothing, 0)
                         処理時間(10, e)
                     End If
@@ -100,7 +100,7 @@ Partial Public Class BattleEngine
                     MiscTools.DrawTextWithOutline(e, "モンスターから不意打ちを受けた", UiFonts.UiFont24Bold, 1, 0, 300, 1280, 200, Color.Red, Color.Yellow, StringAlignment.Center, StringAlignment.Center)
                     処理時間(処理トーン, e)
                     戦闘画面の描画(e)
-                    ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Battle, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
+                    ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Formation, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
                     ScreenPainter.DrawBattleUnits(e, 敵キャラコレクション, 主人公情報, 0, Nothing, 0)
                     処理時間(10, e)
                     魔物の行動順登録(行動候補キャラクター, 敵キャラコレクション)
@@ -110,7 +110,7 @@ Partial Public Class BattleEngine
                     MiscTools.DrawTextWithOutline(e, "奇襲に成功した", UiFonts.UiFont24Bold, 1, 0, 300, 1280, 200, Color.Red, Color.Yellow, StringAlignment.Center, StringAlignment.Center)
                     処理時間(処理トーン, e)
                     戦闘画面の描画(e)
-                    ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Battle, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
+                    ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Formation, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
                     ScreenPainter.DrawBattleUnits(e, 敵キャラコレクション, 主人公情報, 0, Nothing, 0)
                     処理時間(10, e)
                     味方の行動順登録(行動候補キャラクター)
@@ -387,7 +387,7 @@ Partial Public Class BattleEngine
                     ' The flee label is shown for one redraw, then cleared again below.
                     m.Title = "逃走"
                     戦闘画面の描画(e)
-                    ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 0, ScreenPainter.DrawKind.Battle, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
+                    ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 0, ScreenPainter.DrawKind.Formation, 0, LabelTables.TrapKind.RollingStone, 0, Nothing)
                     ScreenPainter.DrawBattleUnits(e, 魔物, 主人公情報, 0, Nothing, m.Checksum)
                     処理時間(処理トーン, e)
                     表示名クリア(魔物)

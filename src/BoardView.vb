@@ -33,7 +33,7 @@ Public Class BoardView
         ' Draws straight onto pbMap.Image. Graphics.FromImage throws if that image is Nothing or
         ' has an indexed pixel format.
         Using mg As Graphics = Graphics.FromImage(pbMap.Image)
-            Dim sikibetu As String = [Shared].Kingdom.fbp([Shared].Kingdom.iny)
+            Dim sikibetu As String = [Shared].Kingdom.GetTerrainName([Shared].Kingdom.CurrentMapId)
             Dim sikibetu2 As String
 
             Dim i_waku As Integer = 1
@@ -49,18 +49,18 @@ Public Class BoardView
                 ' tint on this cell is cleared before a new one goes on.
                 mg.DrawImage(DirectCast([Shared].Images.qo(sikibetu), Image), w_a, h_a, _
                             New Rectangle(w_a, h_a, n_waku_width, n_waku_height), GraphicsUnit.Pixel)
-                ' Tint priority: the hovered cell first, then the cell equal to Kingdom.iny, then
-                ' fbq/fdm decide blue, dark green or black.
+                ' Tint priority: the hovered cell first, then the cell equal to Kingdom.CurrentMapId, then
+                ' IsSurveyed/IsRegionUnexplored decide blue, dark green or black.
                 If i_waku = targetToMnue Then
                     MiscTools.DrawTintedRectangle(mg, New Point(w_a, h_a), _
                                 New Size(n_waku_width, n_waku_height), myColor_working, 50)
                 Else
-                    If i_waku = [Shared].Kingdom.iny Then
+                    If i_waku = [Shared].Kingdom.CurrentMapId Then
                         MiscTools.DrawTintedRectangle(mg, New Point(w_a, h_a), _
                                     New Size(n_waku_width, n_waku_height), myColor_cmd, 50)
                     Else
-                        If [Shared].Kingdom.fbq(i_waku) Then
-                            If [Shared].Kingdom.fdm(i_waku) Then
+                        If [Shared].Kingdom.IsSurveyed(i_waku) Then
+                            If [Shared].Kingdom.IsRegionUnexplored(i_waku) Then
                                 MiscTools.DrawTintedRectangle(mg, New Point(w_a, h_a), _
                                             New Size(n_waku_width, n_waku_height), myColor_can_accept_command, 50)
                             Else
@@ -76,7 +76,7 @@ Public Class BoardView
                 End If
 
                 'もし何かしらの適用があったり値が有効ならそれをいれる
-                If [Shared].Kingdom.fcv(i_waku) Then
+                If [Shared].Kingdom.HasDeployedSite(i_waku) Then
                     MiscTools.DrawTextWithOutline(mg, "!", UiFonts.UiFont12, 0, w_a, h_a, n_waku_width, n_waku_height, Color.White, Color.Aqua, _
                                 StringAlignment.Center, StringAlignment.Center)
                 End If
@@ -86,7 +86,7 @@ Public Class BoardView
                 i_waku = i_waku + 1
             Loop Until i_waku > t_waku_max_show * 5
 
-            sikibetu2 = [Shared].Kingdom.fbt([Shared].Kingdom.iny)
+            sikibetu2 = [Shared].Kingdom.GetRegionLabel([Shared].Kingdom.CurrentMapId)
 
             ' Resource panel, 240×70 at (10,155), refreshed from the same background, tinted, then
             ' titled in its top 25 pixels.
@@ -102,7 +102,7 @@ Public Class BoardView
 
             ' One 15-pixel star per Health point from x 55 at y 180, e.g. 3 gives x 55, 70, 85. A
             ' value of 0 or less draws none.
-            Dim i_lvl As Integer = [Shared].Events.btp([Shared].Kingdom.iny).Health
+            Dim i_lvl As Integer = [Shared].Events.btp([Shared].Kingdom.CurrentMapId).Health
             For i_y As Integer = 1 To i_lvl
                 mg.DrawImage(DirectCast([Shared].Images.qo("星gold15"), Image), 55 + ((i_y - 1) * 15), 180, _
                         New Rectangle(0, 0, 15, 15), GraphicsUnit.Pixel)
@@ -112,21 +112,21 @@ Public Class BoardView
             ' The cannon row at y 197 holds a power icon at x 15 with its value at 35 and a range
             ' icon at 70 with its value at 90. Ammo icons follow from x 105 in 20-pixel steps,
             ' e.g. 4 rounds at 105, 125, 145, 165.
-            If [Shared].Kingdom.ffi([Shared].Kingdom.iny) = True Then
+            If [Shared].Kingdom.HasJob([Shared].Kingdom.CurrentMapId) = True Then
                 '大砲威力
                 mg.DrawImage(DirectCast([Shared].Images.qo("大砲威力"), Image), 15, 197, _
                             New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
-                MiscTools.DrawTextWithOutline(mg, CStr([Shared].Kingdom.ffm([Shared].Kingdom.iny)), UiFonts.UiFont14, 2, _
+                MiscTools.DrawTextWithOutline(mg, CStr([Shared].Kingdom.GetJobSupply([Shared].Kingdom.CurrentMapId)), UiFonts.UiFont14, 2, _
                             35, 197, 40, 20, Color.White, Color.Black, _
                             StringAlignment.Near, StringAlignment.Center)
                 '大砲射程
                 mg.DrawImage(DirectCast([Shared].Images.qo("大砲範囲"), Image), 70, 197, _
                             New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
-                MiscTools.DrawTextWithOutline(mg, CStr([Shared].Kingdom.ffl([Shared].Kingdom.iny)), UiFonts.UiFont14, 2, _
+                MiscTools.DrawTextWithOutline(mg, CStr([Shared].Kingdom.GetJobPay([Shared].Kingdom.CurrentMapId)), UiFonts.UiFont14, 2, _
                             90, 197, 40, 20, Color.White, Color.Black, _
                             StringAlignment.Near, StringAlignment.Center)
                 '大砲弾数
-                Dim gunNumMax As Integer = [Shared].Kingdom.ffo([Shared].Kingdom.iny)
+                Dim gunNumMax As Integer = [Shared].Kingdom.GetOpenSlots([Shared].Kingdom.CurrentMapId)
                 If (gunNumMax > 0) Then
                     For i_c As Integer = 1 To gunNumMax
                         mg.DrawImage(DirectCast([Shared].Images.qo("弾丸"), Image), 105 + ((i_c - 1) * 20), 197, _
@@ -212,8 +212,8 @@ Public Class BoardView
         'クリックしたとき、どのデータを渡すかを決める
         If targetToMnue > 0 Then
             ' Uses the cell from the last mouse move. A click with no cell hovered, or on a cell
-            ' where fbq is False, raises nothing.
-            If [Shared].Kingdom.fbq(targetToMnue) Then
+            ' where IsSurveyed is False, raises nothing.
+            If [Shared].Kingdom.IsSurveyed(targetToMnue) Then
                 RaiseEvent TargetSelected(targetToMnue)
             End If
         End If

@@ -367,7 +367,7 @@ Partial Public Class CarriageDispatchPanel
             horseMMM = [Shared].Events.GetCarriage(Me._carriageId).Value17
         End If
 
-        Me.fHorse.LoadHorses(Me._horseId, horseMMM, SP1, ST0, EventID, HorseRanch.HorseFilter.CarriageHorse)
+        Me.fHorse.LoadHorses(Me._horseId, horseMMM, SP1, ST0, EventID, HorseRanch.HorseFilter.Available)
 
     End Sub
 

@@ -162,7 +162,7 @@ Public Class CommandPanel
                     _choices.Clear()
                     _choices = [Shared].Turns.PairTextList()
                     If _choices.Count = 0 Then
-                        fHorseRating.Open(BreedingPanel2.BreedingMode.Mare)
+                        fHorseRating.Open(BreedingPanel2.BreedingMode.Female)
                     Else
                         _ClickDialog(_choices, False, "はい")
                     End If
@@ -170,7 +170,7 @@ Public Class CommandPanel
                     _choices.Clear()
                     _choices = [Shared].Turns.PairTextList()
                     If _choices.Count = 0 Then
-                        fHorseRating.Open(BreedingPanel2.BreedingMode.Stallion)
+                        fHorseRating.Open(BreedingPanel2.BreedingMode.Male)
                     Else
                         _ClickDialog(_choices, False, "はい")
                     End If

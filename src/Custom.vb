@@ -385,7 +385,7 @@ Public Class ImageSlider
     ''' value changes, unless RaiseEventForSameValue is True. For example, setting 150 on 0..100
     ''' stores 100; if the value was already 100, nothing is raised.
     ''' </summary>
-    Public Property Value(Optional ByVal RaiseEventForSameValue As Boolean = False) As Integer
+    Default Public Property Value(ByVal RaiseEventForSameValue As Boolean) As Integer
         Get
             Return m_Value
         End Get

@@ -69,7 +69,7 @@ Public Class FormationUpgradePanel
             Call [Shared].Player.eqm(1)
             Call [Shared].Player.esm(1)
             Dim gain As Integer = [Shared].Military.bmy(fFormationId, CType(fAbilityId, LabelTables.SkillCategory))
-            Dim message As String = [Shared].Military.bkp(fFormationId) & "の" & [Shared].Catalog.bei(CType(fAbilityId, LabelTables.SkillCategory)) & "が" & gain & "上がりました"
+            Dim message As String = [Shared].Military.bkp(fFormationId) & "の" & [Shared].Catalog.GetSkillCategoryLabel(CType(fAbilityId, LabelTables.SkillCategory)) & "が" & gain & "上がりました"
             If [Shared].Player.inq = 0 OrElse Not [Shared].Player.eth() Then
                 ebs(message, False, "はい", False)
                 Call RaiseBack()

@@ -593,10 +593,10 @@ Public Class GridBox
         Call DrawBackColor(g, leftpos, toppos, mapW, mapH, Me.rowBgColor, Me.rowBgAlpha)  '行の背景色
 
         Select Case tab.Kind
-            Case ColumnDefinition.ColumnKind.枠付文字列
+            Case ColumnDefinition.ColumnKind.Header
                 Call DrawCellBoxText(g, leftpos, toppos, mapW, mapH, abf.GetText(col), tab.GetImage())
 
-            Case ColumnDefinition.ColumnKind.棒グラフ
+            Case ColumnDefinition.ColumnKind.Summary
                 ' Bar width is the cell width scaled by value / (Spacing - Offset), then clamped
                 ' to 0 through mapW. Example: mapW 100, value 30 and a span of 60 give 50 pixels.
                 ' A zero span makes the ratio infinite or NaN, which CInt cannot convert.
@@ -611,7 +611,7 @@ Public Class GridBox
                     Call DrawBackColor(g, leftpos, toppos, barw, mapH, bar1Color, bar1Alpha)  '棒グラフ
                 End If
 
-            Case ColumnDefinition.ColumnKind.アイコン
+            Case ColumnDefinition.ColumnKind.Image
                 ' The icon sheet is split into Spacing frames stacked vertically, each this many
                 ' pixels tall.
                 Dim pitctureH As Integer = tab.GetImage().Height \ tab.Spacing
@@ -628,7 +628,7 @@ Public Class GridBox
 
         'セルの文字を描画する
         If abf.GetText(col) <> "" Then
-            If tab.Kind = ColumnDefinition.ColumnKind.文字列 OrElse tab.Kind = ColumnDefinition.ColumnKind.棒グラフ Then
+            If tab.Kind = ColumnDefinition.ColumnKind.Data OrElse tab.Kind = ColumnDefinition.ColumnKind.Summary Then
                 Dim fontColor As Color = Me.textSelectedColor
                 ' "0" keeps the default colour; any other value is read as a hex colour once "#"
                 ' is prefixed, so "FF0000" gives red.

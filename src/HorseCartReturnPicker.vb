@@ -48,7 +48,7 @@ Public Class HorseCartReturnPicker
         subRefSentakSelect(0)
 
         ' Only unused horses are listed, sorted by id.
-        Dim altdListkubw As ArrayList = [Shared].Turns.BuildHorseMenu(HorseRanch.HorseFilter._不使用_, 0, 0, 0, 0, 0, HorseRanch.ListOption._並び_ID_)
+        Dim altdListkubw As ArrayList = [Shared].Turns.BuildHorseMenu(HorseRanch.HorseFilter.Available, 0, 0, 0, 0, 0, HorseRanch.ListOption.Default)
 
         If altdListkubw.Count > 0 Then
             ShowList(altdListkubw, [Shared].Texts.getTagData(_listTitle))

@@ -22,7 +22,7 @@ Public Class HorseRenamePanel : Inherits ListPanelBase
 
         DrawHorseInfo()
 
-        Dim hanten As ArrayList = [Shared].Turns.BuildHorseMenu(HorseRanch.HorseFilter.All, 0, 0, 0, 0, 0, HorseRanch.ListOption.None)
+        Dim hanten As ArrayList = [Shared].Turns.BuildHorseMenu(HorseRanch.HorseFilter.AllHorses, 0, 0, 0, 0, 0, HorseRanch.ListOption.Default)
         If hanten.Count > 0 Then
             ShowList(hanten, [Shared].Texts.GetColumnLayout(_listTitle))
 

@@ -49,8 +49,8 @@ Public Class HorseSelectPanel
         Call ResetList()
         Call s駐馬()
         If fHouse > 0 Then OkButton.Enabled = True
-        Dim items As ArrayList = [Shared].Turns.BuildHorseMenu(arg_option, fHouse, arg_num, arg_unittype, arg_army, arg_race, HorseRanch.ListOption.None)
-        If arg_option = HorseRanch.HorseFilter.Trade Then '交換用
+        Dim items As ArrayList = [Shared].Turns.BuildHorseMenu(arg_option, fHouse, arg_num, arg_unittype, arg_army, arg_race, HorseRanch.ListOption.Default)
+        If arg_option = HorseRanch.HorseFilter.Candidates Then '交換用
             _listTitle = "馬車馬交易リスト"
         Else
             _listTitle = "馬車馬リスト"

@@ -69,16 +69,16 @@ Public Class MapScreen
                             HideScreen()
                         End If
                     Case Keys.B
-                        Dim unitTile As Integer = [Shared].Military.bjl([Shared].Kingdom.iny)
+                        Dim unitTile As Integer = [Shared].Military.bjl([Shared].Kingdom.CurrentMapId)
                         If unitTile > 0 Then
                             MoveCursorToTile(unitTile)
                         End If
                     Case Keys.J
                         Dim area As Integer = 0
                         Dim tile As Integer = 0
-                        ' A false result closes the screen; H and M follow the same rule with fci
-                        ' and fck.
-                        If [Shared].Kingdom.fcj(area, tile) Then
+                        ' A false result closes the screen; H and M follow the same rule with FindRepairTarget
+                        ' and FindWorkTarget.
+                        If [Shared].Kingdom.FindFarmTarget(area, tile) Then
                             EnterArea(area, tile)
                         Else
                             HideScreen()
@@ -86,7 +86,7 @@ Public Class MapScreen
                     Case Keys.H
                         Dim area As Integer = 0
                         Dim tile As Integer = 0
-                        If [Shared].Kingdom.fci(area, tile) Then
+                        If [Shared].Kingdom.FindRepairTarget(area, tile) Then
                             EnterArea(area, tile)
                         Else
                             HideScreen()
@@ -94,7 +94,7 @@ Public Class MapScreen
                     Case Keys.M
                         Dim area As Integer = 0
                         Dim tile As Integer = 0
-                        If [Shared].Kingdom.fck(area, tile) Then
+                        If [Shared].Kingdom.FindWorkTarget(area, tile) Then
                             EnterArea(area, tile)
                         Else
                             HideScreen()
@@ -104,12 +104,12 @@ Public Class MapScreen
                         If eventId > 0 Then
                             Dim ctlrow As Integer
                             Dim ctlcol As Integer
-                            [Shared].Kingdom.fcy(eventId, ctlrow, ctlcol)
+                            [Shared].Kingdom.FindPlotCoordinates(eventId, ctlrow, ctlcol)
                             If ctlrow > 0 AndAlso ctlcol > 0 Then
-                                ' The first value from fcy is compared with the current area, so
+                                ' The first value from FindPlotCoordinates is compared with the current area, so
                                 ' the cursor only jumps when the target is in the displayed area.
                                 ' Otherwise the key does nothing.
-                                If ctlrow = [Shared].Kingdom.iny Then
+                                If ctlrow = [Shared].Kingdom.CurrentMapId Then
                                     MoveCursorToTile(ctlcol)
                                 End If
                             End If
@@ -129,18 +129,18 @@ Public Class MapScreen
     End Sub
     Private Sub DrawMap()
         Using gr As Graphics = Graphics.FromImage(Disp.Image)
-            Dim map2 As CharacterRecord = [Shared].Events.btp([Shared].Kingdom.iny)
+            Dim map2 As CharacterRecord = [Shared].Events.btp([Shared].Kingdom.CurrentMapId)
             ' The terrain image is cropped to the size of Disp, not scaled.
             gr.DrawImage([Shared].Images.Get([Shared].Catalog.GetTerrainLabel(map2.Speed)), 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
             Dim isc1 As Integer = [Shared].Population.egr(LabelTables.BuildingType.Workshop)
             Dim sand1 As Integer = 0
             Dim sand2 As Integer = 0
-            [Shared].Kingdom.fbg(sand1, sand2)
+            [Shared].Kingdom.GetLevelRange(sand1, sand2)
             Dim ctlrow As Integer
             Dim ctlcol As Integer
             For ctlcnt As Integer = 1 To tilePositions.Count - 1
-                Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, ctlcnt)
-                Dim maptile As String = [Shared].Kingdom.fcm(map)
+                Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, ctlcnt)
+                Dim maptile As String = [Shared].Kingdom.GetBuildingName(map)
                 ' A tile with an empty image label gets a dark overlay instead of a picture.
                 If maptile <> "" Then
                     gr.DrawImage([Shared].Images.Get(maptile), tilePositions(ctlcnt).X, tilePositions(ctlcnt).Y, New Rectangle(0, 0, 130, 120), GraphicsUnit.Pixel)
@@ -229,9 +229,9 @@ Public Class MapScreen
 
                         mybrush.Dispose()
 
-                        ' The second bar, 4 px lower, shows fex on the same 120 px scale. Its
+                        ' The second bar, 4 px lower, shows GetRemainingCapacity on the same 120 px scale. Its
                         ' colour steps at 10, 30, 50 and 70, so 55 draws a purple bar of 66 px.
-                        Dim kb As Integer = [Shared].Kingdom.fex(.Stat02, .Stat03)
+                        Dim kb As Integer = [Shared].Kingdom.GetRemainingCapacity(.Stat02, .Stat03)
                         ww = CInt(Fix(wl * kb / 100))
 
                         Select Case kb
@@ -252,9 +252,9 @@ Public Class MapScreen
                         mybrush2.Dispose()
                     End If
                     If .Flag14 = True Then
-                        ' The number at the bottom left is fcq. MoveIcon_MouseClick charges the
+                        ' The number at the bottom left is GetBuildCost. MoveIcon_MouseClick charges the
                         ' same value, less MoveCostReduction, when a unit moves onto this tile.
-                        Dim i As Integer = [Shared].Kingdom.fcq(.Stat07, .Stat17, .Stat04)
+                        Dim i As Integer = [Shared].Kingdom.GetBuildCost(.Stat07, .Stat17, .Stat04)
                         MiscTools.DrawTextWithOutline(gr, i, UiFonts.UiFont18, 2, tilePositions(ctlcnt).X + 5, tilePositions(ctlcnt).Y + 120 - 25, 35, 25, Color.Aqua, Color.Blue, StringAlignment.Near, StringAlignment.Far)
 
                     End If
@@ -330,13 +330,13 @@ Public Class MapScreen
                 MiscTools.DrawBorder(gr, New Rectangle(tilePositions(ctlcnt).X, tilePositions(ctlcnt).Y, 130, 120), 1, Color.White)
             Next
             ' This makes one pass per direction, 0 to 3. A marker is drawn only when a neighbour
-            ' exists and both fbw and fcd return True.
+            ' exists and both HasRoad and CanReachRegion return True.
             For ctlcnt As Integer = 0 To 3
-                Dim sb As Integer = [Shared].Kingdom.fby([Shared].Kingdom.iny, ctlcnt)
+                Dim sb As Integer = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, ctlcnt)
                 If sb > 0 Then
-                    If [Shared].Kingdom.fbw([Shared].Kingdom.iny, sb) = True Then
-                        If [Shared].Kingdom.fcd([Shared].Kingdom.iny, sb) = True Then
-                            [Shared].Kingdom.fcb([Shared].Kingdom.iny, sb, ctlrow, ctlcol)
+                    If [Shared].Kingdom.HasRoad([Shared].Kingdom.CurrentMapId, sb) = True Then
+                        If [Shared].Kingdom.CanReachRegion([Shared].Kingdom.CurrentMapId, sb) = True Then
+                            [Shared].Kingdom.GetRoadDirection([Shared].Kingdom.CurrentMapId, sb, ctlrow, ctlcol)
                             If ctlrow > 0 AndAlso ctlcol > 0 Then
                                 Dim x As Integer = 0
                                 Dim y As Integer = 0
@@ -375,12 +375,12 @@ Public Class MapScreen
                                         End Select
                                 End Select
                                 gr.DrawImage([Shared].Images.Get(box), x, y, New Rectangle(0, 0, w, h), GraphicsUnit.Pixel)
-                                Dim mp1 As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, ctlrow, ctlcol)
-                                [Shared].Kingdom.fcc(mp1.Stat15, mp1.Stat16, ctlrow, ctlcol)
+                                Dim mp1 As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, ctlrow, ctlcol)
+                                [Shared].Kingdom.GetOppositeDirection(mp1.Stat15, mp1.Stat16, ctlrow, ctlcol)
                                 ' The cost on the marker is read from the neighbouring area sb,
                                 ' not from the current one.
-                                Dim mp2 As PlayerStatus = [Shared].Kingdom.fcn(sb, ctlrow, ctlcol)
-                                Dim v As Integer = [Shared].Kingdom.fcq(mp2.Stat07, mp2.Stat17, mp2.Stat04)
+                                Dim mp2 As PlayerStatus = [Shared].Kingdom.FindPlot(sb, ctlrow, ctlcol)
+                                Dim v As Integer = [Shared].Kingdom.GetBuildCost(mp2.Stat07, mp2.Stat17, mp2.Stat04)
                                 MiscTools.DrawTextWithOutline(gr, v, UiFonts.UiFont18, 2, x, y, w, h, Color.Aqua, Color.Blue, StringAlignment.Center, StringAlignment.Center)
                             End If
                         End If
@@ -400,7 +400,7 @@ Public Class MapScreen
         Disp.Refresh()
     End Sub
     Private Sub ShowUnitTips(tile As Integer)
-        Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, tile)
+        Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, tile)
         pbUnitTips.Visible = False
         With map
             If .Stat12 > 0 Then
@@ -495,9 +495,9 @@ Public Class MapScreen
         End With
     End Sub
     Public Sub EnterArea(e As Integer, Optional k As Integer = 0)
-        ' iny must be set first, because DrawMap and every tile lookup read the current area from
+        ' CurrentMapId must be set first, because DrawMap and every tile lookup read the current area from
         ' it.
-        [Shared].Kingdom.iny = e
+        [Shared].Kingdom.CurrentMapId = e
         selectedTile = 0
         HideActionIcons()
         pbUnitTips.Visible = False
@@ -757,25 +757,25 @@ Public Class MapScreen
             ' northern one.
             If Math.Abs(sa) > Math.Abs(s2) Then
                 If sa > 0 Then
-                    map = [Shared].Kingdom.fby([Shared].Kingdom.iny, LabelTables.Direction.West)
+                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.West)
                 Else
-                    map = [Shared].Kingdom.fby([Shared].Kingdom.iny, LabelTables.Direction.East)
+                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.East)
                 End If
                 If Math.Abs(sa) < iki Then
                     map = 0
                 End If
             Else
                 If s2 > 0 Then
-                    map = [Shared].Kingdom.fby([Shared].Kingdom.iny, LabelTables.Direction.North)
+                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.North)
                 Else
-                    map = [Shared].Kingdom.fby([Shared].Kingdom.iny, LabelTables.Direction.South)
+                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.South)
                 End If
                 If Math.Abs(s2) < iki Then
                     map = 0
                 End If
             End If
-            ' A neighbour that fbq rejects is treated as no neighbour.
-            If map > 0 AndAlso [Shared].Kingdom.fbq(map) = False Then
+            ' A neighbour that IsSurveyed rejects is treated as no neighbour.
+            If map > 0 AndAlso [Shared].Kingdom.IsSurveyed(map) = False Then
                 map = 0
             End If
             isLeftDragging = False
@@ -805,12 +805,12 @@ Public Class MapScreen
     End Sub
 
     Private Sub ShowActionIcons(xx As Integer)
-        Dim tool As Collection = [Shared].Kingdom.fdw([Shared].Kingdom.iny, xx)
+        Dim tool As Collection = [Shared].Kingdom.BuildAlerts([Shared].Kingdom.CurrentMapId, xx)
         HideActionIcons()
         If tool.Count > 0 Then
             For ctlcnt As Integer = 0 To tool.Count - 1
                 ' VB Collection indices start at 1, hence ctlcnt + 1. Only six action icons exist,
-                ' so fdw must return at most six entries. They are laid out three per row, 40 px
+                ' so BuildAlerts must return at most six entries. They are laid out three per row, 40 px
                 ' apart.
                 Dim abc As FieldRow = tool(ctlcnt + 1)
                 actionIconTypes(ctlcnt) = abc.GetText(1)
@@ -828,12 +828,12 @@ Public Class MapScreen
                 End With
             Next
         End If
-        Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, xx)
+        Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, xx)
         With map
             If .Stat12 > 0 Then
                 If [Shared].Military.bkh(.Stat12) = LabelTables.ActionState.Active Then
                     For ctlcnt As Integer = 0 To 3
-                        If [Shared].Kingdom.fcp(map, ctlcnt) = True Then
+                        If [Shared].Kingdom.CanUpgradeInDirection(map, ctlcnt) = True Then
                             ' The loop index is used as the direction value and as the moveIcons
                             ' slot. This keeps the icon, its Tag and the direction used on click
                             ' in step.
@@ -899,7 +899,7 @@ Public Class MapScreen
         Dim xx As Integer = CType(sender, PictureBox).Tag
         Dim tt As LabelTables.UnitAction = actionIconTypes(xx)
         Dim bubun As Boolean = False
-        Dim iwashi As String = [Shared].Kingdom.fdu(tt, [Shared].Kingdom.iny, selectedTile)
+        Dim iwashi As String = [Shared].Kingdom.GetCommandWarning(tt, [Shared].Kingdom.CurrentMapId, selectedTile)
         ' selectedTile is copied here because FireCannon sets it to 0 when it finishes. The state
         ' changes after FireCannon, and those in the other branches, use click so they still
         ' address the tile that was clicked.
@@ -907,13 +907,13 @@ Public Class MapScreen
         pbUnitTips.Visible = False
         pbDescription.Visible = False
 
-        ' fdu returns an empty string when the action may go ahead, and a message otherwise.
+        ' GetCommandWarning returns an empty string when the action may go ahead, and a message otherwise.
         If iwashi = "" Then
             Select Case tt
                 Case LabelTables.UnitAction.Improve
-                    fImprovement.LoadArea([Shared].Kingdom.iny, selectedTile)
+                    fImprovement.LoadArea([Shared].Kingdom.CurrentMapId, selectedTile)
                 Case LabelTables.UnitAction.Produce
-                    Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
+                    Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     ' On tiles with Stat05 = 7, Produce sets the dungeon's capture policy. When no
                     ' dungeon is found, the coordinates are logged and nothing changes.
                     If map.Stat05 = 7 Then
@@ -924,31 +924,31 @@ Public Class MapScreen
                             MiscTools.LogValues(map.Stat02, "Row = " & map.Stat16, "Col = " & map.Stat15, "", False, True)
                         End If
                     Else
-                        fProduct.SetTile([Shared].Kingdom.iny, selectedTile)
+                        fProduct.SetTile([Shared].Kingdom.CurrentMapId, selectedTile)
                     End If
                 Case LabelTables.UnitAction.Logging
-                    Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
-                    Dim y As Integer = [Shared].Kingdom.fek([Shared].Kingdom.iny, selectedTile)
+                    Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
+                    Dim y As Integer = [Shared].Kingdom.GetCompletionCost([Shared].Kingdom.CurrentMapId, selectedTile)
                     ' The logging cost is checked against Player.ina before any prompt, and a
                     ' shortfall only shows a message.
                     If y > [Shared].Player.ina Then
                         ShowMessage("伐採費用" & y & "が必要です")
                         Exit Select
                     End If
-                    ' Stat17 = 1 shows the resource gain from fel, and Stat17 = 2 logs without it.
+                    ' Stat17 = 1 shows the resource gain from GetBaseYield, and Stat17 = 2 logs without it.
                     ' Any other value does nothing.
                     If map.Stat17 = 1 Then
-                        Dim kane As Integer = [Shared].Kingdom.fel([Shared].Kingdom.iny, selectedTile)
+                        Dim kane As Integer = [Shared].Kingdom.GetBaseYield([Shared].Kingdom.CurrentMapId, selectedTile)
                         Dim ggg As System.Windows.Forms.DialogResult = ShowMessage("命令書を一枚消費して伐採すると資源" & kane & "を獲得します" & vbCrLf & "伐採費用" & y, True)
                         If ggg = Windows.Forms.DialogResult.OK Then
-                            [Shared].Kingdom.fem([Shared].Kingdom.iny, click)
+                            [Shared].Kingdom.PayCompletionCost([Shared].Kingdom.CurrentMapId, click)
                             bubun = True
                         Else
                             Exit Select
                         End If
                     ElseIf map.Stat17 = 2 Then
                         If ShowMessage("命令書を一枚消費して伐採します" & vbCrLf & "伐採費用" & y, True) = Windows.Forms.DialogResult.OK Then
-                            [Shared].Kingdom.fem([Shared].Kingdom.iny, click)
+                            [Shared].Kingdom.PayCompletionCost([Shared].Kingdom.CurrentMapId, click)
                             bubun = True
                         Else
                             Exit Select
@@ -957,13 +957,13 @@ Public Class MapScreen
                         Exit Select
                     End If
                 Case LabelTables.UnitAction.Demolish
-                    Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
+                    Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     ' A tile under a long-term contract has its contract released instead of being
                     ' demolished.
                     If [Shared].Stats.ezu(map.Stat01) = False Then
-                        Select Case ShowMessage([Shared].Kingdom.fdy([Shared].Kingdom.iny, selectedTile), True)
+                        Select Case ShowMessage([Shared].Kingdom.GetDismantleMessage([Shared].Kingdom.CurrentMapId, selectedTile), True)
                             Case Windows.Forms.DialogResult.OK
-                                [Shared].Kingdom.fdz(click)
+                                [Shared].Kingdom.Dismantle(click)
                                 bubun = True
                             Case Else
                                 Exit Select
@@ -979,10 +979,10 @@ Public Class MapScreen
                     End If
                 Case LabelTables.UnitAction.Repair
                     Dim naiyou As String = ""
-                    If [Shared].Kingdom.ffe([Shared].Kingdom.iny, selectedTile, naiyou) Then
+                    If [Shared].Kingdom.CanRepair([Shared].Kingdom.CurrentMapId, selectedTile, naiyou) Then
                         Select Case ShowMessage(naiyou, True)
                             Case Windows.Forms.DialogResult.OK
-                                [Shared].Kingdom.ffg([Shared].Kingdom.iny, click)
+                                [Shared].Kingdom.Repair([Shared].Kingdom.CurrentMapId, click)
                                 [Shared].Sounds.sf("建設")
                                 bubun = True
                             Case Else
@@ -1005,8 +1005,8 @@ Public Class MapScreen
                         bb = True
                     End If
                     If bb Then
-                        [Shared].Military.bkg([Shared].Kingdom.fcx([Shared].Kingdom.iny, click), LabelTables.ActionState.Resting)
-                        [Shared].Military.bkj([Shared].Kingdom.fcx([Shared].Kingdom.iny, click))
+                        [Shared].Military.bkg([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.Resting)
+                        [Shared].Military.bkj([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click))
                         bubun = True
                     Else
                         Exit Select
@@ -1023,15 +1023,15 @@ Public Class MapScreen
                         bb = True
                     End If
                     If bb Then
-                        [Shared].Military.bkg([Shared].Kingdom.fcx([Shared].Kingdom.iny, click), LabelTables.ActionState.Returning)
-                        [Shared].Military.bkj([Shared].Kingdom.fcx([Shared].Kingdom.iny, click))
-                        [Shared].Kingdom.fcw([Shared].Kingdom.iny, click, 0)
+                        [Shared].Military.bkg([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.Returning)
+                        [Shared].Military.bkj([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click))
+                        [Shared].Kingdom.SetPlotLevel([Shared].Kingdom.CurrentMapId, click, 0)
                         bubun = True
                     Else
                         Exit Select
                     End If
                 Case LabelTables.UnitAction.Explore
-                    Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
+                    Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     ' isBusy stays set for the whole exploration, so input is ignored while it
                     ' runs. The map is redrawn afterwards even when the food prompt is declined.
                     isBusy = True
@@ -1041,7 +1041,7 @@ Public Class MapScreen
                     isBusy = False
                     bubun = True
                 Case LabelTables.UnitAction.ExploreTwice
-                    Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
+                    Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     isBusy = True
                     If ConfirmNoFood(map.Stat12) Then
                         Explore(tt, map, False, 2)
@@ -1049,21 +1049,21 @@ Public Class MapScreen
                     isBusy = False
                     bubun = True
                 Case LabelTables.UnitAction.Cannon
-                    ' When fdc returns this tile, the click opens the cannon panel instead of
+                    ' When FindFarmColumn returns this tile, the click opens the cannon panel instead of
                     ' firing.
-                    If [Shared].Kingdom.fdc([Shared].Kingdom.iny, False) = click Then
-                        fEquipCannon.ShowCannons([Shared].Kingdom.iny)
+                    If [Shared].Kingdom.FindFarmColumn([Shared].Kingdom.CurrentMapId, False) = click Then
+                        fEquipCannon.ShowCannons([Shared].Kingdom.CurrentMapId)
                         Exit Select
                     End If
                     FireCannon(selectedTile)
-                    [Shared].Kingdom.few([Shared].Kingdom.iny, click)
+                    [Shared].Kingdom.SpreadProgress([Shared].Kingdom.CurrentMapId, click)
                     bubun = True
                 Case LabelTables.UnitAction.Deploy
-                    fStarting.ShowDeployment([Shared].Kingdom.iny)
+                    fStarting.ShowDeployment([Shared].Kingdom.CurrentMapId)
                     Exit Select
                 Case LabelTables.UnitAction.ExploreDungeon
                     isBusy = True
-                    Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
+                    Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     If ConfirmNoFood(map.Stat12) Then
                         Explore(tt, map, True)
                     End If
@@ -1071,14 +1071,14 @@ Public Class MapScreen
                     bubun = True
                 Case LabelTables.UnitAction.ExploreDungeonTwice
                     isBusy = True
-                    Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
+                    Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     If ConfirmNoFood(map.Stat12) Then
                         Explore(tt, map, True, 2)
                     End If
                     isBusy = False
                     bubun = True
                 Case LabelTables.UnitAction.Contract
-                    Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
+                    Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     fContract.ShowContracts(map.Stat01)
                     Exit Select
             End Select
@@ -1095,8 +1095,8 @@ Public Class MapScreen
     End Sub
 
     Private Sub Explore(tt As LabelTables.UnitAction, map As PlayerStatus, Optional nana As Boolean = False, Optional bbb As Integer = 1)
-        Dim hajime As Collection = [Shared].Military.bju([Shared].Kingdom.fcx([Shared].Kingdom.iny, map.Stat03))
-        Dim ginza As SettingsRecord = [Shared].Military.bjy([Shared].Kingdom.fcx([Shared].Kingdom.iny, map.Stat03))
+        Dim hajime As Collection = [Shared].Military.bju([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
+        Dim ginza As SettingsRecord = [Shared].Military.bjy([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
         [Shared].Military.bjk(map.Stat12)
         ' Channel12 is multiplied by the repeat count, so a double exploration doubles it. A
         ' starving unit (Channel17 above zero) gets 2 whatever the count and is counted under
@@ -1106,19 +1106,19 @@ Public Class MapScreen
             ginza.Channel12 = 2
             [Shared].Military.AddStatistic(LabelTables.StatKey.StarvingExploration, 1)
         End If
-        Dim rena As String = [Shared].Kingdom.fdk([Shared].Kingdom.iny, map.Stat03)
-        Dim sand1 As Integer = [Shared].Kingdom.fex(map.Stat02, map.Stat03)
+        Dim rena As String = [Shared].Kingdom.GetLandName([Shared].Kingdom.CurrentMapId, map.Stat03)
+        Dim sand1 As Integer = [Shared].Kingdom.GetRemainingCapacity(map.Stat02, map.Stat03)
 
         Dim fuyana As MapScreen2.EncounterMode = MapScreen2.EncounterMode.Field
         Dim rrr As Integer = 0
-        ' For field exploration, rrr is the current area and sand1 comes from fex. For a dungeon,
+        ' For field exploration, rrr is the current area and sand1 comes from GetRemainingCapacity. For a dungeon,
         ' rrr is the dungeon id at the tile's Stat16/Stat15, sand1 comes from bla, and the place
         ' name becomes "迷宮".
         If nana = False Then
-            rrr = [Shared].Kingdom.iny
+            rrr = [Shared].Kingdom.CurrentMapId
             [Shared].Military.AddStatistic(LabelTables.StatKey.AreaExploration, 1)
         Else
-            rrr = [Shared].Military.bli([Shared].Kingdom.iny, map.Stat16, map.Stat15)
+            rrr = [Shared].Military.bli([Shared].Kingdom.CurrentMapId, map.Stat16, map.Stat15)
             [Shared].Military.bln(rrr)
             rena = "迷宮"
             fuyana = MapScreen2.EncounterMode.Dungeon
@@ -1145,29 +1145,29 @@ Public Class MapScreen
             ' so collected resources never exceed the displayed limit.
             If [Shared].Military.bjr(ginza.Channel1) + [Shared].Military.bmv(ginza.Channel0, LabelTables.Trait.CarryCapacity) < ginza.Channel16 Then ginza.Channel16 = [Shared].Military.bjr(ginza.Channel1) + [Shared].Military.bmv(ginza.Channel0, LabelTables.Trait.CarryCapacity)
 
-            ' The charge grows with both the area value and the repeat count. With fbu returning
+            ' The charge grows with both the area value and the repeat count. With GetRegionDifficulty returning
             ' 3, a single run gives 2*3*1+1-1 = 6 and a double run gives 2*3*2+2-1 = 13. A dungeon
             ' run adds bbb more, giving 7 and 15.
-            Dim qw As Integer = 2 * [Shared].Kingdom.fbu(map.Stat02) * bbb + bbb - 1
+            Dim qw As Integer = 2 * [Shared].Kingdom.GetRegionDifficulty(map.Stat02) * bbb + bbb - 1
             If fuyana = MapScreen2.EncounterMode.Dungeon Then qw += bbb
             [Shared].Military.bkv(ginza.Channel0, qw, bbb)
 
             ginza.DecrementChannel4([Shared].Military.bkk(tt, map.Stat07, map.Stat17, map.Stat02))
             ' The EncounterReduction trait is multiplied by the repeat count. It is applied to the
-            ' area through fev or to the dungeon through blb, matching what rrr holds.
+            ' area through AddPlotProgress or to the dungeon through blb, matching what rrr holds.
             Dim hisa As Integer = [Shared].Military.bmv(ginza.Channel0, LabelTables.Trait.EncounterReduction) * bbb
             If hisa > 0 Then
                 If nana = False Then
-                    [Shared].Kingdom.fev(rrr, map.Stat03, hisa)
+                    [Shared].Kingdom.AddPlotProgress(rrr, map.Stat03, hisa)
                 Else
                     [Shared].Military.blb(rrr, hisa)
                 End If
             End If
             Dim fumei As String = ""
-            ' Only field exploration gets a result message from fej. Dungeon runs go to the horse
+            ' Only field exploration gets a result message from ApplyExploration. Dungeon runs go to the horse
             ' handling instead.
             If fuyana = MapScreen2.EncounterMode.Field Then
-                fumei = [Shared].Kingdom.fej(map.Stat03, kainou.Field1)
+                fumei = [Shared].Kingdom.ApplyExploration(map.Stat03, kainou.Field1)
             ElseIf kainou.Field6 > 0 Then
                 ' Config("catch") holds the Tag of the clicked catch option label, 0 to 3. Value 3
                 ' defers to the dungeon's own policy from blj.
@@ -1203,7 +1203,7 @@ Public Class MapScreen
                 [Shared].Turns.fhf(kainou.Field6)
             End If
             [Shared].Military.bjt(ginza.Channel0)
-            [Shared].Kingdom.fcw([Shared].Kingdom.iny, map.Stat03, 0)
+            [Shared].Kingdom.SetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03, 0)
             [Shared].Military.AddStatistic(LabelTables.StatKey.Defeat, 1)
         End If
     End Sub
@@ -1227,7 +1227,7 @@ Public Class MapScreen
             Exit Sub
         End If
         Dim syoku As LabelTables.Direction = CType(sender, PictureBox).Tag
-        Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
+        Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
         [Shared].Military.bjk(map.Stat12)
         If ConfirmNoFood(map.Stat12) = False Then
             Exit Sub
@@ -1235,41 +1235,41 @@ Public Class MapScreen
         With map
             Dim xx As Integer = .Stat15
             Dim yy As Integer = .Stat16
-            ' When fco returns False, the unit may instead cross to the neighbouring area in that
+            ' When CanMove returns False, the unit may instead cross to the neighbouring area in that
             ' direction.
-            If [Shared].Kingdom.fco(xx, yy, syoku) Then
-                [Shared].Kingdom.fcr(xx, yy, syoku)
-                Dim newmap As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, xx, yy)
+            If [Shared].Kingdom.CanMove(xx, yy, syoku) Then
+                [Shared].Kingdom.StepDirection(xx, yy, syoku)
+                Dim newmap As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, xx, yy)
                 [Shared].Military.bkj(.Stat12)
-                [Shared].Military.bkd(.Stat12, [Shared].Kingdom.fcq(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction))
+                [Shared].Military.bkd(.Stat12, [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction))
 
-                Dim y As Integer = [Shared].Kingdom.fcq(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction)
+                Dim y As Integer = [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction)
                 ' Only a positive amount is added to the MoveCost statistic.
                 If y > 0 Then
                     [Shared].Military.AddStatistic(LabelTables.StatKey.MoveCost, y)
                 End If
 
                 ' The unit is written to its new tile before the old one is cleared.
-                [Shared].Kingdom.fcw([Shared].Kingdom.iny, xx, yy, .Stat12)
-                [Shared].Kingdom.fcw(.Stat02, .Stat03, 0)
+                [Shared].Kingdom.SetPlotLevel([Shared].Kingdom.CurrentMapId, xx, yy, .Stat12)
+                [Shared].Kingdom.SetPlotLevel(.Stat02, .Stat03, 0)
             Else
-                Dim next1 As Integer = [Shared].Kingdom.fby([Shared].Kingdom.iny, syoku)
+                Dim next1 As Integer = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, syoku)
                 If next1 > 0 Then
-                    If [Shared].Kingdom.fbw([Shared].Kingdom.iny, next1) = True Then
-                        [Shared].Kingdom.fcc(.Stat15, .Stat16, xx, yy)
-                        If [Shared].Kingdom.fct(next1, xx, yy) Then
-                            Dim newmap As PlayerStatus = [Shared].Kingdom.fcn(next1, xx, yy)
+                    If [Shared].Kingdom.HasRoad([Shared].Kingdom.CurrentMapId, next1) = True Then
+                        [Shared].Kingdom.GetOppositeDirection(.Stat15, .Stat16, xx, yy)
+                        If [Shared].Kingdom.IsPlotOpen(next1, xx, yy) Then
+                            Dim newmap As PlayerStatus = [Shared].Kingdom.FindPlot(next1, xx, yy)
                             [Shared].Military.bkj(.Stat12)
-                            [Shared].Military.bkd(.Stat12, [Shared].Kingdom.fcq(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction))
-                            Dim y As Integer = [Shared].Kingdom.fcq(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction)
+                            [Shared].Military.bkd(.Stat12, [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction))
+                            Dim y As Integer = [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction)
                             If y > 0 Then
                                 [Shared].Military.AddStatistic(LabelTables.StatKey.MoveCost, y)
                             End If
-                            [Shared].Kingdom.fcw(next1, xx, yy, .Stat12)
-                            [Shared].Kingdom.fcw(.Stat02, .Stat03, 0)
+                            [Shared].Kingdom.SetPlotLevel(next1, xx, yy, .Stat12)
+                            [Shared].Kingdom.SetPlotLevel(.Stat02, .Stat03, 0)
                             ' The current area switches only after a successful crossing, and the
                             ' DrawMap below then shows the new area.
-                            [Shared].Kingdom.iny = next1
+                            [Shared].Kingdom.CurrentMapId = next1
                         End If
                     End If
                 End If
@@ -1300,7 +1300,7 @@ Public Class MapScreen
                 g.DrawImage(Disp.Image, 0, 0, New Rectangle(.Left, .Top, .Width, .Height), GraphicsUnit.Pixel)
             End With
             If selectedTile > 0 Then
-                Dim tekisuu() As String = [Shared].Kingdom.fcg(selectedTile)
+                Dim tekisuu() As String = [Shared].Kingdom.GetPlotDescription(selectedTile)
                 Dim kanren As Integer = 0
                 ' Empty lines are skipped without leaving a gap, so up to four non-empty lines fit
                 ' the 80 px panel.
@@ -1320,7 +1320,7 @@ Public Class MapScreen
         Using g As Graphics = Graphics.FromImage(pbDescription.Image)
             g.DrawImage(Disp.Image, 0, 0, New Rectangle(pbDescription.Left, pbDescription.Top, pbDescription.Width, pbDescription.Height), GraphicsUnit.Pixel)
             Dim names As String = ""
-            Dim map As PlayerStatus = [Shared].Kingdom.fcn([Shared].Kingdom.iny, selectedTile)
+            Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
             Select Case tt
                 Case LabelTables.UnitAction.ExploreDungeon
                     names = "迷宮を探検します" & " 消費行動力" & [Shared].Military.bkk(tt, 0, 0, map.Stat02)
@@ -1329,7 +1329,7 @@ Public Class MapScreen
                 Case LabelTables.UnitAction.Improve
                     names = "改善を設置します"
                 Case LabelTables.UnitAction.Produce
-                    If [Shared].Kingdom.feg(selectedTile) = True Then
+                    If [Shared].Kingdom.IsNotMaze(selectedTile) = True Then
                         names = "生産する商品を変更します"
                     Else
                         names = "捕まえた馬車馬の方針を変更します"
@@ -1355,7 +1355,7 @@ Public Class MapScreen
                 Case LabelTables.UnitAction.ExploreTwice
                     names = "タイルを探索します" & " 消費行動力" & [Shared].Military.bkk(tt, map.Stat07, map.Stat17, map.Stat02)
                 Case LabelTables.UnitAction.Cannon
-                    If [Shared].Kingdom.fdx(selectedTile) = True Then
+                    If [Shared].Kingdom.IsSettlement(selectedTile) = True Then
                         names = "大砲を配備します"
                     Else
                         names = "タイルに大砲を射ち、モンスター遭遇率を下げます"
@@ -1508,20 +1508,20 @@ Public Class MapScreen
     ''' Each panel's close returns through EnterArea to rebuild the map for the current area.
     ''' </summary>
     Private Sub fImprovement_Dismissed() Handles fImprovement.Dismissed
-        EnterArea([Shared].Kingdom.iny)
+        EnterArea([Shared].Kingdom.CurrentMapId)
     End Sub
     Private Sub fImprovement_BackClicked() Handles fImprovement.BackClicked
     End Sub
     Private Sub fProduct_Dismissed() Handles fProduct.Dismissed
-        EnterArea([Shared].Kingdom.iny)
+        EnterArea([Shared].Kingdom.CurrentMapId)
     End Sub
 
     Private Sub fStarting_Dismissed() Handles fStarting.Dismissed
-        EnterArea([Shared].Kingdom.iny)
+        EnterArea([Shared].Kingdom.CurrentMapId)
     End Sub
 
     Private Sub fEquipCannon_Dismissed() Handles fEquipCannon.Dismissed
-        EnterArea([Shared].Kingdom.iny)
+        EnterArea([Shared].Kingdom.CurrentMapId)
     End Sub
     Private Sub UpdateExploreSpeed()
         Dim xx As Integer = [Shared].Military.ibd
@@ -1576,7 +1576,7 @@ Public Class MapScreen
     End Sub
 
     Private Sub fSearch_ActionRequested() Handles fSearch.ActionRequested
-        EnterArea([Shared].Kingdom.iny)
+        EnterArea([Shared].Kingdom.CurrentMapId)
     End Sub
 
     ''' <summary>
@@ -1597,7 +1597,7 @@ Public Class MapScreen
     End Sub
 
     Private Sub fContract_Dismissed() Handles fContract.Dismissed
-        EnterArea([Shared].Kingdom.iny)
+        EnterArea([Shared].Kingdom.CurrentMapId)
     End Sub
 
     Private Sub Disp_KeyDown(sender As Object, e As KeyEventArgs) Handles Disp.KeyDown

@@ -246,7 +246,7 @@ Public Class MapScreen2
 
 		If bVisualEffect Then
 			Call drawScreen(g)
-			Call ScreenPainter.DrawSoldierSlots(g, gcPB, cSetting, 6, 0, ScreenPainter.DrawKind.Trap, victim.Checksum, kind, iFrame, Nothing)
+			Call ScreenPainter.DrawSoldierSlots(g, gcPB, cSetting, 6, 0, ScreenPainter.DrawKind.Guard, victim.Checksum, kind, iFrame, Nothing)
 			Disp.Refresh()
 			Threading.Thread.Sleep(310)
 			' Sleep blocks the UI thread. DoEvents lets the repaint and pending input run
@@ -303,7 +303,7 @@ Public Class MapScreen2
 
 				For i As Integer = 1 To frames
 					Call drawScreen(g)
-					Call ScreenPainter.DrawSoldierSlots(g, gcPB, cSetting, 6, 0, ScreenPainter.DrawKind.Trap, victim.Checksum, kind, i, Nothing)
+					Call ScreenPainter.DrawSoldierSlots(g, gcPB, cSetting, 6, 0, ScreenPainter.DrawKind.Guard, victim.Checksum, kind, i, Nothing)
 					Disp.Refresh()
 					Threading.Thread.Sleep(wait)
 					Application.DoEvents()
@@ -382,7 +382,7 @@ Public Class MapScreen2
 					Call drawScreen(g)
 					' The final frame is index 10, drawn while each Title still holds its
 					' damage text.
-					Call ScreenPainter.DrawSoldierSlots(g, gcPB, cSetting, 6, 0, ScreenPainter.DrawKind.Trap, victim.Checksum, kind, 10, Nothing)
+					Call ScreenPainter.DrawSoldierSlots(g, gcPB, cSetting, 6, 0, ScreenPainter.DrawKind.Guard, victim.Checksum, kind, 10, Nothing)
 					Disp.Refresh()
 					Threading.Thread.Sleep(100)
 					Application.DoEvents()
@@ -397,7 +397,7 @@ Public Class MapScreen2
 					If bVisualEffect Then
 						For i As Integer = 1 To frames
 							Call drawScreen(g)
-							Call ScreenPainter.DrawSoldierSlots(g, gcPB, cSetting, 6, 0, ScreenPainter.DrawKind.Trap, victim.Checksum, kind, i, Nothing)
+							Call ScreenPainter.DrawSoldierSlots(g, gcPB, cSetting, 6, 0, ScreenPainter.DrawKind.Guard, victim.Checksum, kind, i, Nothing)
 							Disp.Refresh()
 							Threading.Thread.Sleep(10)
 							Application.DoEvents()

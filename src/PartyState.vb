@@ -548,37 +548,37 @@ Public Class PartyState
             If Me.HasSkill(skill.FirstValue) = False Then
                 Dim granted As Boolean = False
                 Select Case CType(skill.FirstValue, LabelTables.Skill)
-                    Case LabelTables.Skill.DefenseUp25
+                    Case LabelTables.Skill.DefenseBoost
                         If Me.GetParameter(LabelTables.StatKey.DamageTaken) >= 5000 Then granted = True
-                    Case LabelTables.Skill.DefenseUp50
-                        If Me.GetSkillCount(LabelTables.Skill.DefenseUp25) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.DamageTaken) >= 25000 Then
+                    Case LabelTables.Skill.DefenseBoostPlus
+                        If Me.GetSkillCount(LabelTables.Skill.DefenseBoost) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.DamageTaken) >= 25000 Then
                             granted = True
                         End If
-                    Case LabelTables.Skill.DefenseUp100
-                        If Me.GetSkillCount(LabelTables.Skill.DefenseUp50) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.DamageTaken) >= 100000 Then
+                    Case LabelTables.Skill.DefenseBoostPlusPlus
+                        If Me.GetSkillCount(LabelTables.Skill.DefenseBoostPlus) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.DamageTaken) >= 100000 Then
                             granted = True
                         End If
-                    Case LabelTables.Skill.MoveCostDown1
+                    Case LabelTables.Skill.Dash
                         If Me.GetParameter(LabelTables.StatKey.TilesMoved) >= 500 Then granted = True
-                    Case LabelTables.Skill.StealthUp2
+                    Case LabelTables.Skill.Concealment
                         If Me.GetParameter(LabelTables.StatKey.RecruitedAttack) >= 500 Then granted = True
-                    Case LabelTables.Skill.StealthUp5
-                        If Me.GetSkillCount(LabelTables.Skill.StealthUp2) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.RecruitedAttack) >= 4000 Then
+                    Case LabelTables.Skill.PresenceCut
+                        If Me.GetSkillCount(LabelTables.Skill.Concealment) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.RecruitedAttack) >= 4000 Then
                             granted = True
                         End If
-                    Case LabelTables.Skill.SurpriseDown20
+                    Case LabelTables.Skill.Vigilance
                         If Me.GetParameter(LabelTables.StatKey.SurpriseTaken) >= 50 Then granted = True
-                    Case LabelTables.Skill.SurpriseDown50
-                        If Me.GetSkillCount(LabelTables.Skill.SurpriseDown20) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.SurpriseTaken) >= 200 Then
+                    Case LabelTables.Skill.DangerSense
+                        If Me.GetSkillCount(LabelTables.Skill.Vigilance) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.SurpriseTaken) >= 200 Then
                             granted = True
                         End If
-                    Case LabelTables.Skill.AttackUp25
+                    Case LabelTables.Skill.AttackBoost
                         If Me.GetParameter(LabelTables.StatKey.DamageDealt) >= 10000 Then granted = True
-                    Case LabelTables.Skill.AttackUp50
-                        If Me.GetSkillCount(LabelTables.Skill.AttackUp25) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.DamageDealt) >= 50000 Then granted = True
-                    Case LabelTables.Skill.AttackUp100
-                        If Me.GetSkillCount(LabelTables.Skill.AttackUp50) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.DamageDealt) >= 200000 Then granted = True
-                    Case LabelTables.Skill.Luck1
+                    Case LabelTables.Skill.AttackBoostPlus
+                        If Me.GetSkillCount(LabelTables.Skill.AttackBoost) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.DamageDealt) >= 50000 Then granted = True
+                    Case LabelTables.Skill.AttackBoostPlusPlus
+                        If Me.GetSkillCount(LabelTables.Skill.AttackBoostPlus) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.DamageDealt) >= 200000 Then granted = True
+                    Case LabelTables.Skill.Luck
                         Dim personList As Collection = [Shared].Events.GetPersonList()
                         Dim allTrained As Boolean = True
                         For Each person As NamedScoreRecord In personList
@@ -590,7 +590,7 @@ Public Class PartyState
                             End If
                         Next
                         granted = allTrained
-                    Case LabelTables.Skill.Luck2
+                    Case LabelTables.Skill.LuckPlus
                         Dim personList As Collection = [Shared].Events.GetPersonList()
                         Dim allTrained As Boolean = True
                         For Each person As NamedScoreRecord In personList
@@ -601,12 +601,12 @@ Public Class PartyState
                                 Exit For
                             End If
                         Next
-                        If Me.GetSkillCount(LabelTables.Skill.Luck1) >= 50 Then
+                        If Me.GetSkillCount(LabelTables.Skill.Luck) >= 50 Then
                             If allTrained Then
                                 granted = allTrained
                             End If
                         End If
-                    Case LabelTables.Skill.Luck3
+                    Case LabelTables.Skill.LuckPlusPlus
                         Dim personList As Collection = [Shared].Events.GetPersonList()
                         Dim allTrained As Boolean = True
                         For Each person As NamedScoreRecord In personList
@@ -615,93 +615,93 @@ Public Class PartyState
                                 Exit For
                             End If
                         Next
-                        If Me.GetSkillCount(LabelTables.Skill.Luck2) >= 100 Then
+                        If Me.GetSkillCount(LabelTables.Skill.LuckPlus) >= 100 Then
                             If allTrained Then
                                 granted = allTrained
                             End If
                         End If
-                    Case LabelTables.Skill.AmbushUp50
-                        If Me.GetSkillCount(LabelTables.Skill.AmbushUp20) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.Ambush) >= 250 Then granted = True
-                    Case LabelTables.Skill.AmbushUp20
+                    Case LabelTables.Skill.Onslaught
+                        If Me.GetSkillCount(LabelTables.Skill.Ambush) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.Ambush) >= 250 Then granted = True
+                    Case LabelTables.Skill.Ambush
                         If Me.GetParameter(LabelTables.StatKey.Ambush) >= 50 Then granted = True
-                    Case LabelTables.Skill.DungeonExploreUp1
+                    Case LabelTables.Skill.LabyrinthLore
                         If Me.CountCollectedTreasures() >= 3 AndAlso Me.SumInjuredMembers() >= 20 Then granted = True
-                    Case LabelTables.Skill.DungeonExploreUp2
-                        If Me.GetSkillCount(LabelTables.Skill.DungeonExploreUp1) >= 100 AndAlso Me.CountCollectedTreasures() >= 10 AndAlso Me.SumInjuredMembers() >= 100 Then granted = True
-                    Case LabelTables.Skill.FormationExpUp2
+                    Case LabelTables.Skill.LabyrinthThinking
+                        If Me.GetSkillCount(LabelTables.Skill.LabyrinthLore) >= 100 AndAlso Me.CountCollectedTreasures() >= 10 AndAlso Me.SumInjuredMembers() >= 100 Then granted = True
+                    Case LabelTables.Skill.Perception
                         If Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 500 AndAlso Me.GetParameter(LabelTables.StatKey.FormationChanges) >= 10 Then granted = True
-                    Case LabelTables.Skill.ResourceGain2
+                    Case LabelTables.Skill.Mining
                         If [Shared].Player.ResourcesGained >= 2000 Then granted = True
-                    Case LabelTables.Skill.ResourceGain5
-                        If Me.GetSkillCount(LabelTables.Skill.ResourceGain2) >= 50 AndAlso [Shared].Player.ResourcesGained >= 20000 Then granted = True
-                    Case LabelTables.Skill.FoodFind1
+                    Case LabelTables.Skill.MiningArt
+                        If Me.GetSkillCount(LabelTables.Skill.Mining) >= 50 AndAlso [Shared].Player.ResourcesGained >= 20000 Then granted = True
+                    Case LabelTables.Skill.Gathering
                         If Me.GetParameter(LabelTables.StatKey.FoodFound) >= 500 Then granted = True
-                    Case LabelTables.Skill.FoodFind2
-                        If Me.GetSkillCount(LabelTables.Skill.FoodFind1) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.FoodFound) >= 2000 Then granted = True
-                    Case LabelTables.Skill.RestRecoveryUp50
-                        If Me.GetSkillCount(LabelTables.Skill.RestRecoveryUp20) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.Rests) >= 10000 Then granted = True
-                    Case LabelTables.Skill.FoodUpkeepDown2
-                        If Me.GetSkillCount(LabelTables.Skill.FoodUpkeepDown1) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.FoodConsumed) >= 3000 Then granted = True
-                    Case LabelTables.Skill.MoveCostDown2
-                        If Me.GetSkillCount(LabelTables.Skill.MoveCostDown1) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TilesMoved) >= 2500 Then granted = True
-                    Case LabelTables.Skill.FoodUpkeepDown1
+                    Case LabelTables.Skill.GatheringArt
+                        If Me.GetSkillCount(LabelTables.Skill.Gathering) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.FoodFound) >= 2000 Then granted = True
+                    Case LabelTables.Skill.Survival
+                        If Me.GetSkillCount(LabelTables.Skill.Endurance) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.Rests) >= 10000 Then granted = True
+                    Case LabelTables.Skill.FoodPreservation
+                        If Me.GetSkillCount(LabelTables.Skill.FoodStorage) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.FoodConsumed) >= 3000 Then granted = True
+                    Case LabelTables.Skill.Sprint
+                        If Me.GetSkillCount(LabelTables.Skill.Dash) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TilesMoved) >= 2500 Then granted = True
+                    Case LabelTables.Skill.FoodStorage
                         If Me.GetParameter(LabelTables.StatKey.FoodConsumed) >= 500 Then granted = True
-                    Case LabelTables.Skill.FormationExpUp5
-                        If Me.GetSkillCount(LabelTables.Skill.FormationExpUp2) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 2000 AndAlso Me.GetParameter(LabelTables.StatKey.FormationChanges) >= 50 Then granted = True
-                    Case LabelTables.Skill.RestRecoveryUp20
+                    Case LabelTables.Skill.Embodiment
+                        If Me.GetSkillCount(LabelTables.Skill.Perception) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 2000 AndAlso Me.GetParameter(LabelTables.StatKey.FormationChanges) >= 50 Then granted = True
+                    Case LabelTables.Skill.Endurance
                         If Me.GetParameter(LabelTables.StatKey.Rests) >= 1000 Then granted = True
-                    Case LabelTables.Skill.TileExploreUp2
-                        If Me.GetSkillCount(LabelTables.Skill.TileExploreUp1) >= 100 AndAlso [Shared].Kingdom.CountExploredTiles() >= 200 Then granted = True
-                    Case LabelTables.Skill.TileExploreUp1
+                    Case LabelTables.Skill.HawkEye
+                        If Me.GetSkillCount(LabelTables.Skill.Geology) >= 100 AndAlso [Shared].Kingdom.CountExploredTiles() >= 200 Then granted = True
+                    Case LabelTables.Skill.Geology
                         If [Shared].Kingdom.CountExploredTiles() >= 50 Then granted = True
-                    Case LabelTables.Skill.TrapTriggerDown40
+                    Case LabelTables.Skill.TrapFind
                         If Me.GetParameter(LabelTables.StatKey.TrapsTriggered) >= 25 Then granted = True
-                    Case LabelTables.Skill.TrapEvadeUp40
+                    Case LabelTables.Skill.TrapEvade
                         If Me.GetParameter(LabelTables.StatKey.TrapsEvaded) >= 25 Then granted = True
-                    Case LabelTables.Skill.TrapEvadeUp80
-                        If Me.GetSkillCount(LabelTables.Skill.TrapEvadeUp40) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TrapsEvaded) >= 100 Then granted = True
-                    Case LabelTables.Skill.TrapTriggerDown80
-                        If Me.GetSkillCount(LabelTables.Skill.TrapTriggerDown40) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TrapsTriggered) >= 200 Then granted = True
-                    Case LabelTables.Skill.HorseFindUp3
+                    Case LabelTables.Skill.TrapGodEvade
+                        If Me.GetSkillCount(LabelTables.Skill.TrapEvade) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TrapsEvaded) >= 100 Then granted = True
+                    Case LabelTables.Skill.TrapSeeThrough
+                        If Me.GetSkillCount(LabelTables.Skill.TrapFind) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TrapsTriggered) >= 200 Then granted = True
+                    Case LabelTables.Skill.Jockey
                         If [Shared].Player.HorsesFound >= 50 Then granted = True
-                    Case LabelTables.Skill.HorseFindUp10
-                        If Me.GetSkillCount(LabelTables.Skill.HorseFindUp3) >= 50 AndAlso [Shared].Player.HorsesFound >= 250 Then granted = True
-                    Case LabelTables.Skill.ForestExploreUp1
+                    Case LabelTables.Skill.GreatJockey
+                        If Me.GetSkillCount(LabelTables.Skill.Jockey) >= 50 AndAlso [Shared].Player.HorsesFound >= 250 Then granted = True
+                    Case LabelTables.Skill.ForestDweller
                         If [Shared].Kingdom.CountForestTiles() >= 5 Then granted = True
-                    Case LabelTables.Skill.ForestExploreUp3
-                        If Me.GetSkillCount(LabelTables.Skill.ForestExploreUp1) >= 25 AndAlso [Shared].Kingdom.CountForestTiles() >= 20 Then granted = True
-                    Case LabelTables.Skill.EncounterDown1
+                    Case LabelTables.Skill.Ranger
+                        If Me.GetSkillCount(LabelTables.Skill.ForestDweller) >= 25 AndAlso [Shared].Kingdom.CountForestTiles() >= 20 Then granted = True
+                    Case LabelTables.Skill.Intimidate
                         If Me.SumCatalogCounts() >= 100 Then granted = True
-                    Case LabelTables.Skill.EncounterDown2
-                        If Me.SumCatalogCounts() >= 500 AndAlso Me.GetSkillCount(LabelTables.Skill.EncounterDown1) >= 50 Then granted = True
-                    Case LabelTables.Skill.EncounterDown3
-                        If Me.SumCatalogCounts() >= 5000 AndAlso Me.GetSkillCount(LabelTables.Skill.EncounterDown2) >= 50 Then granted = True
-                    Case LabelTables.Skill.FoodDropUp20
+                    Case LabelTables.Skill.Threaten
+                        If Me.SumCatalogCounts() >= 500 AndAlso Me.GetSkillCount(LabelTables.Skill.Intimidate) >= 50 Then granted = True
+                    Case LabelTables.Skill.Awe
+                        If Me.SumCatalogCounts() >= 5000 AndAlso Me.GetSkillCount(LabelTables.Skill.Threaten) >= 50 Then granted = True
+                    Case LabelTables.Skill.Dismantle
                         If Me.GetParameter(LabelTables.StatKey.FoodDrops) >= 10 Then granted = True
-                    Case LabelTables.Skill.FoodDropUp50
-                        If Me.GetParameter(LabelTables.StatKey.FoodDrops) >= 50 AndAlso Me.GetSkillCount(LabelTables.Skill.FoodDropUp20) >= 50 Then granted = True
-                    Case LabelTables.Skill.ResourceDropUp20
+                    Case LabelTables.Skill.DismantleMaster
+                        If Me.GetParameter(LabelTables.StatKey.FoodDrops) >= 50 AndAlso Me.GetSkillCount(LabelTables.Skill.Dismantle) >= 50 Then granted = True
+                    Case LabelTables.Skill.Skinning
                         If Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 100 Then granted = True
                     Case LabelTables.Skill.SkinningMaster
-                        If Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 400 AndAlso Me.GetSkillCount(LabelTables.Skill.ResourceDropUp20) >= 50 Then granted = True
-                    Case LabelTables.Skill.CriticalUp10
+                        If Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 400 AndAlso Me.GetSkillCount(LabelTables.Skill.Skinning) >= 50 Then granted = True
+                    Case LabelTables.Skill.CriticalStrike
                         If Me.GetParameter(LabelTables.StatKey.Ambush) >= 250 AndAlso Me.GetParameter(LabelTables.StatKey.CriticalHits) >= 20 Then granted = True
-                    Case LabelTables.Skill.CriticalUp30
-                        If Me.GetSkillCount(LabelTables.Skill.CriticalUp10) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.Ambush) >= 1000 AndAlso Me.GetParameter(LabelTables.StatKey.CriticalHits) >= 100 Then granted = True
-                    Case LabelTables.Skill.AccuracyUp20
+                    Case LabelTables.Skill.AssassinArt
+                        If Me.GetSkillCount(LabelTables.Skill.CriticalStrike) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.Ambush) >= 1000 AndAlso Me.GetParameter(LabelTables.StatKey.CriticalHits) >= 100 Then granted = True
+                    Case LabelTables.Skill.Focus
                         ' One building type with a count of two or more is enough. The three
                         ' types are alternatives, not a sum.
                         If [Shared].Population.GetBuildingCount(LabelTables.BuildingType.SignalTower) >= 2 OrElse [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Lighthouse) >= 2 OrElse [Shared].Population.GetBuildingCount(LabelTables.BuildingType.RuinFinder) >= 2 Then granted = True
-                    Case LabelTables.Skill.AccuracyUp40
-                        If Me.GetSkillCount(LabelTables.Skill.AccuracyUp20) >= 50 Then
+                    Case LabelTables.Skill.MentalUnity
+                        If Me.GetSkillCount(LabelTables.Skill.Focus) >= 50 Then
                             If [Shared].Population.GetBuildingCount(LabelTables.BuildingType.SignalTower) >= 4 OrElse [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Lighthouse) >= 4 OrElse [Shared].Population.GetBuildingCount(LabelTables.BuildingType.RuinFinder) >= 4 Then
                                 granted = True
                             End If
                         End If
-                    Case LabelTables.Skill.CarryUp50
+                    Case LabelTables.Skill.StrongMan
                         If [Shared].Player.ResourceStock >= 32 Then granted = True
-                    Case LabelTables.Skill.CarryUp150
-                        If Me.GetSkillCount(LabelTables.Skill.CarryUp50) >= 50 AndAlso [Shared].Player.ResourceStock >= 160 Then granted = True
+                    Case LabelTables.Skill.GreatStrength
+                        If Me.GetSkillCount(LabelTables.Skill.StrongMan) >= 50 AndAlso [Shared].Player.ResourceStock >= 160 Then granted = True
                 End Select
                 ' Each grant gets its own numbered message key. The summary below uses the
                 ' bare key.
@@ -2082,109 +2082,109 @@ Public Class PartyState
     Public Function GetSkillDescription(ByVal skill As LabelTables.Skill) As String
         Dim description As String = ""
         Select Case skill
-            Case LabelTables.Skill.AttackUp25
+            Case LabelTables.Skill.AttackBoost
                 description = "攻撃力25％アップ"
-            Case LabelTables.Skill.AttackUp50
+            Case LabelTables.Skill.AttackBoostPlus
                 description = "攻撃力50％アップ"
-            Case LabelTables.Skill.AttackUp100
+            Case LabelTables.Skill.AttackBoostPlusPlus
                 description = "攻撃力100％アップ"
-            Case LabelTables.Skill.DefenseUp25
+            Case LabelTables.Skill.DefenseBoost
                 description = "防御力25％アップ"
-            Case LabelTables.Skill.DefenseUp50
+            Case LabelTables.Skill.DefenseBoostPlus
                 description = "防御力50％アップ"
-            Case LabelTables.Skill.DefenseUp100
+            Case LabelTables.Skill.DefenseBoostPlusPlus
                 description = "防御力100％アップ"
-            Case LabelTables.Skill.SurpriseDown20
+            Case LabelTables.Skill.Vigilance
                 description = "不意打ち発生率20％ダウン"
-            Case LabelTables.Skill.SurpriseDown50
+            Case LabelTables.Skill.DangerSense
                 description = "不意打ち発生率50％ダウン"
-            Case LabelTables.Skill.StealthUp2
+            Case LabelTables.Skill.Concealment
                 description = "隠密の効果+2"
-            Case LabelTables.Skill.StealthUp5
+            Case LabelTables.Skill.PresenceCut
                 description = "隠密の効果+5"
-            Case LabelTables.Skill.ResourceGain2
+            Case LabelTables.Skill.Mining
                 description = "資源獲得+2"
-            Case LabelTables.Skill.ResourceGain5
+            Case LabelTables.Skill.MiningArt
                 description = "資源獲得+5"
-            Case LabelTables.Skill.FoodFind1
+            Case LabelTables.Skill.Gathering
                 description = "食料発見時+1"
-            Case LabelTables.Skill.FoodFind2
+            Case LabelTables.Skill.GatheringArt
                 description = "食料発見時+2"
-            Case LabelTables.Skill.FoodUpkeepDown1
+            Case LabelTables.Skill.FoodStorage
                 description = "ターン終了時、食料消費-1"
-            Case LabelTables.Skill.FoodUpkeepDown2
+            Case LabelTables.Skill.FoodPreservation
                 description = "ターン終了時、食料消費-2"
-            Case LabelTables.Skill.AmbushUp20
+            Case LabelTables.Skill.Ambush
                 description = "奇襲確率20％アップ"
-            Case LabelTables.Skill.AmbushUp50
+            Case LabelTables.Skill.Onslaught
                 description = "奇襲確率50％アップ"
-            Case LabelTables.Skill.TrapTriggerDown40
+            Case LabelTables.Skill.TrapFind
                 description = "罠を発動確率40％ダウン"
-            Case LabelTables.Skill.TrapTriggerDown80
+            Case LabelTables.Skill.TrapSeeThrough
                 description = "罠を発動確率80％ダウン"
-            Case LabelTables.Skill.TrapEvadeUp40
+            Case LabelTables.Skill.TrapEvade
                 description = "罠回避確率40％アップ"
-            Case LabelTables.Skill.TrapEvadeUp80
+            Case LabelTables.Skill.TrapGodEvade
                 description = "罠回避確率80％アップ"
-            Case LabelTables.Skill.RestRecoveryUp20
+            Case LabelTables.Skill.Endurance
                 description = "休息の体力回復20％アップ"
-            Case LabelTables.Skill.RestRecoveryUp50
+            Case LabelTables.Skill.Survival
                 description = "休息の体力回復50％アップ"
-            Case LabelTables.Skill.TileExploreUp1
+            Case LabelTables.Skill.Geology
                 description = "タイル探索1％アップ"
-            Case LabelTables.Skill.TileExploreUp2
+            Case LabelTables.Skill.HawkEye
                 description = "タイル探索2％アップ"
-            Case LabelTables.Skill.DungeonExploreUp1
+            Case LabelTables.Skill.LabyrinthLore
                 description = "迷宮探索1％アップ"
-            Case LabelTables.Skill.DungeonExploreUp2
+            Case LabelTables.Skill.LabyrinthThinking
                 description = "迷宮探索2％アップ"
-            Case LabelTables.Skill.FormationExpUp2
+            Case LabelTables.Skill.Perception
                 description = "陣形経験値+2"
-            Case LabelTables.Skill.FormationExpUp5
+            Case LabelTables.Skill.Embodiment
                 description = "陣形経験値+5"
-            Case LabelTables.Skill.Luck1
+            Case LabelTables.Skill.Luck
                 description = "運がよくなる"
-            Case LabelTables.Skill.Luck2
+            Case LabelTables.Skill.LuckPlus
                 description = "運がよくなる"
-            Case LabelTables.Skill.Luck3
+            Case LabelTables.Skill.LuckPlusPlus
                 description = "運がよくなる"
-            Case LabelTables.Skill.MoveCostDown1
+            Case LabelTables.Skill.Dash
                 description = "タイル移動コスト-1"
-            Case LabelTables.Skill.MoveCostDown2
+            Case LabelTables.Skill.Sprint
                 description = "タイル移動コスト-2"
-            Case LabelTables.Skill.HorseFindUp3
+            Case LabelTables.Skill.Jockey
                 description = "馬車馬発見確率+3％"
-            Case LabelTables.Skill.HorseFindUp10
+            Case LabelTables.Skill.GreatJockey
                 description = "馬車馬発見確率+10％"
-            Case LabelTables.Skill.ForestExploreUp1
+            Case LabelTables.Skill.ForestDweller
                 description = "森林タイル探索+1"
-            Case LabelTables.Skill.ForestExploreUp3
+            Case LabelTables.Skill.Ranger
                 description = "森林タイル探索+3"
-            Case LabelTables.Skill.EncounterDown1
+            Case LabelTables.Skill.Intimidate
                 description = "モンスター遭遇率-1"
-            Case LabelTables.Skill.EncounterDown2
+            Case LabelTables.Skill.Threaten
                 description = "モンスター遭遇率-2"
-            Case LabelTables.Skill.EncounterDown3
+            Case LabelTables.Skill.Awe
                 description = "モンスター遭遇率-3"
-            Case LabelTables.Skill.FoodDropUp20
+            Case LabelTables.Skill.Dismantle
                 description = "戦闘後、食料獲得確率+20％"
-            Case LabelTables.Skill.FoodDropUp50
+            Case LabelTables.Skill.DismantleMaster
                 description = "戦闘後、食料獲得確率+50％"
-            Case LabelTables.Skill.ResourceDropUp20
+            Case LabelTables.Skill.Skinning
                 description = "戦闘後、資源獲得確率+20％"
             Case LabelTables.Skill.SkinningMaster
                 description = "戦闘後、資源獲得確率+50％"
-            Case LabelTables.Skill.CriticalUp10
+            Case LabelTables.Skill.CriticalStrike
                 description = "攻撃時、必殺確率+10％"
-            Case LabelTables.Skill.CriticalUp30
+            Case LabelTables.Skill.AssassinArt
                 description = "攻撃時、必殺確率+30％"
-            Case LabelTables.Skill.AccuracyUp20
+            Case LabelTables.Skill.Focus
                 description = "攻撃時、命中+20"
-            Case LabelTables.Skill.AccuracyUp40
+            Case LabelTables.Skill.MentalUnity
                 description = "攻撃時、命中+40"
-            Case LabelTables.Skill.CarryUp50
+            Case LabelTables.Skill.StrongMan
                 description = "資源所持+50"
-            Case LabelTables.Skill.CarryUp150
+            Case LabelTables.Skill.GreatStrength
                 description = "資源所持+150"
         End Select
         Return description
@@ -2226,155 +2226,155 @@ Public Class PartyState
             Dim skill As LabelTables.Skill = CType(unit(counter), LabelTables.Skill)
             Select Case trait
                 Case LabelTables.Trait.Attack
-                    If skill = LabelTables.Skill.AttackUp25 Then
+                    If skill = LabelTables.Skill.AttackBoost Then
                         bonus += 25
-                    ElseIf skill = LabelTables.Skill.AttackUp50 Then
+                    ElseIf skill = LabelTables.Skill.AttackBoostPlus Then
                         bonus += 50
-                    ElseIf skill = LabelTables.Skill.AttackUp100 Then
+                    ElseIf skill = LabelTables.Skill.AttackBoostPlusPlus Then
                         bonus += 100
                     End If
                 Case LabelTables.Trait.FoodUpkeep
-                    If skill = LabelTables.Skill.FoodUpkeepDown1 Then
+                    If skill = LabelTables.Skill.FoodStorage Then
                         bonus += 1
-                    ElseIf skill = LabelTables.Skill.FoodUpkeepDown2 Then
+                    ElseIf skill = LabelTables.Skill.FoodPreservation Then
                         bonus += 2
                     End If
                 Case LabelTables.Trait.Defense
-                    If skill = LabelTables.Skill.DefenseUp25 Then
+                    If skill = LabelTables.Skill.DefenseBoost Then
                         bonus += 25
-                    ElseIf skill = LabelTables.Skill.DefenseUp50 Then
+                    ElseIf skill = LabelTables.Skill.DefenseBoostPlus Then
                         bonus += 50
-                    ElseIf skill = LabelTables.Skill.DefenseUp100 Then
+                    ElseIf skill = LabelTables.Skill.DefenseBoostPlusPlus Then
                         bonus += 100
                     End If
                 Case LabelTables.Trait.FormationExp
-                    If skill = LabelTables.Skill.FormationExpUp2 Then
+                    If skill = LabelTables.Skill.Perception Then
                         bonus += 2
-                    ElseIf skill = LabelTables.Skill.FormationExpUp5 Then
+                    ElseIf skill = LabelTables.Skill.Embodiment Then
                         bonus += 5
                     End If
                 Case LabelTables.Trait.FoodFind
-                    If skill = LabelTables.Skill.FoodFind1 Then
+                    If skill = LabelTables.Skill.Gathering Then
                         bonus += 1
-                    ElseIf skill = LabelTables.Skill.FoodFind2 Then
+                    ElseIf skill = LabelTables.Skill.GatheringArt Then
                         bonus += 2
                     End If
                 Case LabelTables.Trait.SurpriseReduction
-                    If skill = LabelTables.Skill.SurpriseDown20 Then
+                    If skill = LabelTables.Skill.Vigilance Then
                         bonus += 2
-                    ElseIf skill = LabelTables.Skill.SurpriseDown50 Then
+                    ElseIf skill = LabelTables.Skill.DangerSense Then
                         bonus += 5
                     End If
                 Case LabelTables.Trait.AmbushRate
-                    If skill = LabelTables.Skill.AmbushUp20 Then
+                    If skill = LabelTables.Skill.Ambush Then
                         bonus += 2
-                    ElseIf skill = LabelTables.Skill.AmbushUp50 Then
+                    ElseIf skill = LabelTables.Skill.Onslaught Then
                         bonus += 5
                     End If
                 Case LabelTables.Trait.Luck
-                    If skill = LabelTables.Skill.Luck1 Then
+                    If skill = LabelTables.Skill.Luck Then
                         bonus += 1
-                    ElseIf skill = LabelTables.Skill.Luck2 Then
+                    ElseIf skill = LabelTables.Skill.LuckPlus Then
                         bonus += 2
-                    ElseIf skill = LabelTables.Skill.Luck3 Then
+                    ElseIf skill = LabelTables.Skill.LuckPlusPlus Then
                         bonus += 3
                     End If
                 Case LabelTables.Trait.DungeonExplore
-                    If skill = LabelTables.Skill.DungeonExploreUp1 Then
+                    If skill = LabelTables.Skill.LabyrinthLore Then
                         bonus += 1
-                    ElseIf skill = LabelTables.Skill.DungeonExploreUp2 Then
+                    ElseIf skill = LabelTables.Skill.LabyrinthThinking Then
                         bonus += 2
                     End If
                 Case LabelTables.Trait.MoveCost
-                    If skill = LabelTables.Skill.MoveCostDown1 Then
+                    If skill = LabelTables.Skill.Dash Then
                         bonus += 1
-                    ElseIf skill = LabelTables.Skill.MoveCostDown2 Then
+                    ElseIf skill = LabelTables.Skill.Sprint Then
                         bonus += 2
                     End If
                 Case LabelTables.Trait.RestRecovery
-                    If skill = LabelTables.Skill.RestRecoveryUp20 Then
+                    If skill = LabelTables.Skill.Endurance Then
                         bonus += 2
-                    ElseIf skill = LabelTables.Skill.RestRecoveryUp50 Then
+                    ElseIf skill = LabelTables.Skill.Survival Then
                         bonus += 5
                     End If
                 Case LabelTables.Trait.ResourceGain
-                    If skill = LabelTables.Skill.ResourceGain2 Then
+                    If skill = LabelTables.Skill.Mining Then
                         bonus += 2
-                    ElseIf skill = LabelTables.Skill.ResourceGain5 Then
+                    ElseIf skill = LabelTables.Skill.MiningArt Then
                         bonus += 5
                     End If
                 Case LabelTables.Trait.Stealth
-                    If skill = LabelTables.Skill.StealthUp2 Then
+                    If skill = LabelTables.Skill.Concealment Then
                         bonus += 2
-                    ElseIf skill = LabelTables.Skill.StealthUp5 Then
+                    ElseIf skill = LabelTables.Skill.PresenceCut Then
                         bonus += 5
                     End If
                 Case LabelTables.Trait.TileExplore
-                    If skill = LabelTables.Skill.TileExploreUp1 Then
+                    If skill = LabelTables.Skill.Geology Then
                         bonus += 1
-                    ElseIf skill = LabelTables.Skill.TileExploreUp2 Then
+                    ElseIf skill = LabelTables.Skill.HawkEye Then
                         bonus += 2
                     End If
                 Case LabelTables.Trait.TrapTrigger
-                    If skill = LabelTables.Skill.TrapTriggerDown40 Then
+                    If skill = LabelTables.Skill.TrapFind Then
                         bonus += 4
-                    ElseIf skill = LabelTables.Skill.TrapTriggerDown80 Then
+                    ElseIf skill = LabelTables.Skill.TrapSeeThrough Then
                         bonus += 8
                     End If
                 Case LabelTables.Trait.TrapEvade
-                    If skill = LabelTables.Skill.TrapEvadeUp40 Then
+                    If skill = LabelTables.Skill.TrapEvade Then
                         bonus += 4
-                    ElseIf skill = LabelTables.Skill.TrapEvadeUp80 Then
+                    ElseIf skill = LabelTables.Skill.TrapGodEvade Then
                         bonus += 8
                     End If
                 Case LabelTables.Trait.HorseFind
-                    If skill = LabelTables.Skill.HorseFindUp3 Then
+                    If skill = LabelTables.Skill.Jockey Then
                         bonus += 3
-                    ElseIf skill = LabelTables.Skill.HorseFindUp10 Then
+                    ElseIf skill = LabelTables.Skill.GreatJockey Then
                         bonus += 10
                     End If
                 Case LabelTables.Trait.ForestExplore
-                    If skill = LabelTables.Skill.ForestExploreUp1 Then
+                    If skill = LabelTables.Skill.ForestDweller Then
                         bonus += 1
-                    ElseIf skill = LabelTables.Skill.ForestExploreUp3 Then
+                    ElseIf skill = LabelTables.Skill.Ranger Then
                         bonus += 3
                     End If
                 Case LabelTables.Trait.EncounterReduction
-                    If skill = LabelTables.Skill.EncounterDown2 Then
+                    If skill = LabelTables.Skill.Threaten Then
                         bonus += 2
-                    ElseIf skill = LabelTables.Skill.EncounterDown1 Then
+                    ElseIf skill = LabelTables.Skill.Intimidate Then
                         bonus += 1
-                    ElseIf skill = LabelTables.Skill.EncounterDown3 Then
+                    ElseIf skill = LabelTables.Skill.Awe Then
                         bonus += 3
                     End If
                 Case LabelTables.Trait.FoodDrop
-                    If skill = LabelTables.Skill.FoodDropUp20 Then
+                    If skill = LabelTables.Skill.Dismantle Then
                         bonus += 2
-                    ElseIf skill = LabelTables.Skill.FoodDropUp50 Then
+                    ElseIf skill = LabelTables.Skill.DismantleMaster Then
                         bonus += 5
                     End If
                 Case LabelTables.Trait.ResourceDrop
-                    If skill = LabelTables.Skill.ResourceDropUp20 Then
+                    If skill = LabelTables.Skill.Skinning Then
                         bonus += 2
                     ElseIf skill = LabelTables.Skill.SkinningMaster Then
                         bonus += 5
                     End If
                 Case LabelTables.Trait.Critical
-                    If skill = LabelTables.Skill.CriticalUp10 Then
+                    If skill = LabelTables.Skill.CriticalStrike Then
                         bonus += 10
-                    ElseIf skill = LabelTables.Skill.CriticalUp30 Then
+                    ElseIf skill = LabelTables.Skill.AssassinArt Then
                         bonus += 30
                     End If
                 Case LabelTables.Trait.Accuracy
-                    If skill = LabelTables.Skill.AccuracyUp20 Then
+                    If skill = LabelTables.Skill.Focus Then
                         bonus += 20
-                    ElseIf skill = LabelTables.Skill.AccuracyUp40 Then
+                    ElseIf skill = LabelTables.Skill.MentalUnity Then
                         bonus += 40
                     End If
                 Case LabelTables.Trait.ResourceCapacity
-                    If skill = LabelTables.Skill.CarryUp50 Then
+                    If skill = LabelTables.Skill.StrongMan Then
                         bonus += 50
-                    ElseIf skill = LabelTables.Skill.CarryUp150 Then
+                    ElseIf skill = LabelTables.Skill.GreatStrength Then
                         bonus += 150
                     End If
             End Select

@@ -32,7 +32,7 @@ Public Class ReserveListPanel
     Private Sub fMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Select Case CInt(CType(sender, PictureBox).Tag)
             Case 0 '商品を登録する
-                fSecureTrade.SetMode(ReserveListPanel2.ReserveMode.Goods)
+                fSecureTrade.SetMode(ReserveListPanel2.ReserveMode.Registry)
             Case 1 '建物から登録する
                 fSecureTrade.SetMode(ReserveListPanel2.ReserveMode.Building)
             Case 2 '選択したリストを削除する

@@ -432,7 +432,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
             Case "都市"
                 Textlist = [Shared].Player.GetCityList()
             Case "馬車馬"
-                Textlist = [Shared].Turns.BuildHorseMenu(HorseRanch.HorseFilter.一般取引, 0, 0, 0, 0, 0, HorseRanch.ListOption.一般)
+                Textlist = [Shared].Turns.BuildHorseMenu(HorseRanch.HorseFilter.AllAlive, 0, 0, 0, 0, 0, HorseRanch.ListOption.Default)
 
             Case "交易"
                 Textlist = [Shared].Stats.GetTradeList()

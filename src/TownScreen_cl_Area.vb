@@ -1,7 +1,7 @@
 Partial Public Class TownScreen
     'エリア画面から戻る
     Private Sub fArea_Cancelled() Handles fArea.Cancelled
-        ActionFlag = LabelTables.MapScale.Town
+        ActionFlag = LabelTables.MapScale.District
         [Shared].Sounds.PlayTrack("街")
         ResetToTown()
     End Sub

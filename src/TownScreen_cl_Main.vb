@@ -18,7 +18,7 @@ Partial Public Class TownScreen
         Application.DoEvents()
         e.Handled = True
         Select Case ActionFlag
-            Case LabelTables.MapScale.Town
+            Case LabelTables.MapScale.District
                 If MenuEnabled Then
                     Select Case e.KeyCode
                         Case Keys.B, Keys.I, Keys.K, Keys.L, Keys.O, Keys.P, Keys.U, Keys.V, Keys.Y

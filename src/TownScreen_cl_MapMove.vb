@@ -20,7 +20,7 @@ Partial Public Class TownScreen
     Private Sub Disp_MouseMove(sender As Object, e As MouseEventArgs) Handles Disp.MouseMove
         'クリックされているならマップを移動
         If MapMove Then
-            If ActionFlag = LabelTables.MapScale.Town Then
+            If ActionFlag = LabelTables.MapScale.District Then
                 Dim pX, pY As Integer
                 pX = MapMoveBasePoint.X - e.X + MapX
                 pY = MapMoveBasePoint.Y - e.Y + MapY
@@ -48,7 +48,7 @@ Partial Public Class TownScreen
                 End If
             End If
             'クリックされていないならエリアとブロックの選択
-        ElseIf ActionFlag = LabelTables.MapScale.Town Then
+        ElseIf ActionFlag = LabelTables.MapScale.District Then
             Dim pP As Integer = 0
             Dim pFS As Integer
             For pn As Integer = 1 To AreaCenters.Count - 1

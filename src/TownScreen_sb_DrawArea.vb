@@ -392,7 +392,7 @@ Partial Public Class TownScreen
     ''' マップを中央に表示
     ''' </summary>
     Public Sub CenterMap()
-        ActionFlag = LabelTables.MapScale.Town
+        ActionFlag = LabelTables.MapScale.District
         DrawAreaMap()
         MapX = MapBitmap.Width \ 2 - Disp.Width \ 2
         MapY = MapBitmap.Height \ 2 - Disp.Height \ 2
@@ -402,7 +402,7 @@ Partial Public Class TownScreen
     ''' </summary>
     Private Sub MapPaint()
         Using pGr As Graphics = Graphics.FromImage(Disp.Image)
-            If ActionFlag = LabelTables.MapScale.Town Then
+            If ActionFlag = LabelTables.MapScale.District Then
                 pGr.DrawImage(MapBitmap, 0, 0, New Rectangle(MapX, MapY, 1280, 720), GraphicsUnit.Pixel)
                 DrawBlockInfo()
                 If Not MapMove Then

@@ -16,7 +16,7 @@ Partial Public Class TownScreen
         RaiseEvent DialogClosed()
     End Sub
     Private Sub fScene_SceneEnded(ByVal pID As Integer) Handles fScene.SceneEnded
-        ActionFlag = LabelTables.MapScale.Town
+        ActionFlag = LabelTables.MapScale.District
         ResetToTown()
     End Sub
 End Class

@@ -143,7 +143,7 @@ Public Class TradeSellPanel
             dist = c.Value3
             coat = c.Value5
         End If
-        fHorse.LoadHorses(_horseId, LoadedWeight(), coat, dist, 2, HorseRanch.HorseFilter.CarriageHorse)
+        fHorse.LoadHorses(_horseId, LoadedWeight(), coat, dist, 2, HorseRanch.HorseFilter.Available)
     End Sub
 
     Private Sub fHorse_HorseChosen(G As Integer) Handles fHorse.HorseChosen
