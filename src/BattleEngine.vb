@@ -25,7 +25,7 @@ Partial Public Class BattleEngine
 
         メッセージ一覧.Clear()
 
-        [Shared].Sounds.Play("戦闘")
+        [Shared].Sounds.PlayTrack("戦闘")
         ' This is the caller's collection, not a copy, so Muted and Title changes made during
         ' battle stay visible to the caller.
         Dim 敵キャラコレクション As Collection = 対象モンスター
@@ -67,18 +67,18 @@ Partial Public Class BattleEngine
                 Case 1
                     ' Player ambush chance is 10 percent plus 10 per GoodTiming level, e.g. level
                     ' 2 gives 30 in 100.
-                    If MiscTools.NextRandom(1, 100) <= 10 + [Shared].Military.GetTraitLevel(主人公情報.Channel0, LabelTables.Trait.GoodTiming) * 10 Then
+                    If MiscTools.NextRandom(1, 100) <= 10 + [Shared].Military.CalcEquipmentBonus(主人公情報.Channel0, LabelTables.Trait.AmbushUp) * 10 Then
                         特殊 = SurpriseKind.PlayerAmbush
-                        [Shared].Military.AddStat(LabelTables.StatKey.Ambush, 1)
+                        [Shared].Military.AddParameter(LabelTables.StatKey.Ambush, 1)
                     ElseIf MiscTools.NextRandomPercent() <= 20 Then
                         ' Of the 20 percent enemy surprises, 5 plus 10 per SurpriseReduction level
                         ' are blocked, e.g. level 1 blocks 15 in 100.
-                        If 5 + [Shared].Military.GetTraitLevel(主人公情報.Channel0, LabelTables.Trait.SurpriseReduction) * 10 >= MiscTools.NextRandom(1, 100) Then
+                        If 5 + [Shared].Military.CalcEquipmentBonus(主人公情報.Channel0, LabelTables.Trait.SurpriseReduction) * 10 >= MiscTools.NextRandom(1, 100) Then
                             防いだ = True
-                            [Shared].Military.AddStat(LabelTables.StatKey.Cautious, 1)
+                            [Shared].Military.AddParameter(LabelTables.StatKey.BlockSneakAttack, 1)
                         Else
                             特殊 = SurpriseKind.EnemyAmbush
-                            [Shared].Military.AddStat(LabelTables.StatKey.Reckless, 1)
+                            [Shared].Military.AddParameter(LabelTables.StatKey.SneakAttack, 1)
                         End If
                     End If
             End Select
@@ -159,7 +159,7 @@ Partial Public Class BattleEngine
             For Each k As ExtendedRecord In 敵キャラコレクション
                 If k.Muted = False Then
                     If k.Offset = 0 Then
-                        [Shared].Military.RecordDefeat(k.Depth)
+                        [Shared].Military.IncrementCatalog(k.Depth)
                     End If
                 End If
                 k = Nothing
@@ -170,7 +170,7 @@ Partial Public Class BattleEngine
     End Function
 
     Private Sub 戦闘画面の描画(ByRef e As Graphics)
-        e.DrawImage([Shared].Images.GetImage(画像パス), 0, 0, New Rectangle(0, 0, 1280, 720), GraphicsUnit.Pixel)
+        e.DrawImage([Shared].Images.Get(画像パス), 0, 0, New Rectangle(0, 0, 1280, 720), GraphicsUnit.Pixel)
     End Sub
 
     Private Sub 表示名クリア(ByRef e As Collection)

@@ -44,10 +44,10 @@ Public Class BoardView
                 ' drawn at x 50, y 65.
                 h_a = n_waku_y + (((i_waku - 1) \ t_waku_max_show) * n_waku_height)
                 w_a = n_waku_x + (((i_waku - 1) Mod t_waku_max_show) * n_waku_width)
-                [Shared].Events.btp(i_waku)
+                [Shared].Events.FindUnit(i_waku)
                 ' Copies the same rectangle of the background image back onto itself, so the last
                 ' tint on this cell is cleared before a new one goes on.
-                mg.DrawImage(DirectCast([Shared].Images.qo(sikibetu), Image), w_a, h_a, _
+                mg.DrawImage(DirectCast([Shared].Images.Get(sikibetu), Image), w_a, h_a, _
                             New Rectangle(w_a, h_a, n_waku_width, n_waku_height), GraphicsUnit.Pixel)
                 ' Tint priority: the hovered cell first, then the cell equal to Kingdom.CurrentMapId, then
                 ' IsSurveyed/IsRegionUnexplored decide blue, dark green or black.
@@ -90,7 +90,7 @@ Public Class BoardView
 
             ' Resource panel, 240×70 at (10,155), refreshed from the same background, tinted, then
             ' titled in its top 25 pixels.
-            mg.DrawImage(DirectCast([Shared].Images.qo(sikibetu), Image), n_waku_x, n_resource_y, _
+            mg.DrawImage(DirectCast([Shared].Images.Get(sikibetu), Image), n_waku_x, n_resource_y, _
                             New Rectangle(n_waku_x, n_resource_y, w_resource_x, w_resource_y), GraphicsUnit.Pixel)
             MiscTools.DrawTintedRectangle(mg, New Point(n_waku_x, n_resource_y), _
                         New Size(w_resource_x, w_resource_y), Color.Black, 50)
@@ -102,9 +102,9 @@ Public Class BoardView
 
             ' One 15-pixel star per Health point from x 55 at y 180, e.g. 3 gives x 55, 70, 85. A
             ' value of 0 or less draws none.
-            Dim i_lvl As Integer = [Shared].Events.btp([Shared].Kingdom.CurrentMapId).Health
+            Dim i_lvl As Integer = [Shared].Events.FindUnit([Shared].Kingdom.CurrentMapId).Health
             For i_y As Integer = 1 To i_lvl
-                mg.DrawImage(DirectCast([Shared].Images.qo("星gold15"), Image), 55 + ((i_y - 1) * 15), 180, _
+                mg.DrawImage(DirectCast([Shared].Images.Get("星gold15"), Image), 55 + ((i_y - 1) * 15), 180, _
                         New Rectangle(0, 0, 15, 15), GraphicsUnit.Pixel)
             Next
 
@@ -114,13 +114,13 @@ Public Class BoardView
             ' e.g. 4 rounds at 105, 125, 145, 165.
             If [Shared].Kingdom.HasJob([Shared].Kingdom.CurrentMapId) = True Then
                 '大砲威力
-                mg.DrawImage(DirectCast([Shared].Images.qo("大砲威力"), Image), 15, 197, _
+                mg.DrawImage(DirectCast([Shared].Images.Get("大砲威力"), Image), 15, 197, _
                             New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
                 MiscTools.DrawTextWithOutline(mg, CStr([Shared].Kingdom.GetJobSupply([Shared].Kingdom.CurrentMapId)), UiFonts.UiFont14, 2, _
                             35, 197, 40, 20, Color.White, Color.Black, _
                             StringAlignment.Near, StringAlignment.Center)
                 '大砲射程
-                mg.DrawImage(DirectCast([Shared].Images.qo("大砲範囲"), Image), 70, 197, _
+                mg.DrawImage(DirectCast([Shared].Images.Get("大砲範囲"), Image), 70, 197, _
                             New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
                 MiscTools.DrawTextWithOutline(mg, CStr([Shared].Kingdom.GetJobPay([Shared].Kingdom.CurrentMapId)), UiFonts.UiFont14, 2, _
                             90, 197, 40, 20, Color.White, Color.Black, _
@@ -129,7 +129,7 @@ Public Class BoardView
                 Dim gunNumMax As Integer = [Shared].Kingdom.GetOpenSlots([Shared].Kingdom.CurrentMapId)
                 If (gunNumMax > 0) Then
                     For i_c As Integer = 1 To gunNumMax
-                        mg.DrawImage(DirectCast([Shared].Images.qo("弾丸"), Image), 105 + ((i_c - 1) * 20), 197, _
+                        mg.DrawImage(DirectCast([Shared].Images.Get("弾丸"), Image), 105 + ((i_c - 1) * 20), 197, _
                                     New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
                     Next
                 End If

@@ -29,7 +29,7 @@ Partial Public Class BreedingPanel
         ' With no stallions, a notice takes the list's place at the same position. Mares are
         ' handled the same way below.
         If ga.Count > 0 Then
-            ShowFirstList(ga, [Shared].Texts.abq("交配リスト"))
+            ShowFirstList(ga, [Shared].Texts.GetColumnLayout("交配リスト"))
         Else
             '牡馬がいません
             GraphicsHelpers.AddTextBlock(Me._messages, "交配できる牡馬がいません", , , , FirstListX, FirstListY, 300)
@@ -38,7 +38,7 @@ Partial Public Class BreedingPanel
         '牝馬リスト作成
         Dim gb As ArrayList = [Shared].Turns.fgt(2)
         If gb.Count > 0 Then
-            ShowSecondList(gb, [Shared].Texts.abq("交配リスト"))
+            ShowSecondList(gb, [Shared].Texts.GetColumnLayout("交配リスト"))
         Else
             '牝馬がいません
             GraphicsHelpers.AddTextBlock(Me._messages, "交配できる牝馬がいません", , , , SecondListX, SecondListY, 300)
@@ -65,7 +65,7 @@ Partial Public Class BreedingPanel
         GraphicsHelpers.AddTextBlock(Me._messages, "交配すると必ず受胎します", , , , 20, 640, , 20, StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
         ' The birth delay is read from Events.bqq once, when the panel is built, so this text
         ' keeps that value.
-        GraphicsHelpers.AddTextBlock(Me._messages, "生まれるのは" & [Shared].Events.bqq() & "ターン後です", , , , 20, 660, , 20, StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
+        GraphicsHelpers.AddTextBlock(Me._messages, "生まれるのは" & [Shared].Events.ReadCounter4() & "ターン後です", , , , 20, 660, , 20, StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
 
         'その他設定
         FirstListY = 90
@@ -91,7 +91,7 @@ Partial Public Class BreedingPanel
 
 
     Private Sub cv_ItemListLClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.PrimaryClicked
-        Dim gid As Integer = FirstList.aio(ans, "ID")
+        Dim gid As Integer = FirstList.GetCellByHeader(ans, "ID")
 
         ' Clicking only previews the stallion; stallionId is set by the hover handler.
         Call DrawHorses(gid, Me.mareId)
@@ -100,7 +100,7 @@ Partial Public Class BreedingPanel
     Private Sub cv_ItemListRClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.PrimaryHovered
         '選択を外す
         If Me.FirstList(ans) Then
-            stallionId = FirstList.aio(ans, "ID")
+            stallionId = FirstList.GetCellByHeader(ans, "ID")
         Else
             stallionId = 0
         End If
@@ -109,7 +109,7 @@ Partial Public Class BreedingPanel
 
 
     Private Sub cv_FemaleListLClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.SecondaryClicked
-        Dim gid As Integer = Me.SecondList.aio(ans, "ID")
+        Dim gid As Integer = Me.SecondList.GetCellByHeader(ans, "ID")
         Call DrawHorses(Me.stallionId, gid)
     End Sub
 
@@ -118,7 +118,7 @@ Partial Public Class BreedingPanel
         '選択を外す
         If Me.SecondList(ans) Then
             ' The mare follows the same rule: a failed check sets 0.
-            Me.mareId = Me.SecondList.aio(ans, "ID")
+            Me.mareId = Me.SecondList.GetCellByHeader(ans, "ID")
         Else
             Me.mareId = 0
         End If

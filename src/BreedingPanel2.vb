@@ -33,7 +33,7 @@ Public Class BreedingPanel2
         Dim o_c = [Shared].Turns.ListHorsesBySex(CInt(Me._mode), 1)
 
         If o_c.Count > 0 Then
-            Me.ShowList(o_c, [Shared].Texts.GetListColumns(Me._listTitle))
+            Me.ShowList(o_c, [Shared].Texts.GetColumnLayout(Me._listTitle))
         Else
             If Me._mode = BreedingMode.Female Then
                 GraphicsHelpers.AddTextBlock(Me._messages, "交配できる牝馬がいません", -10000, "", "", Me.OriginX, Me.OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
@@ -73,7 +73,7 @@ Public Class BreedingPanel2
 
         If Me.List(G) = True Then
             Me.OkButton.Enabled = True
-            Me._horseId = CInt(Me.List.GetValue(G, "ID"))
+            Me._horseId = CInt(Me.List.GetCellByHeader(G, "ID"))
 
         Else
             Me.OkButton.Enabled = False
@@ -89,7 +89,7 @@ Public Class BreedingPanel2
     End Sub
 
     Private Sub OnRowSelected(G As Integer, F As Integer) Handles MyBase.RowSelected
-        Dim e = CInt(Me.List.GetValue(G, "ID"))
+        Dim e = CInt(Me.List.GetCellByHeader(G, "ID"))
         Me.DrawHorseInfo(e)
     End Sub
 

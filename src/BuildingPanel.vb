@@ -13,10 +13,10 @@ Public Class BuildingPanel
             Dim mainY As Integer = 420
             ' The block image and the building image share the same 160 by 240 source rectangle at
             ' (300, 420), so the building is drawn over the block.
-            g.DrawImage([Shared].Images.qo("地区ブロック"), mainX, mainY, New Rectangle(0, 0, 160, 240), GraphicsUnit.Pixel)
-            Dim sec As SaveData = [Shared].Events.bty(previewId)
+            g.DrawImage([Shared].Images.Get("地区ブロック"), mainX, mainY, New Rectangle(0, 0, 160, 240), GraphicsUnit.Pixel)
+            Dim sec As SaveData = [Shared].Events.FindResearch(previewId)
             ' The image key is the building type number from sec.Gold followed by "_1".
-            g.DrawImage([Shared].Images.qo(sec.Gold & "_1"), mainX, mainY, New Rectangle(0, 0, 160, 240), GraphicsUnit.Pixel)
+            g.DrawImage([Shared].Images.Get(sec.Gold & "_1"), mainX, mainY, New Rectangle(0, 0, 160, 240), GraphicsUnit.Pixel)
             Dim sectionQuest As String = [Shared].Population.GetBuildingDescription(CType(sec.Gold, LabelTables.BuildingType))
             ' The caption starts 180 px right of the image, and its bottom matches the image's
             ' bottom: y = 420 + 240 - 20 = 640.
@@ -38,7 +38,7 @@ Public Class BuildingPanel
         buildingId = 0
         ResetList()                           '消費アイテムリスト整理
         DrawBuilding()                           '地図表示用BMP
-        ShowList([Shared].Population.BuildReportList(districtId), [Shared].Texts.abq("建物建設リスト")) '建物リスト表示
+        ShowList([Shared].Population.BuildReportList(districtId), [Shared].Texts.GetColumnLayout("建物建設リスト")) '建物リスト表示
     End Sub
 
 
@@ -67,7 +67,7 @@ Public Class BuildingPanel
         'システムにデータを送る
         [Shared].Population.PlaceBuilding(districtId, blockId, buildingId, False)
 
-        [Shared].Sounds.sf("建設")
+        [Shared].Sounds.PlayTrack("建設")
 
         RaiseBack()
         Dismiss()
@@ -87,7 +87,7 @@ Public Class BuildingPanel
         If Me.List(ans) Then
             ' buildingId is kept even when the cost check fails. OK stays off, and Activated still
             ' previews this row.
-            buildingId = Me.List.aio(ans, "ID")
+            buildingId = Me.List.GetCellByHeader(ans, "ID")
             '建物工事可能かチェック
             Dim partsList As New Microsoft.VisualBasic.Collection
             If [Shared].Population.ValidateCost(buildingId, partsList, 0, 20) Then
@@ -99,7 +99,7 @@ Public Class BuildingPanel
 
 
     Private Sub cv_ItemListRClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowSelected
-        Dim gid As Integer = Me.List.aio(ans, "ID")
+        Dim gid As Integer = Me.List.GetCellByHeader(ans, "ID")
         ' Preview only; the building placed on OK is the one last hovered.
         DrawBuilding(gid)
     End Sub

@@ -15,7 +15,7 @@ Public Class CannonPanel : Inherits ListPanelBase
 
         ClearCanvas()
 
-        Dim hanten As ArrayList = [Shared].Stats.GetCannonList(yunbagun)
+        Dim hanten As ArrayList = [Shared].Stats.GetCannonOptions(yunbagun)
         If hanten.Count > 0 Then
             ShowList(hanten, [Shared].Texts.GetColumnLayout(_listTitle))
 
@@ -61,7 +61,7 @@ Public Class CannonPanel : Inherits ListPanelBase
         End If
     End Sub
     Private Sub shuryo_DoClick() Handles Me.OkClicked
-        [Shared].Kingdom.DeployCannon(yunbagun, yunbato)
+        [Shared].Kingdom.SetWorkerJob(yunbagun, yunbato)
         Dismiss()
     End Sub
 #End Region

@@ -36,7 +36,7 @@ Partial Public Class CarriageDispatchPanel
                 MiscTools.DrawTextWithOutline(g, "都市を選択してください", UiFonts.UiFont12, 0, 20, Me.lCity.Top + 30, 200, 20,
                 Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
             Else
-                Dim e = [Shared].Events.GetCity(Me._cityId)
+                Dim e = [Shared].Events.FindEvent(Me._cityId)
 
                 SP1 = e.Value3
                 ST1 = e.Value5
@@ -70,9 +70,9 @@ Partial Public Class CarriageDispatchPanel
                 MiscTools.DrawTextWithOutline(g, "農民" & e.Value10 & "%", UiFonts.UiFont12, 0, 360, Me.lCity.Top + 50, 200, 20,
                Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 
-                MiscTools.DrawTextWithOutline(g, "物価" & [Shared].Player.GetPriceLevel(e.Value5), UiFonts.UiFont12, 0, 120, Me.lCity.Top + 70, 200, 20,
+                MiscTools.DrawTextWithOutline(g, "物価" & [Shared].Player.GetScalingFactor(e.Value5), UiFonts.UiFont12, 0, 120, Me.lCity.Top + 70, 200, 20,
                 Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                MiscTools.DrawTextWithOutline(g, "知名度" & [Shared].Player.GetFame(e.Value1), UiFonts.UiFont12, 0, 200, Me.lCity.Top + 70, 200, 20,
+                MiscTools.DrawTextWithOutline(g, "知名度" & [Shared].Player.GetCityScore(e.Value1), UiFonts.UiFont12, 0, 200, Me.lCity.Top + 70, 200, 20,
                 Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 
                 ' The fee shown is 20 per unit of distance, e.g. distance 3 shows 60.
@@ -121,11 +121,11 @@ Partial Public Class CarriageDispatchPanel
                 MiscTools.DrawTextWithOutline(g, "客車を選択してください", UiFonts.UiFont12, 0, 20, Me.lCarry.Top + 30, 200, 20,
                 Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
             Else
-                Dim ol = [Shared].Events.GetCarriage(Me._carriageId)
+                Dim ol = [Shared].Events.FindFaction(Me._carriageId)
                 rsto = ol.Value17
                 MiscTools.DrawTextWithOutline(g, ol.Title, UiFonts.UiFont12, 0, 20, Me.lCarry.Top + 30, 200, 20,
                 Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                Dim D = "重量" & ol.Value17 & " 席" & [Shared].Stats.GetSeatCount(ol.Id)
+                Dim D = "重量" & ol.Value17 & " 席" & [Shared].Stats.GetSeatsForType(ol.Id)
                 MiscTools.DrawTextWithOutline(g, D, UiFonts.UiFont12, 0, 160, Me.lCarry.Top + 30, 200, 20,
                 Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
 
@@ -301,7 +301,7 @@ Partial Public Class CarriageDispatchPanel
     ''' order sheet it returns before any route, reservation or sheet use happens.
     ''' </summary>
     Private Sub OnApprove() Handles MyBase.OkClicked
-        If [Shared].Player.HasOrderSheet() = False Then
+        If [Shared].Player.HasSpareOrders() = False Then
             ShowMessage("命令書が足りません", False, "はい", False)
             Exit Sub
         End If
@@ -324,12 +324,12 @@ Partial Public Class CarriageDispatchPanel
             .Counter5 = 2
             .Counter6 = Me._carriageId
             ' One unit of the chosen carriage is reserved for this route.
-            [Shared].Stats.ReserveItem(.Counter6, 1)
+            [Shared].Stats.RemoveStock(.Counter6, 1)
         End With
         ' The route is stored before the sheet is spent. The panel closes only after both are
         ' done.
-        [Shared].Stats.AddRoute(obj_c)
-        [Shared].Player.UseOrderSheets(1)
+        [Shared].Stats.AddContract(obj_c)
+        [Shared].Player.AddTourists(1)
         Me.Dismiss()
     End Sub
 
@@ -359,12 +359,12 @@ Partial Public Class CarriageDispatchPanel
         Dim horseMMM = 0
 
         If Me._cityId > 0 Then
-            Dim sx = [Shared].Events.GetCity(Me._cityId)
+            Dim sx = [Shared].Events.FindEvent(Me._cityId)
             ST0 = sx.Value3
             SP1 = sx.Value5
         End If
         If Me._carriageId > 0 Then
-            horseMMM = [Shared].Events.GetCarriage(Me._carriageId).Value17
+            horseMMM = [Shared].Events.FindFaction(Me._carriageId).Value17
         End If
 
         Me.fHorse.LoadHorses(Me._horseId, horseMMM, SP1, ST0, EventID, HorseRanch.HorseFilter.Available)

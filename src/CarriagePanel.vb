@@ -17,7 +17,7 @@ Public Class CarriagePanel : Inherits ListPanelBase
 
         ClearCanvas()
 
-        Dim hanten As ArrayList = [Shared].Stats.GetCarriageList()
+        Dim hanten As ArrayList = [Shared].Stats.GetCollectibles()
         If hanten.Count > 0 Then
             ShowList(hanten, [Shared].Texts.GetColumnLayout(_listTitle))
 

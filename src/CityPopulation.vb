@@ -176,7 +176,7 @@ Public Class CityPopulation
                             Case LabelTables.Occupation.Merchant, LabelTables.Occupation.Craftsman
                                 blif = [Shared].Population.FindWorkplace(id)
                             Case LabelTables.Occupation.Farmer
-                                blif = [Shared].Kingdom.FindFarmland
+                                blif = [Shared].Kingdom.PickRandomTarget
                         End Select
 
                         If blif > 0 Then
@@ -197,7 +197,7 @@ Public Class CityPopulation
             [Shared].AddTextEntry(messages, "leavejob" + CStr(k), leavejobcount(k), [Shared].Catalog.GetOccupationLabel(CType(k, LabelTables.Occupation)) + "が" + CStr(leavejobcount(k)) + "人流出", False, 0, "ffffff")
         Next k
 
-        Dim settlercol As Collection = [Shared].Player.GetSettlers
+        Dim settlercol As Collection = [Shared].Player.GenerateVisitors()
         Dim settlercount As Integer = 0
         Dim settlerjobcount(4) As Integer
         Dim settler As QuadCounter
@@ -219,10 +219,10 @@ Public Class CityPopulation
 
         Me.AddKingdomPoints(Me.CountCitizensOfType(LabelTables.Occupation.Noble))
 
-        If [Shared].Player.CurrentTerm = [Shared].Events.GetPayoutTerm Then
+        If [Shared].Player.TurnOfSeason = [Shared].Events.ReadCounter1 Then
             Dim apoint As Integer = Me.KingdomPoints \ 4
             [Shared].Player.AddKingdomPoints(apoint)
-            [Shared].Player.AddLifetimePoints(apoint)
+            [Shared].Player.AddMorale(apoint)
             [Shared].AddTextEntry(messages, "aristocracypoint", apoint, "貴族が住んでいるので" + CStr(apoint) + "王国ポイント貰いました", False, 0, "ffff00")
             Me.KingdomPoints = 0
         End If
@@ -281,7 +281,7 @@ Public Class CityPopulation
                     Case LabelTables.Occupation.Noble
                         revbase = 22
 
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.NobleFavor) Then revadd += 10
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.NobleFavor) Then revadd += 10
 
                         Dim jff As Integer = [Shared].Population.CountDistricts(LabelTables.DistrictZone.Slum)
                         revbad += jff * 5
@@ -297,57 +297,57 @@ Public Class CityPopulation
                         ilw = [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Slaughterhouse)
                         revbad += ilag(ilw)
 
-                        revbad += [Shared].Military.GetPolicyBonus(LabelTables.PolicyBonus.NobleSupportUp)
+                        revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.NobleSupportUp)
                     Case LabelTables.Occupation.Craftsman
                         revbase = 10
 
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.CraftsmanGuild) Then revadd += 4
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.CraftsmanSubsidy) Then revadd += 8
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.CraftsmanGuild) Then revadd += 4
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.CraftsmanSubsidy) Then revadd += 8
 
                         revbad += CInt([Shared].Stats.GetCrimeRate / 11)
-                        revbad += [Shared].Military.GetPolicyBonus(LabelTables.PolicyBonus.CraftsmanSupportUp)
+                        revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.CraftsmanSupportUp)
                     Case LabelTables.Occupation.Farmer
                         revbase = 6
 
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.FarmerSubsidy) Then revadd += 8
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.HerbicideSpray) Then revadd += 4
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.IrrigationWork) Then revadd += 4
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.HeavyLevy) Then revadd -= 6
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.FarmerSubsidy) Then revadd += 8
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.HerbicideSpray) Then revadd += 4
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.IrrigationWork) Then revadd += 4
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.HeavyLevy) Then revadd -= 6
 
                         revbad += [Shared].Population.GetOvercrowding \ 3
-                        revbad += [Shared].Military.GetPolicyBonus(LabelTables.PolicyBonus.FarmerSupportUp)
+                        revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.FarmerSupportUp)
                     Case LabelTables.Occupation.Merchant
                         revbase = 15
 
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.MarketDay) Then revadd += 3
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.TradeTariff) Then revadd -= 5
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.MerchantSubsidy) Then revadd += 8
-                        If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.HeavyLevy) Then revadd -= 6
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.MarketDay) Then revadd += 3
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.TradeTariff) Then revadd -= 5
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.MerchantSubsidy) Then revadd += 8
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.HeavyLevy) Then revadd -= 6
 
-                        revbad += CInt(Math.Sqrt([Shared].Player.GetTaxLevel \ 3))
-                        revbad += [Shared].Military.GetPolicyBonus(LabelTables.PolicyBonus.MerchantSupportUp)
+                        revbad += CInt(Math.Sqrt([Shared].Player.GetUpkeepCost() \ 3))
+                        revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.MerchantSupportUp)
                 End Select
 
-                If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.Curfew) Then revadd -= 3
+                If [Shared].Player.HasDecree(LabelTables.CityPolicy.Curfew) Then revadd -= 3
 
-                If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.ChurchSupport) Then revadd += [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Church) * 2
-                If [Shared].Player.IsPolicyActive(LabelTables.CityPolicy.MartialLaw) Then revadd -= 6
+                If [Shared].Player.HasDecree(LabelTables.CityPolicy.ChurchSupport) Then revadd += [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Church) * 2
+                If [Shared].Player.HasDecree(LabelTables.CityPolicy.MartialLaw) Then revadd -= 6
 
                 If Me.GetRemainingBonusTurns(id) > 0 Then
                     revbad += 10
                 End If
 
-                revbad += [Shared].Military.GetPolicyBonus(LabelTables.PolicyBonus.CitizenSupportUp)
+                revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.CitizenSupportUp)
                 If [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Church) > 0 Then
                     revbad += 2
                 End If
-                revbad += [Shared].Kingdom.GetOccupationPenalty(id)
+                revbad += [Shared].Kingdom.SumBonusByKind(id)
 
                 Dim lvl100count As Integer = 0
                 lvl100count = [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Park)
                 revbad -= lvl100count * 4
 
-                Dim heyaka As Integer = [Shared].Player.UnrestLevel
+                Dim heyaka As Integer = [Shared].Player.Discontent
                 If heyaka > 0 Then kpbase -= heyaka * 5
 
                 facility.ValueB = CInt(kpbase - Math.Ceiling(Math.Sqrt(c * revbase)) + revadd + revbad)
@@ -420,10 +420,10 @@ Public Class CityPopulation
     End Function
     Public Function GetRecruitBlockReasons(ByVal job As LabelTables.Occupation) As String
         GetRecruitBlockReasons = ""
-        If [Shared].Player.CanTakeAction = False Then
+        If [Shared].Player.HasSpareOrders() = False Then
             GetRecruitBlockReasons = MiscTools.JoinWithNewLine(GetRecruitBlockReasons, "")
         End If
-        If [Shared].Player.Gold < Me.GetRecruitCost(job) Then
+        If [Shared].Player.Funds < Me.GetRecruitCost(job) Then
             GetRecruitBlockReasons = MiscTools.JoinWithNewLine(GetRecruitBlockReasons, "")
         End If
         If Me.GetRemainingRecruitTurns(job) > 0 Then
@@ -431,7 +431,7 @@ Public Class CityPopulation
         End If
     End Function
     Public Sub StartRecruitment(ByVal job As LabelTables.Occupation)
-        [Shared].Player.SpendGold(Me.GetRecruitCost(job))
+        [Shared].Player.SpendFunds(Me.GetRecruitCost(job))
         Dim facility As CounterGroup
         For Each facility In Me.occupationList
             If facility.ValueA = job Then
@@ -485,7 +485,7 @@ Public Class CityPopulation
     End Sub
     Public Function GetBonusBlockReasons(ByVal job As LabelTables.Occupation) As String
         GetBonusBlockReasons = ""
-        If [Shared].Player.CanTakeAction = False Then
+        If [Shared].Player.HasSpareOrders() = False Then
             GetBonusBlockReasons = MiscTools.JoinWithNewLine(GetBonusBlockReasons, "")
         End If
         If Me.CountCitizensOfType(job) = 0 Then
@@ -535,7 +535,7 @@ Public Class CityPopulation
             Case LabelTables.Occupation.Merchant, LabelTables.Occupation.Craftsman
                 jiinnum = [Shared].Population.FindWorkplace(job)
             Case LabelTables.Occupation.Farmer
-                jiinnum = [Shared].Kingdom.FindFarmland
+                jiinnum = [Shared].Kingdom.PickRandomTarget
         End Select
         Dim settled As Boolean = False
         If job = LabelTables.Occupation.Noble Then
@@ -664,6 +664,6 @@ Public Class CityPopulation
 
         Me.UpdateFacilityScores()
 
-        [Shared].Kingdom.Refresh()
+        [Shared].Kingdom.RecalculateIncome()
     End Sub
 End Class

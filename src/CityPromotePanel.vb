@@ -32,7 +32,7 @@ Partial Public Class CityPromotePanel
     ''' </summary>
     Private Sub ExecutePromote() Handles MyBase.OkClicked
 
-        If [Shared].Player.HasOrder() = False Then
+        If [Shared].Player.HasSpareOrders() = False Then
             Me.ShowAlert("命令書が足りません", False, "はい", False)
 
             Return
@@ -41,13 +41,13 @@ Partial Public Class CityPromotePanel
         For I = 0 To List.LastRowIndex
             If List(I) = True Then
                 Dim ct As Integer = CInt(List.GetCellByHeader(I, "ID"))
-                [Shared].Player.PromoteCity(ct)
+                [Shared].Player.TryActivateCity(ct)
 
             End If
         Next
 
 
-        [Shared].Player.UseOrders(1)
+        [Shared].Player.AddTourists(1)
 
         RaiseBack()
         Dismiss()
@@ -71,7 +71,7 @@ Partial Public Class CityPromotePanel
         For I = 0 To List.LastRowIndex
             If List(I) = True Then
                 Dim c As Integer = CInt(List.GetCellByHeader(I, "ID"))
-                MP += [Shared].Player.GetPromoteCost(c)
+                MP += [Shared].Player.GetBuildCost(c)
                 hid += 1
             End If
 
@@ -106,10 +106,10 @@ Partial Public Class CityPromotePanel
 
         drawCMGC(0)
 
-        Dim cities As ArrayList = [Shared].Player.GetPromotableCities()
+        Dim cities As ArrayList = [Shared].Player.GetCityRows()
 
         If cities.Count > 0 Then
-            ShowList(cities, [Shared].Texts.GetWindowList(_listTitle))
+            ShowList(cities, [Shared].Texts.GetColumnLayout(_listTitle))
 
 
         Else

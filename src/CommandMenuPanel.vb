@@ -66,14 +66,14 @@ Public Class CommandMenuPanel
                     Case 8
                         ' The argument 0 gives the text used in the menu line. RushProduction
                         ' passes 1 for its confirmation text.
-                        detail = [Shared].Stats.GetWorkshopRushText(0)
+                        detail = [Shared].Stats.DescribeUrgentProduction(0)
                     Case 9
-                        detail = [Shared].Stats.GetPlantRushText(0)
+                        detail = [Shared].Stats.DescribeProcessing(0)
                     Case 11
-                        If [Shared].Stats.GetDeliveryRequestCount() = 0 Then
+                        If [Shared].Stats.QuestCount() = 0 Then
                             detail = "依頼はありません"
                         Else
-                            detail = "依頼が" & [Shared].Stats.GetDeliveryRequestCount() & "個あります"
+                            detail = "依頼が" & [Shared].Stats.QuestCount() & "個あります"
                         End If
                 End Select
 
@@ -225,7 +225,7 @@ Public Class CommandMenuPanel
                 ' RaiseBack then re-reads the updated cost texts from [Shared].
                 Call [Shared].Satisfaction.ApplyBonus(e)
 
-                Call [Shared].Player.UseOrders(1)
+                Call [Shared].Player.AddTourists(1)
 
                 Call Me.RaiseBack()
 
@@ -246,7 +246,7 @@ Public Class CommandMenuPanel
             If Me.ShowMessage(message, True, "はい", False) = DialogResult.OK Then
                 Call [Shared].Satisfaction.StartRecruitment(e)
 
-                Call [Shared].Player.UseOrders(1)
+                Call [Shared].Player.AddTourists(1)
 
                 Call Me.RaiseBack()
 
@@ -264,17 +264,17 @@ Public Class CommandMenuPanel
         ' The block reason is chosen by kind. FirstChoice is the workshop and SecondChoice is
         ' the processing plant.
         If e = RequestKind.SecondChoice Then
-            reason = [Shared].Stats.GetPlantRushBlockReason()
+            reason = [Shared].Stats.GetProcessingError()
         ElseIf e = RequestKind.FirstChoice Then
-            reason = [Shared].Stats.GetWorkshopRushBlockReason()
+            reason = [Shared].Stats.GetUrgentProductionError()
         End If
 
         If reason = "" Then
             Dim message As String = ""
             If e = RequestKind.SecondChoice Then
-                message = [Shared].Stats.GetPlantRushText(1)
+                message = [Shared].Stats.DescribeProcessing(1)
             ElseIf e = RequestKind.FirstChoice Then
-                message = [Shared].Stats.GetWorkshopRushText(1)
+                message = [Shared].Stats.DescribeUrgentProduction(1)
             End If
 
             ' message is reused. It first holds the confirmation text, then the result text
@@ -282,9 +282,9 @@ Public Class CommandMenuPanel
             If Me.ShowMessage(message, True, "はい", False) = DialogResult.OK Then
 
                 If e = RequestKind.SecondChoice Then
-                    message = [Shared].Stats.RunPlantRush()
+                    message = [Shared].Stats.RunProcessing()
                 ElseIf e = RequestKind.FirstChoice Then
-                    message = [Shared].Stats.RunWorkshopRush()
+                    message = [Shared].Stats.RunUrgentProduction()
                 End If
 
                 Call Me.RaiseBack()

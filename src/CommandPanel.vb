@@ -75,16 +75,16 @@ Public Class CommandPanel
                         Case "交配2　牡馬選択"
                             MiscTools.DrawTextWithOutline(g, "交配可能牡馬" & [Shared].Turns.PairCount(1) & "頭", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         Case "商品売却"
-                            MiscTools.DrawTextWithOutline(g, "交易路" & [Shared].Stats.TradeCount(LabelTables.CargoKind.Goods) & "本", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                            MiscTools.DrawTextWithOutline(g, "交易路" & [Shared].Stats.ContractCount(LabelTables.CargoKind.Goods) & "本", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         Case "観光客運搬"
-                            MiscTools.DrawTextWithOutline(g, "交易路" & [Shared].Stats.TradeCount(LabelTables.CargoKind.Tourists) & "本", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                            MiscTools.DrawTextWithOutline(g, "交易路" & [Shared].Stats.ContractCount(LabelTables.CargoKind.Tourists) & "本", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                     End Select
                 End With
             Next
 
             ' Total routes against the maximum. The footnotes explain that the total is goods plus
             ' tourist routes, and that each route over the maximum costs upkeep.
-            Dim t As String = "交易路" & [Shared].Stats.TradeCount() & "本 / 最大" & [Shared].Stats.TradeCountMax() & "本"
+            Dim t As String = "交易路" & [Shared].Stats.ContractCount() & "本 / 最大" & [Shared].Stats.GetMaxSlots() & "本"
             MiscTools.DrawTextWithOutline(g, t, UiFonts.UiFont14, 0, 20, 560, 600, 20, Color.White, Color.White, StringAlignment.Near, StringAlignment.Center)
             MiscTools.DrawTextWithOutline(g, "交易路は商品売却と観光客運搬の合計本数です", UiFonts.UiFont14, 0, 20, 580, 600, 20, Color.White, Color.White, StringAlignment.Near, StringAlignment.Center)
             MiscTools.DrawTextWithOutline(g, "最大交易路を超えた場合、交易路1本につき、100エニスの維持費が発生します", UiFonts.UiFont14, 0, 20, 600, 600, 20, Color.White, Color.White, StringAlignment.Near, StringAlignment.Center)
@@ -142,10 +142,10 @@ Public Class CommandPanel
                 Case 2
                     ' Return, sell, tourists and cancel need a ticket before their screen opens.
                     ' Rename, both breeding modes and reserve do not.
-                    If [Shared].Player.HasTicket() Then
+                    If [Shared].Player.HasSpareOrders() Then
                         fHorseRemove.ShowIdleHorseCarts()
                     Else
-                        _ClickDialog("命令書がありません", False, "はい", False)
+                        ShowMessage("命令書がありません", False, "はい", False)
                     End If
                 Case 3
                     _choices.Clear()
@@ -156,7 +156,7 @@ Public Class CommandPanel
                     If _choices.Count = 0 Then
                         fMating.ShowBreedingScreen()
                     Else
-                        _ClickDialog(_choices, False, "はい")
+                        ShowMessage(_choices, False, "はい")
                     End If
                 Case 4
                     _choices.Clear()
@@ -164,7 +164,7 @@ Public Class CommandPanel
                     If _choices.Count = 0 Then
                         fHorseRating.Open(BreedingPanel2.BreedingMode.Female)
                     Else
-                        _ClickDialog(_choices, False, "はい")
+                        ShowMessage(_choices, False, "はい")
                     End If
                 Case 5
                     _choices.Clear()
@@ -172,41 +172,41 @@ Public Class CommandPanel
                     If _choices.Count = 0 Then
                         fHorseRating.Open(BreedingPanel2.BreedingMode.Male)
                     Else
-                        _ClickDialog(_choices, False, "はい")
+                        ShowMessage(_choices, False, "はい")
                     End If
                 Case 6
-                    If [Shared].Player.HasTicket() Then
+                    If [Shared].Player.HasSpareOrders() Then
                         ' Opens only if TradeUse reports a route available. Otherwise the player
                         ' is told to cancel a trade or build a stop.
-                        If [Shared].Stats.TradeUse() Then
+                        If [Shared].Stats.HasFreeSlots() Then
                             fSellTrade.Reset()
                         Else
-                            _ClickDialog("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
+                            ShowMessage("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
                         End If
                     Else
-                        _ClickDialog("命令書がありません", False, "はい", False)
+                        ShowMessage("命令書がありません", False, "はい", False)
                     End If
                 Case 7
-                    If [Shared].Player.HasTicket() Then
+                    If [Shared].Player.HasSpareOrders() Then
                         ' Checks run ticket, then the tourist unlock rule, then a free route, so
                         ' the message names the first unmet condition.
-                        If [Shared].Player.RuleValue("観光客設定") Then
-                            If [Shared].Stats.TradeUse() Then
+                        If [Shared].Player.IsAchievementUnlocked("観光客設定") Then
+                            If [Shared].Stats.HasFreeSlots() Then
                                 fTransport.ResetSelections()
                             Else
-                                _ClickDialog("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
+                                ShowMessage("交易路がありません" & vbCrLf & "交易を中止するか、都市に停留所を設置してください", False, "はい", False)
                             End If
                         Else
-                            _ClickDialog("観光客運搬の条件（客車のレシピ）を開放していません", False, "はい", False)
+                            ShowMessage("観光客運搬の条件（客車のレシピ）を開放していません", False, "はい", False)
                         End If
                     Else
-                        _ClickDialog("命令書がありません", False, "はい", False)
+                        ShowMessage("命令書がありません", False, "はい", False)
                     End If
                 Case 8
-                    If [Shared].Player.HasTicket() Then
+                    If [Shared].Player.HasSpareOrders() Then
                         fAbort.ShowTradeList()
                     Else
-                        _ClickDialog("命令書がありません", False, "はい", False)
+                        ShowMessage("命令書がありません", False, "はい", False)
                     End If
                 Case 9
                     fSecureList.ReloadList()

@@ -18,23 +18,23 @@ Public Class ContractPanel : Inherits ListPanelBase
 
         ClearCanvas()
 
-        cKeiyakuBase = [Shared].Stats.GetContractOffers(kahi_kazu)
+        cKeiyakuBase = [Shared].Stats.GenerateContracts(kahi_kazu)
 
         Dim keiyaku As New ArrayList
         If cKeiyakuBase.Count > 0 Then
             '--------------------------------------------
             Dim sono As Boolean = False
             For Each cmd As SevenCounterSet In cKeiyakuBase
-                Dim kahi As ItemRecord = [Shared].Events.GetItem(cmd.Counter3)
+                Dim kahi As ItemRecord = [Shared].Events.FindFaction(cmd.Counter3)
                 Dim base As New FieldRow(20, False)
                 base.AppendText = 0
                 base.AppendText = cmd.Counter1
-                base.AppendText = [Shared].Player.GetPartnerName(cmd.Counter2)
-                base.AppendText = [Shared].Player.GetPartnerRank(cmd.Counter2)
+                base.AppendText = [Shared].Player.GetRegionName(cmd.Counter2)
+                base.AppendText = [Shared].Player.GetCityScore(cmd.Counter2)
                 base.AppendText = cmd.Counter6
                 base.AppendText = cmd.Counter5
                 base.AppendText = Fix(CDbl(cmd.Counter5) / CDbl(cmd.Counter6))
-                base.AppendText = [Shared].Stats.GetDeliveryTerm(cmd.Counter2)
+                base.AppendText = [Shared].Stats.CountTasksFor(cmd.Counter2)
                 base.AppendText = cmd.Counter1
                 keiyaku.Add(base)
                 '--------------------------------------------
@@ -87,13 +87,14 @@ Public Class ContractPanel : Inherits ListPanelBase
     Private Sub Meireisyo() Handles Me.OkClicked
 
 
-        If [Shared].Player.UseOrderSheet() Then
+        If [Shared].Player.HasSpareOrders() Then
+            [Shared].Player.AddTourists(1)
 
 
             For Each cmd As SevenCounterSet In cKeiyakuBase
 
                 If cmd.Counter1 = keiyaku Then
-                    [Shared].Stats.SignContract(cmd)
+                    [Shared].Stats.AddTask(cmd)
                     Exit For
                 End If
             Next

@@ -11,9 +11,9 @@ Public Class DeliveryRequestPanel
     Public Sub LoadDeliveryRequests()
         Call ResetList()
         Call DrawInfo()
-        Dim items As ArrayList = [Shared].Stats.fad()
+        Dim items As ArrayList = [Shared].Stats.GetQuestList()
         If items.Count > 0 Then
-            Call ShowList(items, [Shared].Texts.abq(_listTitle))
+            Call ShowList(items, [Shared].Texts.GetColumnLayout(_listTitle))
         End If
     End Sub
     Public Sub New(ByVal arg_bmp As PictureBox)
@@ -31,18 +31,18 @@ Public Class DeliveryRequestPanel
         fRequestId = 0
         OkButton.Enabled = False
         If List(index) Then
-            fRequestId = CInt(List.aio(index, "ID"))
-            OkButton.Enabled = [Shared].Stats.faf(fRequestId)
+            fRequestId = CInt(List.GetCellByHeader(index, "ID"))
+            OkButton.Enabled = [Shared].Stats.CanCompleteQuest(fRequestId)
         End If
     End Sub
     Private Sub Me_OkClicked() Handles Me.OkClicked
-        If [Shared].Player.eth() Then
-            Dim message As String = [Shared].Stats.fag(fRequestId)
-            ebs(message, False, "はい", False)
+        If [Shared].Player.HasSpareOrders() Then
+            Dim message As String = [Shared].Stats.CompleteQuest(fRequestId)
+            ShowMessage(message, False, "はい", False)
             Call RaiseBack()
             Call Dismiss()
         Else
-            ebs("命令書がありません", False, "はい", False)
+            ShowMessage("命令書がありません", False, "はい", False)
         End If
     End Sub
 End Class

@@ -18,7 +18,7 @@ Public Class DeploymentPanel : Inherits ListPanelBase
 
         With lbArea
 
-            .Location = New Point(OriginX + [Shared].Texts.GetListWidth(_listTitle) + 50 + 300, 90)
+            .Location = New Point(OriginX + [Shared].Texts.TotalWidth(_listTitle) + 50 + 300, 90)
             .Size = New Size(160, 25)
             .LabelText = "出陣エリア選択"
             .Shown = True
@@ -46,7 +46,7 @@ Public Class DeploymentPanel : Inherits ListPanelBase
 
         cSubList = New GridBox()
         With cSubList
-            .Location = New Point(OriginX + [Shared].Texts.GetListWidth(_listTitle) + 50, OriginY)
+            .Location = New Point(OriginX + [Shared].Texts.TotalWidth(_listTitle) + 50, OriginY)
             .HeaderFontSize = 11
             .CellFontSize = 11
             .UseCheckBoxes = True
@@ -126,21 +126,21 @@ Public Class DeploymentPanel : Inherits ListPanelBase
 
                 If cSubList(i) = True Then
                     Dim IL As LabeledPairRecord
-                    IL = [Shared].Events.GetSkill(CInt(cSubList.GetCellByHeader(i, "ID")))
+                    IL = [Shared].Events.FindChapter(CInt(cSubList.GetCellByHeader(i, "ID")))
                     supportcount += 1
                     supportsum += IL.SecondValue
                 End If
             Next i
         End If
         If shutsujin_spot > 0 Then
-            Dim kousei As Integer = [Shared].Military.GetFormationSize(shutsujin_spot)
-            Dim skill_kiso As Integer = [Shared].Military.GetFormationRequirement(shutsujin_spot, LabelTables.SkillCategory.Training, kousei)
-            Dim kosei_by As Integer = [Shared].Military.GetFormationCost(shutsujin_spot)
-            Dim Kosei_limit As Integer = [Shared].Military.GetFormationRequirement(shutsujin_spot, LabelTables.SkillCategory.CostLimit, kousei)
+            Dim kousei As Integer = [Shared].Military.GetLineLevel(shutsujin_spot)
+            Dim skill_kiso As Integer = [Shared].Military.CalcPersonStat(shutsujin_spot, LabelTables.SkillCategory.Training, kousei)
+            Dim kosei_by As Integer = [Shared].Military.GetPersonCost(shutsujin_spot)
+            Dim Kosei_limit As Integer = [Shared].Military.CalcPersonStat(shutsujin_spot, LabelTables.SkillCategory.CostLimit, kousei)
             Dim IL2 As NamedScoreRecord
-            IL2 = [Shared].Events.GetFormation(shutsujin_spot)
+            IL2 = [Shared].Events.FindWeapon(shutsujin_spot)
             kousei_sum = "スキル" & supportcount & "/" & IL2.ScoreValue19 & " スキルコスト" & supportsum & "/" & Kosei_limit
-            If [Shared].Player.SkillPoints >= skill_kiso AndAlso [Shared].Player.Funds >= kosei_by AndAlso supportcount <= IL2.ScoreValue19 AndAlso Kosei_limit >= supportsum Then
+            If [Shared].Player.Food >= skill_kiso AndAlso [Shared].Player.Funds >= kosei_by AndAlso supportcount <= IL2.ScoreValue19 AndAlso Kosei_limit >= supportsum Then
                 OkButton.Enabled = True
             Else
                 Dim xt As String = ""
@@ -161,13 +161,13 @@ Public Class DeploymentPanel : Inherits ListPanelBase
 #End Region
 #Region "出陣開始"
     Private Sub shutsujin_strategy() Handles Me.OkClicked
-        Dim LID As Integer = [Shared].Military.DeployFormation(shutsujin_spot, shutsujin_han_ID)
+        Dim LID As Integer = [Shared].Military.RecruitUnitToGroup(shutsujin_spot, shutsujin_han_ID)
         '----------------編成
         If cSubList.Visible = True Then
             Dim skill_count As Integer = 0
             For i = 0 To cSubList.LastRowIndex
                 If cSubList(i) = True Then
-                    [Shared].Military.AddUnitSkill(LID, CType(CInt(cSubList.GetCellByHeader(i, "ID")), LabelTables.Skill), skill_count)
+                    [Shared].Military.SetUnitSkillSlot(LID, CType(CInt(cSubList.GetCellByHeader(i, "ID")), LabelTables.Skill), skill_count)
                     skill_count += 1
                 End If
             Next i
@@ -188,14 +188,14 @@ Public Class DeploymentPanel : Inherits ListPanelBase
 
         lblSetsumei.Text = ""
         If shutsujin_spot > 0 Then
-            lblSetsumei.Text = [Shared].Military.GetFormationDescription(shutsujin_spot)
+            lblSetsumei.Text = [Shared].Military.GetLineRankText(shutsujin_spot)
         End If
     End Sub
 
     Private Sub shubetsu_SelectedChip(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowSelected
         Dim tempa As Integer = CInt(List.GetCellByHeader(_ID, "ID"))
         ClearCanvas(tempa)
-        lblSetsumei.Text = [Shared].Military.GetFormationDescription(tempa)
+        lblSetsumei.Text = [Shared].Military.GetLineRankText(tempa)
     End Sub
 #End Region
 #Region "ラジオボタン選択"
@@ -211,21 +211,21 @@ Public Class DeploymentPanel : Inherits ListPanelBase
         Else
             lbArea.Shown = True
         End If
-        Dim hanten As ArrayList = [Shared].Military.GetFormationList(0, 0)
+        Dim hanten As ArrayList = [Shared].Military.BuildSkillMenu(0, 0)
         If hanten.Count > 0 Then
             ShowList(hanten, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "出陣できる陣形がありません", -10000, "", "", OriginX, OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
         End If
 
-        Dim filtertext As ArrayList = [Shared].Military.GetUnitSkillList()
+        Dim filtertext As ArrayList = [Shared].Military.BuildSkillListMenu()
         If filtertext.Count > 0 Then
-            cSubList.LoadRows([Shared].Texts.GetColumnLayout("ユニットスキル"), filtertext, True)
+            cSubList.CreateCList([Shared].Texts.GetColumnLayout("ユニットスキル"), filtertext, True)
         Else
             cSubList.Visible = False
         End If
         '-----------------------------------------
-        lblTrainingPoint.Text = "条例　軍事訓練による訓練値" & [Shared].Player.TrainingValue & "pt" & "　" & "戦闘+" & [Shared].Player.GetCombatBonus()
+        lblTrainingPoint.Text = "条例　軍事訓練による訓練値" & [Shared].Player.Progress & "pt" & "　" & "戦闘+" & [Shared].Player.GetProgressLevel()
     End Sub
 #End Region
 

@@ -36,10 +36,10 @@ Public Class DestinationPicker
         End If
 
         ' The three ids go straight to the player's distance list, and zero is their default.
-        Dim altdListToshi As ArrayList = [Shared].Player.getList距離リスト(diCtID, idPT, idBS)
+        Dim altdListToshi As ArrayList = [Shared].Player.GetRegionRows(diCtID, idPT, idBS)
 
         If altdListToshi.Count > 0 Then
-            ShowList(altdListToshi, [Shared].Texts.getTagData(_listTitle))
+            ShowList(altdListToshi, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             ' An empty list draws only this message at the list origin.
             GraphicsHelpers.AddTextBlock(_messages, "選択できる都市がありません", -10000, "", "", OriginX, OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
@@ -81,7 +81,7 @@ Public Class DestinationPicker
         diCtID = 0
         OkButton.Enabled = False
         If Me.List(id) = True Then
-            diCtID = CInt(Me.List.getTag(id, "ID"))
+            diCtID = CInt(Me.List.GetCellByHeader(id, "ID"))
 
             OkButton.Enabled = True
         End If

@@ -73,7 +73,7 @@ Public Class DistrictPanel
         selectedBlock = 0
         ResetList()                           '消費アイテムリスト整理
         DrawMap()                           '地図表示用BMP
-        ShowList([Shared].Population.BuildTechList(), [Shared].Texts.abq("地区リスト")) '地区リスト表示
+        ShowList([Shared].Population.BuildTechList(), [Shared].Texts.GetColumnLayout("地区リスト")) '地区リスト表示
 
         With lbSection
             .Redraw()
@@ -159,12 +159,12 @@ Public Class DistrictPanel
                     ' Owning fewer than value of item kpid is allowed but doubles the development
                     ' time, so the player must confirm first. Cancel returns before ResearchTech
                     ' or eqm run.
-                    If [Shared].Stats.exv(kpid) < value Then
+                    If [Shared].Stats.GetStock(kpid) < value Then
                         '消費アイテムを持ってない場合の表示
                         Me._choices.Clear()
-                        Dim mess2 As String = "消費アイテムの" & [Shared].Stats.exw(kpid) & "が" & value & "個ないので、開発期間が二倍になりますがいいですか?"
+                        Dim mess2 As String = "消費アイテムの" & [Shared].Stats.GetItemName(kpid) & "が" & value & "個ないので、開発期間が二倍になりますがいいですか?"
                         GraphicsHelpers.AddTextBlock(Me._choices, mess2, , , , 20, 20, , 20, StringAlignment.Near)
-                        If Me.ebs(Me._choices, True) = Windows.Forms.DialogResult.Cancel Then
+                        If Me.ShowMessage(Me._choices, True) = Windows.Forms.DialogResult.Cancel Then
                             Exit Sub
                         End If
                     End If
@@ -181,14 +181,14 @@ Public Class DistrictPanel
 
             ' Reached only after a research or upgrade call, so a blocked or cancelled attempt
             ' never gets here.
-            [Shared].Player.eqm(1)
+            [Shared].Player.AddTourists(1)
 
             RaiseBack()
 
             '命令書を消費してデータに反映
             Dismiss()
         Else
-            Me.ebs(mess, False)
+            Me.ShowMessage(mess, False)
         End If
     End Sub
 
@@ -212,8 +212,8 @@ Public Class DistrictPanel
                 Dim gth As Integer = [Shared].Population.GetImprovementBlock(gid)
 
                 Dim colo As String = ""
-                ' When gov exceeds Player.inb, the cost is shown in red and OK stays off.
-                If gov > [Shared].Player.inb Then
+                ' When gov exceeds Player.Materials, the cost is shown in red and OK stays off.
+                If gov > [Shared].Player.Materials Then
                     colo = "ff0000"
                 Else
                     Me.OkButton.Enabled = True
@@ -234,7 +234,7 @@ Public Class DistrictPanel
                 If Me.selectedBlock = 0 Then
                     qstr = [Shared].Population.GetDistrictName(selectedId) & "地区に配置する区画を選択してください"
                 Else
-                    Dim mnk As ProgressRecord = [Shared].Events.bua(Me.selectedBlock)
+                    Dim mnk As ProgressRecord = [Shared].Events.FindArmy(Me.selectedBlock)
                     ' SecondValue is shown as the resource cost and ThirdValue as the turn count.
                     qstr = [Shared].Population.GetDistrictName(selectedId) & "地区に区画" & [Shared].Population.GetImprovementName(Me.selectedBlock) & "を配置 資源" & mnk.SecondValue & " " & mnk.ThirdValue & "turn"
                     Me.OkButton.Enabled = True
@@ -262,7 +262,7 @@ Public Class DistrictPanel
         RemoveNonFixedMessages()
         '選択したアイテムの文章を表示
         If Me.List(ans) Then
-            selectedId = Me.List.aio(ans, "ID")
+            selectedId = Me.List.GetCellByHeader(ans, "ID")
             cv_SelectItemOnce()
         End If
         Call DrawMap(selectedId)
@@ -272,7 +272,7 @@ Public Class DistrictPanel
     Private Sub cv_ItemListRClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowSelected
         ' Right-click only previews the row on the map. selectedId keeps the hovered row, and the
         ' next Activated redraws from it.
-        Dim gid As Integer = Me.List.aio(ans, "ID")
+        Dim gid As Integer = Me.List.GetCellByHeader(ans, "ID")
         Call DrawMap(gid)
     End Sub
 
@@ -294,7 +294,7 @@ Public Class DistrictPanel
     Private Sub lbZone_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lbZone.MouseClick
         Me._choices.Clear()
         GraphicsHelpers.AddTextBlock(Me._choices, "どの特区にしますか")
-        Dim gs As String = Me.ShowChoiceInput(Me._choices, [Shared].Texts.abq("特区リスト"), [Shared].Population.BuildPolicyList())
+        Dim gs As String = Me.ShowChoiceInput(Me._choices, [Shared].Texts.GetColumnLayout("特区リスト"), [Shared].Population.BuildPolicyList(), "ID", InputDialog.CallbackKind.None)
 
         ' An empty answer or non-numeric text leaves the current zone unchanged.
         If gs <> "" Then

@@ -27,7 +27,7 @@ Partial Public Class DistrictPicker
         subRefSentakSelect(0)
 
         ' No message is drawn for an empty district list, unlike the other pickers.
-        ShowList([Shared].Population.getList_区画リスト(), [Shared].Texts.getTagData("区画リスト"))
+        ShowList([Shared].Population.getList_区画リスト(), [Shared].Texts.GetColumnLayout("区画リスト"))
     End Sub
 
     Public Sub New(ByVal pic対象ピクチャボックス As PictureBox)
@@ -52,18 +52,18 @@ Partial Public Class DistrictPicker
     ''リスト選択後イベント
     Private Sub subEvent_DoubleClick(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowSelected
         ' A double-click only moves the marker; the id that OK sends comes from the hover handler.
-        subRefSentakSelect(CInt(Me.List.getTag(id, "ID")))
+        subRefSentakSelect(CInt(Me.List.GetCellByHeader(id, "ID")))
     End Sub
     ''選択状態の変更イベント
     Private Sub subEvent_Selectchange(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.CellHovered
         kubw_ID = 0
         OkButton.Enabled = False
         If Me.List(id) = True Then
-            kubw_ID = CInt(Me.List.getTag(id, "ID"))
+            kubw_ID = CInt(Me.List.GetCellByHeader(id, "ID"))
 
             ' OK is enabled only when the population covers the district's required staff. For
             ' example, a district needing 30 is allowed at population 30 but not at 29.
-            If [Shared].Events.getKubw(kubw_ID).int必須人員 <= [Shared].Player.int人口 Then
+            If [Shared].Events.FindItem(kubw_ID).ThirdValue <= [Shared].Player.Population Then
                 OkButton.Enabled = True
             Else
                 OkButton.Enabled = False

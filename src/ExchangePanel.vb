@@ -15,7 +15,7 @@ Public Class ExchangePanel
         rewardSubId = 0
         ResetList()
         ClearCanvas()
-        ShowList([Shared].Player.ets(), [Shared].Texts.abq("交換リスト"))
+        ShowList([Shared].Player.GetAvailableOptions(), [Shared].Texts.GetColumnLayout("交換リスト"))
     End Sub
 
 
@@ -39,7 +39,7 @@ Public Class ExchangePanel
 
     Private Sub cv_SelectGrid() Handles MyBase.OkClicked
         'システムにデータを送る
-        [Shared].Player.etu(CType(Me.rewardKind, LabelTables.RewardKind), Me.rewardSubId)
+        [Shared].Player.PurchaseOption(CType(Me.rewardKind, LabelTables.RewardKind), Me.rewardSubId)
 
         ' 交換はコマンドを消費します
         Dismiss()
@@ -54,12 +54,12 @@ Public Class ExchangePanel
         OkButton.Enabled = False
 
         If Me.List(ans) Then
-            Dim gky As Integer = Me.List.aio(ans, "ID")
-            Dim gid As Integer = Me.List.aio(ans, "SubID")
+            Dim gky As Integer = Me.List.GetCellByHeader(ans, "ID")
+            Dim gid As Integer = Me.List.GetCellByHeader(ans, "SubID")
 
-            ' A reward whose cost equals Player.inf is still allowed; anything dearer keeps OK
+            ' A reward whose cost equals Player.KingdomPoints is still allowed; anything dearer keeps OK
             ' off.
-            If [Shared].Player.etp(CType(gky, LabelTables.RewardKind), gid) <= [Shared].Player.inf Then
+            If [Shared].Player.GetUpgradeCost(CType(gky, LabelTables.RewardKind), gid) <= [Shared].Player.KingdomPoints Then
                 OkButton.Enabled = True
                 ' Kind and SubID are stored only when affordable. After an unaffordable hover they
                 ' still hold the last affordable row while OK is off.

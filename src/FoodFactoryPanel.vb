@@ -54,10 +54,10 @@ Public Class FoodFactoryPanel
 
         '既存のユニットのリストへのアドオン系・オフ系のセット
         For tj As Integer = 1 To (Me.Items.Count - 1)
-            Dim tl As Integer = [Shared].Stats.eyt(tj)
+            Dim tl As Integer = [Shared].Stats.FindProcessingId(tj)
             If tl > 0 Then
                 '0でない場合
-                Dim tr As SixCounterSet = [Shared].Stats.eyv(tl)
+                Dim tr As SixCounterSet = [Shared].Stats.GetProcessingOrder(tl)
                 Dim tm As SixCounterSet = Me.Items(tj)
                 tm.Counter1 = tr.Counter1
                 tm.Counter4 = tr.Counter4
@@ -146,10 +146,10 @@ Public Class FoodFactoryPanel
                 tr.Counter5 = teid
 
                 'problist登録
-                [Shared].Events.btx(sid)
+                [Shared].Events.FindFaction(sid)
                 ' Total requirement = ewi(sid) times the quantity in Counter5, e.g. 25 per unit
                 ' for 6 units gives 150.
-                tr.Counter4 = [Shared].Stats.ewi(sid) * tr.Counter5
+                tr.Counter4 = [Shared].Stats.GetBaseValue(sid) * tr.Counter5
                 Modified = True
 
                 Exit Do
@@ -172,10 +172,10 @@ Public Class FoodFactoryPanel
 
 
     Private Sub cv_CLick() Handles MyBase.OkClicked
-        If [Shared].Player.eth() Then
+        If [Shared].Player.HasSpareOrders() Then
 
             'データ初期化
-            [Shared].Stats.eyp()
+            [Shared].Stats.ClearProcessing()
 
             'ここに実際の実行処理
             Dim pas As Integer = 1
@@ -184,7 +184,7 @@ Public Class FoodFactoryPanel
                 ' The first empty slot ends the save, so only slots packed from slot 1 reach eyr
                 ' after eyp.
                 If tlist.Counter2 > 0 Then
-                    [Shared].Stats.eyr(tlist)
+                    [Shared].Stats.CopyProcessingOrder(tlist)
                 Else
                     Exit Do
                 End If
@@ -193,13 +193,13 @@ Public Class FoodFactoryPanel
             Loop While pas <= 10
 
             '命令書を消費してデータに反映
-            [Shared].Player.eqm(1)
+            [Shared].Player.AddTourists(1)
             Dismiss()
 
         Else
             Me._choices.Clear()
             GraphicsHelpers.AddTextBlock(Me._choices, "命令書がありません", , , , 0, 0, , 20, StringAlignment.Near)
-            Me.ebs(Me._choices, False)
+            Me.ShowMessage(Me._choices, False)
         End If
 
     End Sub

@@ -6,7 +6,7 @@ Public Class FormationUpgradePanel
 
     Private Sub DrawStatus(Optional ByVal arg_num As Integer = 0, Optional ByVal arg_num2 As Integer = 0)
         Using g As Graphics = CreateOverlayGraphics(True, 50)
-            Dim message As String = "宝珠" & [Shared].Player.inq & "個所持 命令書" & ([Shared].Player.ing - [Shared].Player.ine) & "枚"
+            Dim message As String = "宝珠" & [Shared].Player.Renown & "個所持 命令書" & ([Shared].Player.Orders - [Shared].Player.Tourists) & "枚"
             MiscTools.DrawStringSmooth(g, message, UiFonts.UiFont14Bold, New RectangleF(FirstListX, 620, 300, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
         End Using
         Refresh()
@@ -28,15 +28,15 @@ Public Class FormationUpgradePanel
         SecondList.Visible = False
         Call ResetPanels()
         Call DrawStatus()
-        Dim formations As ArrayList = [Shared].Military.bkl(0, fFormationId)
+        Dim formations As ArrayList = [Shared].Military.BuildSkillMenu(0, fFormationId)
         If formations.Count > 0 Then
-            Call ShowFirstList(formations, [Shared].Texts.abq("出陣陣形リスト"))
+            Call ShowFirstList(formations, [Shared].Texts.GetColumnLayout("出陣陣形リスト"))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "陣形がありません", -10000, "", "", FirstListX, FirstListY, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
         End If
-        Dim abilities As ArrayList = [Shared].Military.bko(fAbilityId)
+        Dim abilities As ArrayList = [Shared].Military.BuildFormationMenu(fAbilityId)
         If abilities.Count > 0 Then
-            Call ShowSecondList(abilities, [Shared].Texts.abq("ユニット性能"))
+            Call ShowSecondList(abilities, [Shared].Texts.GetColumnLayout("ユニット性能"))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "交配できる牝馬がいません", -10000, "", "", SecondListX, SecondListY, 300, 20, System.Drawing.StringAlignment.Near, Nothing, "")
         End If
@@ -49,7 +49,7 @@ Public Class FormationUpgradePanel
         fAbilityId = 0
         FirstListY = 90
         SecondListY = FirstListY
-        SecondListX = FirstListX + [Shared].Texts.abk("出陣陣形リスト") + 50
+        SecondListX = FirstListX + [Shared].Texts.TotalWidth("出陣陣形リスト") + 50
         GraphicsHelpers.AddTextBlock(_messages, "陣形強化", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "fix")
         GraphicsHelpers.AddTextBlock(_messages, "強化する陣形", -10000, "", "", FirstListX, 60, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
         GraphicsHelpers.AddTextBlock(_messages, "強化する能力", -10000, "", "", SecondListX, 60, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
@@ -59,24 +59,24 @@ Public Class FormationUpgradePanel
     End Sub
     Private Sub Me_OkClicked() Handles Me.OkClicked
         Dim errors As String = ""
-        If Not [Shared].Player.eth() Then
+        If Not [Shared].Player.HasSpareOrders() Then
             errors = MiscTools.JoinWithNewLine(errors, "")
         End If
-        If [Shared].Player.inq = 0 Then
+        If [Shared].Player.Renown = 0 Then
             errors = MiscTools.JoinWithNewLine(errors, "")
         End If
         If errors = "" Then
-            Call [Shared].Player.eqm(1)
-            Call [Shared].Player.esm(1)
-            Dim gain As Integer = [Shared].Military.bmy(fFormationId, CType(fAbilityId, LabelTables.SkillCategory))
-            Dim message As String = [Shared].Military.bkp(fFormationId) & "の" & [Shared].Catalog.GetSkillCategoryLabel(CType(fAbilityId, LabelTables.SkillCategory)) & "が" & gain & "上がりました"
-            If [Shared].Player.inq = 0 OrElse Not [Shared].Player.eth() Then
-                ebs(message, False, "はい", False)
+            Call [Shared].Player.AddTourists(1)
+            Call [Shared].Player.RemoveRenown(1)
+            Dim gain As Integer = [Shared].Military.AddExtraStat(fFormationId, CType(fAbilityId, LabelTables.SkillCategory))
+            Dim message As String = [Shared].Military.GetPersonName(fFormationId) & "の" & [Shared].Catalog.GetSkillCategoryLabel(CType(fAbilityId, LabelTables.SkillCategory)) & "が" & gain & "上がりました"
+            If [Shared].Player.Renown = 0 OrElse Not [Shared].Player.HasSpareOrders() Then
+                ShowMessage(message, False, "はい", False)
                 Call RaiseBack()
                 Call Dismiss()
             Else
                 message = MiscTools.JoinWithNewLine(message, "")
-                If ebs(message, True, "はい", False) = DialogResult.OK Then
+                If ShowMessage(message, True, "はい", False) = DialogResult.OK Then
                     Call RaiseBack()
                     Call LoadUpgradeOptions(False)
                 Else
@@ -85,20 +85,20 @@ Public Class FormationUpgradePanel
                 End If
             End If
         Else
-            ebs(errors, False, "はい", False)
+            ShowMessage(errors, False, "はい", False)
         End If
     End Sub
     Private Sub Me_PrimaryHovered(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.PrimaryHovered
         fFormationId = 0
         If FirstList(index) Then
-            fFormationId = CInt(FirstList.aio(index, "ID"))
+            fFormationId = CInt(FirstList.GetCellByHeader(index, "ID"))
         End If
         Call UpdateOkButton()
     End Sub
     Private Sub Me_SecondaryHovered(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.SecondaryHovered
         fAbilityId = 0
         If SecondList(index) Then
-            fAbilityId = CInt(SecondList.aio(index, "ID"))
+            fAbilityId = CInt(SecondList.GetCellByHeader(index, "ID"))
         End If
         Call UpdateOkButton()
     End Sub

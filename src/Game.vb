@@ -552,6 +552,14 @@ Public Class ColumnBuilder
         Next
         Return found
     End Function
+    'キーのカラム定義を "header1" から順に並べて返す（GridBox に渡す形）
+    Public Function GetColumnLayout(ByVal key As String) As Collection
+        Dim layout As New Collection
+        For Each column As ColumnDefinition In columns
+            If column.Key = key Then layout.Add(column, "header" & CStr(column.Index))
+        Next
+        Return layout
+    End Function
     'キー番号を返す
     Public Function FindIndex(ByVal key As String, ByVal fieldName As String) As Integer
         Dim result As Integer = -1

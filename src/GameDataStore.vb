@@ -202,11 +202,11 @@ Public Class GameDataStore
 
         ' A missing file returns False with no message, unlike a file that fails to decrypt. The
         ' file is always read from the folder of the running executable.
-        Dim exists As Boolean = [Shared].FileStore.FileExists(System.Windows.Forms.Application.StartupPath & "\ieokptrialgamedata.yrt")
+        Dim exists As Boolean = [Shared].Options.FileExists(System.Windows.Forms.Application.StartupPath & "\ieokptrialgamedata.yrt")
 
         If exists = True Then
 
-            Dim encrypted() As Byte = [Shared].FileStore.ReadBytes(System.Windows.Forms.Application.StartupPath & "\ieokptrialgamedata.yrt")
+            Dim encrypted() As Byte = [Shared].Options.ReadAllBytes(System.Windows.Forms.Application.StartupPath & "\ieokptrialgamedata.yrt")
             ' The key must be the one the file was scrambled with. Nothing here checks the key
             ' directly; a wrong one shows up only as a wrong part count below.
             Dim decrypted() As Byte = MiscTools.UnscrambleBytes(encrypted, key)
@@ -310,7 +310,7 @@ Public Class GameDataStore
     End Function
 
     ''' <summary>
-    ''' 次のロードすべき個人データファイルの番号
+    ''' 1季節のターン数(部分35)。季節・年の計算、月単位の納期、貴族ポイントの支払いターンに使う
     ''' </summary>
     Public Function ReadCounter1() As Integer
         ' Throws if LoadGameData has not yet succeeded, since counter1 is still Nothing then.
@@ -318,7 +318,7 @@ Public Class GameDataStore
     End Function
 
     ''' <summary>
-    ''' 次のロードすべき人物データファイルの番号
+    ''' 探索マップの縦マス数(部分36)
     ''' </summary>
     Public Function ReadCounter2() As Integer
         Return counter2.GetValue
@@ -326,7 +326,7 @@ Public Class GameDataStore
 
 
     ''' <summary>
-    ''' 次のロードすべき部隊データファイルの番号
+    ''' 探索マップの横マス数(部分37)
     ''' </summary>
     Public Function ReadCounter3() As Integer
         Return counter3.GetValue
@@ -334,14 +334,14 @@ Public Class GameDataStore
 
 
     ''' <summary>
-    ''' 次のロードすべき勢力データファイルの番号
+    ''' 仔馬が生まれるまでのターン数(部分38)。主区画の作成ターン数の基本値にも使う
     ''' </summary>
     Public Function ReadCounter4() As Integer
         Return counter4.GetValue
     End Function
 
     ''' <summary>
-    ''' 次のロードすべき正規設定データの番号
+    ''' 1年の季節数(部分39)
     ''' </summary>
     Public Function ReadCounter5() As Integer
         Return counter5.GetValue
@@ -349,7 +349,7 @@ Public Class GameDataStore
 
 
     ''' <summary>
-    ''' 次のロードすべき一般設定データの番号
+    ''' 体験版の最終ターン(部分40)
     ''' </summary>
     Public Function ReadCounter6() As Integer
         Return counter6.GetValue
@@ -357,14 +357,14 @@ Public Class GameDataStore
 
 
     ''' <summary>
-    ''' 次のロードすべき自動債券化データの番号
+    ''' 馬車馬の基本最大頭数(部分41)
     ''' </summary>
     Public Function ReadCounter7() As Integer
         Return counter7.GetValue
     End Function
 
     ''' <summary>
-    ''' 次のロードすべき自動アイテム買い物データの番号
+    ''' 市場収入・交易収入の基本値(部分42)
     ''' </summary>
     Public Function ReadCounter8() As Integer
         Return counter8.GetValue
@@ -372,14 +372,14 @@ Public Class GameDataStore
 
 
     ''' <summary>
-    ''' 次のロードすべき人口データの番号
+    ''' 基本最大派遣数(部分43)
     ''' </summary>
     Public Function ReadCounter9() As Integer
         Return counter9.GetValue
     End Function
 
     ''' <summary>
-    ''' 次のロードすべき治安データの番号
+    ''' 基本所持上限(部分44)
     ''' </summary>
     Public Function ReadCounter10() As Integer
         Return counter10.GetValue

@@ -1,4 +1,4 @@
-'スクロール可能な一覧表コントロール
+﻿'スクロール可能な一覧表コントロール
 Public Class GridBox
     Inherits System.Windows.Forms.PictureBox
 
@@ -391,6 +391,42 @@ Public Class GridBox
         End Get
 
     End Property
+    '-------------------------------------------
+    ' カラム定義と行データをセットして表示する
+    ' columns: "header1"～"headerN" のカラム定義、rows: FieldRow の並び
+    ' checkOnClick: 行をクリックしてチェックを付けるか
+    '-------------------------------------------
+    Public Sub CreateCList(ByVal columns As Collection, ByVal rows As ArrayList, ByVal checkOnClick As Boolean)
+        Me.Items = columns
+        Me.headers = rows
+        Me.selectItemNum = checkOnClick
+        Me.nowTitleNum = columns.Count - 1
+        'カラムの左端の座標とカラム全体の幅
+        ReDim Me.titleLine(Math.Max(Me.nowTitleNum, 0))
+        Me.headerW = 0
+        For i As Integer = 0 To Me.nowTitleNum
+            Me.titleLine(i) = Me.headerW
+            Me.headerW += CType(columns("header" & CStr(i + 1)), ColumnDefinition).Width
+        Next
+        Me.headerPos = 0
+        Me.selectHeader = -1
+        Me.mouseDownRow = -1
+        Me.drawLineNum = Math.Min(rows.Count, Me.itemNum)
+        Call CreateBitMap()
+
+        'スクロールバー：つまみの高さは表示行の割合、moveHeight は１行あたりの移動量
+        ScrollBar.Visible = rows.Count > Me.itemNum
+        If ScrollBar.Visible Then
+            Dim track As Integer = Me.Height - Me.colNameH - 2
+            Dim thumbH As Integer = Math.Max(10, track * Me.itemNum \ rows.Count)
+            ScrollBar.Size = New Size(Me.scrollbarW - 2, thumbH)
+            ScrollBar.Location = New Point(Me.headerW + 1, 1 + Me.colNameH)
+            Me.moveHeight = (track - thumbH) / (rows.Count - Me.drawLineNum)
+        End If
+
+        Me.Visible = True
+        Call DrawSelectCell(Me.headerPos, 0)
+    End Sub
     '-------------------------------------------
     ' コンストラクタ
     '-------------------------------------------

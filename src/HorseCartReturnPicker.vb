@@ -22,7 +22,7 @@ Public Class HorseCartReturnPicker
                 Dim iSLCT As Integer = 0
                 ' The selected rows are recounted on every redraw, so the header follows
                 ' multi-select changes.
-                For ID As Integer = 0 To Me.List.LastIndex
+                For ID As Integer = 0 To Me.List.LastRowIndex
                     If Me.List(ID) = True Then
                         iSLCT += 1
                     End If
@@ -51,7 +51,7 @@ Public Class HorseCartReturnPicker
         Dim altdListkubw As ArrayList = [Shared].Turns.BuildHorseMenu(HorseRanch.HorseFilter.Available, 0, 0, 0, 0, 0, HorseRanch.ListOption.Default)
 
         If altdListkubw.Count > 0 Then
-            ShowList(altdListkubw, [Shared].Texts.getTagData(_listTitle))
+            ShowList(altdListkubw, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "仕事をしていない馬車馬がいません", -10000, "", "", OriginX, OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
         End If
@@ -64,7 +64,7 @@ Public Class HorseCartReturnPicker
         _listTitle = "馬車馬リスト"
         With Me.List
             ' Allows several horses to be returned with a single order sheet.
-            .複数選択型 = True
+            .UseCheckBoxes = True
         End With
         'ここからコマンドボタン設定
         With OkButton
@@ -80,16 +80,16 @@ Public Class HorseCartReturnPicker
     ''確定イベント
     Private Sub subEvent_Kettei() Handles MyBase.OkClicked
         ' The check runs before any removal, so with no order sheet the stable is left unchanged.
-        If [Shared].Player.can命令書消費() = False Then
-            subSLT確認("命令書が足りません", False, "はい", False)
+        If [Shared].Player.HasSpareOrders() = False Then
+            ShowMessage("命令書が足りません", False, "はい", False)
             Exit Sub
         End If
 
         Dim iSLCT As Integer = 0
-        For ID As Integer = 0 To Me.List.LastIndex
+        For ID As Integer = 0 To Me.List.LastRowIndex
             If Me.List(ID) = True Then
                 Dim idKBW As Integer
-                idKBW = CInt(Me.List.getTag(ID, "ID"))
+                idKBW = CInt(Me.List.GetCellByHeader(ID, "ID"))
 
                 ' Removal goes by the row's ID tag, not by the row index.
                 [Shared].Turns.RemoveHorse(idKBW)
@@ -98,10 +98,10 @@ Public Class HorseCartReturnPicker
             End If
         Next
         'コマンドを一枚消費する
-        [Shared].Player.exe_CMDLP消費(1)
+        [Shared].Player.AddTourists(1)
 
         ' The count equals the number of horses removed, e.g. 3 selected rows give 3頭.
-        subSLT確認(iSLCT & "頭の馬車馬を迷宮に返しました", False, "はい", False)
+        ShowMessage(iSLCT & "頭の馬車馬を迷宮に返しました", False, "はい", False)
 
         Dismiss()
     End Sub
@@ -110,7 +110,7 @@ Public Class HorseCartReturnPicker
         subRefSentakSelect(0)
     End Sub
     Private Sub subEvent_DoubleClick(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowSelected
-        Dim idT As Integer = CInt(Me.List.getTag(id, "ID"))
+        Dim idT As Integer = CInt(Me.List.GetCellByHeader(id, "ID"))
         subRefSentakSelect(idT)
     End Sub
     ''選択状態の変更イベント
@@ -120,10 +120,10 @@ Public Class HorseCartReturnPicker
 
         ' OK is enabled if any row is selected, not only the hovered one; the first selected horse
         ' is the one whose info is drawn.
-        For idx As Integer = 0 To Me.List.LastIndex
+        For idx As Integer = 0 To Me.List.LastRowIndex
             If Me.List(idx) = True Then
                 OkButton.Enabled = True
-                kubw_ID = CInt(Me.List.getTag(idx, "ID"))
+                kubw_ID = CInt(Me.List.GetCellByHeader(idx, "ID"))
                 Exit For
             End If
         Next

@@ -126,7 +126,7 @@ Partial Public Class HorseRanch
 
                     birth += 1
 
-                    Call [Shared].Player.AddBirthCount(1)
+                    Call [Shared].Player.AddFarmers(1)
                     ' FindHorse returns an unstored blank horse for an id it cannot find, so
                     ' if the dam is gone this increment is lost without an error.
                     Call FindHorse(svc.Gain).IncreaseThreshold(1) '母馬の出産回数を増やす
@@ -142,8 +142,8 @@ Partial Public Class HorseRanch
             If svc.Counter = 0 Then
                 Call svc.DecreaseGain(1)
                 If svc.Range = 0 Then
-                    If [Shared].Stats.IsAssigned(svc.PrimaryLevel) Then
-                        Call [Shared].Stats.RemoveRoute([Shared].Stats.FindRouteByHorse(svc.PrimaryLevel))
+                    If [Shared].Stats.HasContractFor(svc.PrimaryLevel) Then
+                        Call [Shared].Stats.CancelContract([Shared].Stats.GetContractItem(svc.PrimaryLevel))
                         '引退と同時に、提案されていた交易路は破棄
                         abortCount += 1
                     End If
@@ -255,7 +255,7 @@ Partial Public Class HorseRanch
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function PickUnusedNameId() As Integer
-        Dim twk As Collection = [Shared].Events.GetHorseNames()
+        Dim twk As Collection = [Shared].Events.GetBuildings()
         Dim flag As Boolean = False
 
         PickUnusedNameId = 0
@@ -446,7 +446,7 @@ Partial Public Class HorseRanch
         ' rows match, or the weights total less than rnd, Level8 keeps the value the
         ' constructor gave it.
         Dim kn As Integer = 0
-        Dim uma As Collection = [Shared].Events.GetCrossbreedTable()
+        Dim uma As Collection = [Shared].Events.GetSkills()
         For Each uk As ReadonlyStats In uma
             If uk.ValueA = svp1.Level8 AndAlso uk.ValueB = svp2.Level8 Then
                 kn += uk.ValueD
@@ -686,12 +686,12 @@ Partial Public Class HorseRanch
                 svm.Level9 = 1
         End Select
 
-        svm.Level10 = [Shared].Player.CurrentTurn '11/12
+        svm.Level10 = [Shared].Player.TurnCount '11/12
 
         ' A horse with Counter above 0 is unborn. AdvanceTurn counts Counter down and treats
         ' reaching 0 as the birth, and most lists and counts include only horses with Counter
         ' 0.
-        svm.Counter = [Shared].Events.GetFoalTurns()
+        svm.Counter = [Shared].Events.ReadCounter4()
 
         If MiscTools.NextRandomPercent() <= 50 Then
             svm.Level6 = 1 '牡
@@ -704,15 +704,15 @@ Partial Public Class HorseRanch
             ' The number of turns to mature is GetFoalTurns times 3, 2.5, 2, 1.5 or 1 for
             ' Level9 1 to 5. With 4 foal turns, a Level9 of 3 needs 8 turns after birth.
             Case 1
-                svm.Offset = [Shared].Events.GetFoalTurns() * 3
+                svm.Offset = [Shared].Events.ReadCounter4() * 3
             Case 2
-                svm.Offset = [Shared].Events.GetFoalTurns() * 2.5
+                svm.Offset = [Shared].Events.ReadCounter4() * 2.5
             Case 3
-                svm.Offset = [Shared].Events.GetFoalTurns() * 2
+                svm.Offset = [Shared].Events.ReadCounter4() * 2
             Case 4
-                svm.Offset = [Shared].Events.GetFoalTurns() * 1.5
+                svm.Offset = [Shared].Events.ReadCounter4() * 1.5
             Case 5
-                svm.Offset = [Shared].Events.GetFoalTurns() * 1
+                svm.Offset = [Shared].Events.ReadCounter4() * 1
         End Select
 
         '母馬を登録
@@ -730,8 +730,8 @@ Partial Public Class HorseRanch
         ' with her.
         svp2.Level11 = t
 
-        Call [Shared].Player.AddBreedingQuota(1) '苗ノルマが増加
-        Call [Shared].Player.AddBreedingTotal(1) '計上項目10/25
+        Call [Shared].Player.AddTourists(1) '苗ノルマが増加
+        Call [Shared].Player.AddMerchants(1) '計上項目10/25
     End Sub
 
     Private Function RollInheritedBonus(cj As Boolean) As Integer
@@ -906,7 +906,7 @@ Partial Public Class HorseRanch
             If svc.Level5 = 0 Then
                 GetHorseName = svc.Title
             Else
-                GetHorseName = [Shared].Events.GetHorseNameEntry(svc.Level5).Label
+                GetHorseName = [Shared].Events.FindBuilding(svc.Level5).Label
             End If
         Catch ex As Exception
 
@@ -924,10 +924,10 @@ Partial Public Class HorseRanch
         ' draw from 1 to the total picks one row; with weights 3 and 1, draws 1 to 3 pick the
         ' first row. If no row matches, nothing is added and 0 is returned.
         Dim ret As Integer = 0
-        Dim mz As SextetNamedRecord = [Shared].Events.GetMaze(mzid)
-        Dim mdp As CharacterRecord = [Shared].Events.GetCharacter(mz.Value3)
+        Dim mz As SextetNamedRecord = [Shared].Events.FindTerrain(mzid)
+        Dim mdp As CharacterRecord = [Shared].Events.FindUnit(mz.Value3)
         Dim twk As New Collection
-        Dim uma As Collection = [Shared].Events.GetMazeHorseTable()
+        Dim uma As Collection = [Shared].Events.GetMissions()
         Dim svpCount As Integer = 0
         For Each svp As OptionSet In uma
             With svp
@@ -1054,7 +1054,7 @@ Partial Public Class HorseRanch
                         flag = True
                     End If
                 Case HorseFilter.Available, HorseFilter.Candidates
-                    If Not [Shared].Stats.IsAssigned(sv.PrimaryLevel) AndAlso sv.Counter = 0 Then
+                    If Not [Shared].Stats.HasContractFor(sv.PrimaryLevel) AndAlso sv.Counter = 0 Then
                         flag = True
                     End If
                 Case HorseFilter.Males
@@ -1195,7 +1195,7 @@ Partial Public Class HorseRanch
                         Else
                             row.AppendText = "" '空行
                         End If
-                        If [Shared].Stats.IsAssigned(sv.PrimaryLevel) Then
+                        If [Shared].Stats.HasContractFor(sv.PrimaryLevel) Then
                             row.AppendText = "仕事中"
                         Else
                             row.AppendText = "放牧中"
@@ -1503,7 +1503,7 @@ Partial Public Class HorseRanch
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetCapacity() As Integer
-        Dim ret As Integer = [Shared].Events.GetBaseCapacity()
+        Dim ret As Integer = [Shared].Events.ReadCounter7()
 
         Dim twk As Collection = [Shared].Population.GetBuildings(BuildingType.Stable)
         For Each sgs As SkillBlock In twk
@@ -1536,7 +1536,7 @@ Partial Public Class HorseRanch
         Dim ret As Integer = 0
 
         For Each svp As ControllerSettings In horses
-            If svp.Counter = 0 AndAlso Not [Shared].Stats.IsAssigned(svp.PrimaryLevel) Then
+            If svp.Counter = 0 AndAlso Not [Shared].Stats.HasContractFor(svp.PrimaryLevel) Then
                 ret += 1
             End If
         Next svp
@@ -1588,7 +1588,7 @@ Partial Public Class HorseRanch
         ' An empty collection means there is nothing to warn about.
         Dim oks As New Collection
 
-        If Not [Shared].Player.HasOrders() Then
+        If Not [Shared].Player.HasSpareOrders() Then
             Call GraphicsHelpers.AddTextBlock(oks, "命令書がありません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
         End If
 

@@ -23,14 +23,14 @@ Public Class HorseSelectPanel
         Call s駐馬(fHouse)
     End Sub
     Private Sub Me_RowSelected(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.RowSelected
-        Dim id As Integer = CInt(List.aio(index, "ID"))
+        Dim id As Integer = CInt(List.GetCellByHeader(index, "ID"))
         Call s駐馬(id)
     End Sub
     Private Sub Me_CellHovered(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.CellHovered
         OkButton.Enabled = False
         fHouse = 0
         If List(index) Then
-            fHouse = CInt(List.aio(index, "ID"))
+            fHouse = CInt(List.GetCellByHeader(index, "ID"))
             OkButton.Enabled = True
         End If
     End Sub
@@ -56,7 +56,7 @@ Public Class HorseSelectPanel
             _listTitle = "馬車馬リスト"
         End If
         If items.Count > 0 Then
-            Call ShowList(items, [Shared].Texts.abq(_listTitle))
+            Call ShowList(items, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "選択できる馬車馬がいません", -10000, "", "", OriginX, OriginY, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "")
         End If

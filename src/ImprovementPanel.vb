@@ -41,11 +41,11 @@ Public Class ImprovementPanel
 
         ' Stat05 carries the building ID for the preview; 0 gives the plain city image.
         mCity.Stat05 = ID
-        Dim c As String = [Shared].Kingdom.GetCityImageKey(mCity)
+        Dim c As String = [Shared].Kingdom.GetBuildingName(mCity)
 
         ' The preview sits 50 px right of the list width and uses the 130x120 top-left part of the
         ' image.
-        g.DrawImage([Shared].Images.GetImage(c), Me.OriginX + [Shared].Texts.GetListWidth(_listTitle) + 50, Me.OriginY, New Rectangle(0, 0, 130, 120), GraphicsUnit.Pixel)
+        g.DrawImage([Shared].Images.Get(c), Me.OriginX + [Shared].Texts.TotalWidth(_listTitle) + 50, Me.OriginY, New Rectangle(0, 0, 130, 120), GraphicsUnit.Pixel)
         g.Dispose()
         Refresh()
 
@@ -63,7 +63,7 @@ Public Class ImprovementPanel
         Me.SelectID2 = SelectID2
         SelectType = 0
 
-        Dim vC As PlayerStatus = [Shared].Kingdom.GetCity(SelectID, SelectID2)
+        Dim vC As PlayerStatus = [Shared].Kingdom.FindPlot(SelectID, SelectID2)
         With mCity
             .Stat02 = SelectID
             .Stat03 = SelectID2
@@ -76,10 +76,10 @@ Public Class ImprovementPanel
 
         drawCMGC(0)
 
-        Dim improvements As ArrayList = [Shared].Kingdom.GetBuildableImprovements(Me.SelectID, Me.SelectID2)
+        Dim improvements As ArrayList = [Shared].Kingdom.GetProductOptions(Me.SelectID, Me.SelectID2)
 
         If improvements.Count > 0 Then
-            ShowList(improvements, [Shared].Texts.GetWindowList(_listTitle))
+            ShowList(improvements, [Shared].Texts.GetColumnLayout(_listTitle))
 
         Else
             'ないとき
@@ -122,7 +122,7 @@ Public Class ImprovementPanel
         If List(Row) = True Then
             SelectType = CInt(List.GetCellByHeader(Row, "ID"))
 
-            If [Shared].Events.GetImprovement(SelectType).BuildCost <= [Shared].Player.ImprovementPoints Then
+            If [Shared].Events.FindMap(SelectType).Value4 <= [Shared].Player.Materials Then
 
                 OkButton.Enabled = True
                 Exit Sub
@@ -136,9 +136,9 @@ Public Class ImprovementPanel
     Private Sub 実行() Handles MyBase.OkClicked
 
         ' SelectType is cast to MapSpotType and built at the stored area.
-        [Shared].Kingdom.BuildImprovement(Me.SelectID, Me.SelectID2, CType(SelectType, LabelTables.MapSpotType))
+        [Shared].Kingdom.Construct(Me.SelectID, Me.SelectID2, CType(SelectType, LabelTables.MapSpotType))
 
-        [Shared].Sounds.Play("建設")
+        [Shared].Sounds.PlayTrack("建設")
         Dismiss()
 
 

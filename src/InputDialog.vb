@@ -526,7 +526,7 @@ Public Class InputDialog
                     currentKind = CallbackKind.None
                 End If
         End Select
-        cList.SetItems(listitems, ch, True)
+        cList.CreateCList(listitems, ch, True)
         Call WaitForClose()
     End Sub
     'スライダーあり

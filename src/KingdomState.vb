@@ -611,7 +611,7 @@ Public Class KingdomState
     '維持費を払えるかを返す
     Public Function CanAffordUpkeep() As Boolean
         Dim canPay As Boolean = False
-        If TurnOfSeason = [Shared].Events.GetTurnsPerSeason() Then
+        If TurnOfSeason = [Shared].Events.ReadCounter1() Then
             If Funds >= GetBaseUpkeep() + GetUpkeepCost() Then
                 canPay = True
             End If
@@ -624,7 +624,7 @@ Public Class KingdomState
     '維持費の支払いと宣伝
     Public Sub PayMaintenance(ByRef messages As Collection)
         Dim paid As Integer = 0
-        If TurnOfSeason = [Shared].Events.GetTurnsPerSeason() Then
+        If TurnOfSeason = [Shared].Events.ReadCounter1() Then
             fundsCounter.Decrement(GetBaseUpkeep() + GetUpkeepCost())
             paid = GetBaseUpkeep() + GetUpkeepCost()
         Else
@@ -637,7 +637,7 @@ Public Class KingdomState
         For Each city As StatBlock In cities
             If city.Flag2 Then
                 Dim gain As Integer = 9
-                Dim info As ElevenPartRecord = [Shared].Events.GetCity(city.Slot0)
+                Dim info As ElevenPartRecord = [Shared].Events.FindEvent(city.Slot0)
                 gain -= MiscTools.NextRandom(0, info.Value3)
                 Select Case CType(info.Value6, LabelTables.ClassTier)
                     Case LabelTables.ClassTier.High
@@ -694,7 +694,7 @@ Public Class KingdomState
         End If
 
         '人口増加ボーナス
-        Dim bonuses As Collection = [Shared].Events.GetPopulationBonuses()
+        Dim bonuses As Collection = [Shared].Events.GetRoutes()
         Dim bonusCount As Integer = 0
         If Population < bonuses.Count Then
             For i As Integer = Population + 1 To bonuses.Count
@@ -755,7 +755,7 @@ Public Class KingdomState
                     MiscTools.CreateRandomSelection(2, 1, 100, seed)
                     Dim minDrop As Integer = 0
                     Dim maxDrop As Integer = 3
-                    Dim info As ElevenPartRecord = [Shared].Events.GetCity(city.Slot0)
+                    Dim info As ElevenPartRecord = [Shared].Events.FindEvent(city.Slot0)
                     Dim tier As LabelTables.ClassTier = CType(info.Value6, LabelTables.ClassTier)
                     If tier = LabelTables.ClassTier.Middle Then
                         minDrop += 0
@@ -826,7 +826,7 @@ Public Class KingdomState
             AidUsed = False
         End If
 
-        If TurnCount Mod ([Shared].Events.GetTurnsPerSeason() * 4) = 0 Then
+        If TurnCount Mod ([Shared].Events.ReadCounter1() * 4) = 0 Then
             ShiftYearRecords()
         End If
 
@@ -860,19 +860,19 @@ Public Class KingdomState
 
     '毎ターンの維持費
     Public Function GetUpkeepCost() As Integer
-        Dim cost As Integer = [Shared].Military.GetUpkeep() + [Shared].Kingdom.GetUpkeep() + GetDecreeCostTotal() + [Shared].Satisfaction.GetUpkeep() + [Shared].Turns.GetUpkeep() + [Shared].Stats.GetUpkeep()
+        Dim cost As Integer = [Shared].Military.GetReserved() + [Shared].Kingdom.GetTotalTransportCost() + GetDecreeCostTotal() + [Shared].Satisfaction.GetUpkeep() + [Shared].Turns.GetUpkeep() + [Shared].Stats.GetUpkeepCost()
         Return cost
     End Function
 
     '季節の維持費
     Public Function GetBaseUpkeep() As Integer
-        Dim cost As Integer = [Shared].Population.GetSeasonalUpkeep() + [Shared].Kingdom.GetSeasonalUpkeep()
+        Dim cost As Integer = [Shared].Population.GetSeasonalUpkeep() + [Shared].Kingdom.GetTotalUpkeep()
         Return cost
     End Function
 
     '各都市の生産
     Public Sub SpawnVisitors(ByRef results As Collection, ByRef counts As Collection)
-        Dim cityList As Collection = [Shared].Events.GetCities()
+        Dim cityList As Collection = [Shared].Events.GetEvents()
         Dim bonusLevel As Integer = [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Workshop)
         For Each city As ElevenPartRecord In cityList
             With city
@@ -961,21 +961,21 @@ Public Class KingdomState
     '年数(1～)
     Public ReadOnly Property Year As Integer
         Get
-            Return TurnCount \ ([Shared].Events.GetTurnsPerSeason() * [Shared].Events.GetSeasonsPerYear()) + 1
+            Return TurnCount \ ([Shared].Events.ReadCounter1() * [Shared].Events.ReadCounter5()) + 1
         End Get
     End Property
 
     '季節(1～)
     Public ReadOnly Property Season As Integer
         Get
-            Return (TurnCount \ [Shared].Events.GetTurnsPerSeason()) Mod [Shared].Events.GetSeasonsPerYear() + 1
+            Return (TurnCount \ [Shared].Events.ReadCounter1()) Mod [Shared].Events.ReadCounter5() + 1
         End Get
     End Property
 
     '季節内のターン数(1～)
     Public ReadOnly Property TurnOfSeason As Integer
         Get
-            Return TurnCount Mod [Shared].Events.GetTurnsPerSeason() + 1
+            Return TurnCount Mod [Shared].Events.ReadCounter1() + 1
         End Get
     End Property
 
@@ -993,7 +993,7 @@ Public Class KingdomState
         AddUnitSlots(1)
         AddFood(50)
 
-        Dim cityList As Collection = [Shared].Events.GetCities()
+        Dim cityList As Collection = [Shared].Events.GetEvents()
         For Each info As ElevenPartRecord In cityList
             Dim city As New StatBlock("体験版　僕は王国行政官プラス")
             city.Slot0 = info.Value1
@@ -1468,7 +1468,7 @@ Public Class KingdomState
             Case LabelTables.CityPolicy.NobleFavor
                 cost = [Shared].Population.CountDistrictsInZone(LabelTables.DistrictZone.Noble) * 500
             Case LabelTables.CityPolicy.ResourceSurvey
-                cost = [Shared].Kingdom.GetImprovementCount() * 2
+                cost = [Shared].Kingdom.CountWorkedPlots() * 2
             Case LabelTables.CityPolicy.GamblingBan
                 cost = [Shared].Satisfaction.GetTotalResidents() * 2
             Case LabelTables.CityPolicy.CommercePromotion
@@ -1476,21 +1476,21 @@ Public Class KingdomState
             Case LabelTables.CityPolicy.IndustryPromotion
                 cost = [Shared].Population.CountBuildingsInCategory(LabelTables.BuildingCategory.Industry) * 10
             Case LabelTables.CityPolicy.FarmSupport
-                cost = [Shared].Kingdom.GetImprovementCount() * 2
+                cost = [Shared].Kingdom.CountWorkedPlots() * 2
             Case LabelTables.CityPolicy.Foraging
-                cost = [Shared].Kingdom.GetForageCost()
+                cost = [Shared].Kingdom.GetSurveyBonus()
             Case LabelTables.CityPolicy.MilitaryTraining
                 cost = [Shared].Satisfaction.GetTotalResidents() * 1
             Case LabelTables.CityPolicy.MonsterHunt
-                cost = [Shared].Kingdom.GetPatrolCost()
+                cost = [Shared].Kingdom.GetUnfinishedValue()
             Case LabelTables.CityPolicy.GrandFestival
                 cost = CInt(Math.Pow([Shared].Population.GetDistrictCount(), 2) * 20)
             Case LabelTables.CityPolicy.ConstructionRush
                 cost = [Shared].Population.GetConstructionCount() * 30
             Case LabelTables.CityPolicy.HerbicideSpray
-                cost = ([Shared].Kingdom.CountSpots(LabelTables.MapSpotType.Farm) + [Shared].Kingdom.CountSpots(LabelTables.MapSpotType.Ranch) + [Shared].Kingdom.CountSpots(LabelTables.MapSpotType.Orchard)) * 4
+                cost = ([Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Farm) + [Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Ranch) + [Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Orchard)) * 4
             Case LabelTables.CityPolicy.MineSafety
-                cost = [Shared].Kingdom.CountSpots(LabelTables.MapSpotType.Mine) * 4
+                cost = [Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Mine) * 4
             Case LabelTables.CityPolicy.Curfew
                 cost = [Shared].Population.GetDistrictCount() * 20
             Case LabelTables.CityPolicy.CityGuard
@@ -1736,7 +1736,7 @@ Public Class KingdomState
     '宣伝の費用を返す
     Public Function GetBuildCost(ByVal cityId As Integer) As Integer
         Dim cost As Integer = 0
-        With [Shared].Events.GetCity(cityId)
+        With [Shared].Events.FindEvent(cityId)
             Dim tier As LabelTables.ClassTier = CType(.Value6, LabelTables.ClassTier)
             Dim rate As Double = 1 + (.Value5 - 1) / 10
             Select Case tier
@@ -1773,7 +1773,7 @@ Public Class KingdomState
         For Each city As StatBlock In cities
             If Not city.Flag2 Then
                 Dim row As New FieldRow(20, False)
-                Dim info As ElevenPartRecord = [Shared].Events.GetCity(city.Slot0)
+                Dim info As ElevenPartRecord = [Shared].Events.FindEvent(city.Slot0)
                 row.AppendText = CStr(0)
                 row.AppendText = info.Label
                 row.AppendText = CStr(info.Value2)
@@ -1791,8 +1791,8 @@ Public Class KingdomState
                 row.AppendText = CStr(info.Value8) & "%"
                 row.AppendText = CStr(info.Value9) & "%"
                 row.AppendText = CStr(info.Value10) & "%"
-                row.AppendText = CStr([Shared].Stats.GetCargoAmount(info.Value1, LabelTables.CargoKind.Import))
-                row.AppendText = CStr([Shared].Stats.GetCargoAmount(info.Value1, LabelTables.CargoKind.Export))
+                row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Import))
+                row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Export))
                 row.AppendText = CStr(GetCityRisk(info.Value1))
                 row.AppendText = CStr(GetCityRecovery(info.Value1))
                 row.AppendText = CStr(GetCityEventCount(info.Value1))
@@ -1807,7 +1807,7 @@ Public Class KingdomState
     '都市の名前を返す
     Public Function GetRegionName(ByVal cityId As Integer) As String
         Dim name As String = ""
-        Dim cityList As Collection = [Shared].Events.GetCities()
+        Dim cityList As Collection = [Shared].Events.GetEvents()
         For Each info As ElevenPartRecord In cityList
             If info.Value1 = cityId Then
                 name = info.Label
@@ -1825,7 +1825,7 @@ Public Class KingdomState
     '一覧のための都市リストを返す(選択中の都市に1)
     Public Function GetRegionRows(Optional ByVal selectedId As Integer = 0, Optional ByVal maxLevel As Integer = 0, Optional ByVal maxCoat As Integer = 0) As ArrayList
         Dim list As New ArrayList()
-        Dim cityList As Collection = [Shared].Events.GetCities()
+        Dim cityList As Collection = [Shared].Events.GetEvents()
         For Each info As ElevenPartRecord In cityList
             Dim row As New FieldRow(20, False)
             If info.Value1 = selectedId Then
@@ -1854,8 +1854,8 @@ Public Class KingdomState
             row.AppendText = CStr(info.Value8) & "%"
             row.AppendText = CStr(info.Value9) & "%"
             row.AppendText = CStr(info.Value10) & "%"
-            row.AppendText = CStr([Shared].Stats.GetCargoAmount(info.Value1, LabelTables.CargoKind.Import))
-            row.AppendText = CStr([Shared].Stats.GetCargoAmount(info.Value1, LabelTables.CargoKind.Export))
+            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Import))
+            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Export))
             row.AppendText = CStr(GetCityRisk(info.Value1))
             row.AppendText = CStr(GetCityRecovery(info.Value1))
             row.AppendText = CStr(GetCityEventCount(info.Value1))
@@ -1869,7 +1869,7 @@ Public Class KingdomState
     '全ての都市の一覧を返す
     Public Function GetAllRegionRows() As ArrayList
         Dim list As New ArrayList()
-        Dim cityList As Collection = [Shared].Events.GetCities()
+        Dim cityList As Collection = [Shared].Events.GetEvents()
         For Each info As ElevenPartRecord In cityList
             Dim row As New FieldRow(20, False)
             row.AppendText = info.Label
@@ -1887,8 +1887,8 @@ Public Class KingdomState
             row.AppendText = CStr(info.Value8) & "%"
             row.AppendText = CStr(info.Value9) & "%"
             row.AppendText = CStr(info.Value10) & "%"
-            row.AppendText = CStr([Shared].Stats.GetCargoAmount(info.Value1, LabelTables.CargoKind.Import))
-            row.AppendText = CStr([Shared].Stats.GetCargoAmount(info.Value1, LabelTables.CargoKind.Export))
+            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Import))
+            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Export))
             row.AppendText = CStr(GetCityRisk(info.Value1))
             row.AppendText = CStr(GetCityRecovery(info.Value1))
             row.AppendText = CStr(GetCityEventCount(info.Value1))
@@ -1945,7 +1945,7 @@ Public Class KingdomState
     '職種を決定する
     Public Function RollResourceKind(ByVal cityId As Integer) As LabelTables.Occupation
         Dim kind As LabelTables.Occupation
-        Dim info As ElevenPartRecord = [Shared].Events.GetCity(cityId)
+        Dim info As ElevenPartRecord = [Shared].Events.FindEvent(cityId)
         Dim dice As Integer = MiscTools.NextRandom(1, 100)
         If info.Value7 >= dice Then
             kind = LabelTables.Occupation.Noble
@@ -1961,7 +1961,7 @@ Public Class KingdomState
 
     '階級を決定する
     Public Function RollTerrainKind(ByVal cityId As Integer) As LabelTables.ClassTier
-        Dim info As ElevenPartRecord = [Shared].Events.GetCity(cityId)
+        Dim info As ElevenPartRecord = [Shared].Events.FindEvent(cityId)
         Dim tier As LabelTables.ClassTier
         Dim dice As Integer = MiscTools.NextRandom(1, 100)
         Dim cityTier As LabelTables.ClassTier = CType(info.Value6, LabelTables.ClassTier)
@@ -1998,7 +1998,7 @@ Public Class KingdomState
     '観光客を生成する
     Public Function GenerateVisitors() As Collection
         Dim visitors As New Collection()
-        Dim cityList As Collection = [Shared].Events.GetCities()
+        Dim cityList As Collection = [Shared].Events.GetEvents()
         Dim bonusCount As Integer = 1
         For Each info As ElevenPartRecord In cityList
             With info
@@ -2050,7 +2050,7 @@ Public Class KingdomState
                 Dim kind As LabelTables.Occupation = CType(kindIndex, LabelTables.Occupation)
                 For Each city As StatBlock In cities
                     If GetCityScore(city.Slot0) > 0 Then
-                        Dim cityInfo As ElevenPartRecord = [Shared].Events.GetCity(city.Slot0)
+                        Dim cityInfo As ElevenPartRecord = [Shared].Events.FindEvent(city.Slot0)
                         Dim chance As Integer = 10 + MiscTools.NextRandom(1, 20)
                         Select Case kind
                             Case LabelTables.Occupation.Noble
@@ -2134,7 +2134,7 @@ Public Class KingdomState
                             reached = True
                         End If
                     Case "観光客設定"
-                        If GetTotalScore() >= 10 AndAlso [Shared].Stats.IsCategoryDiscovered(LabelTables.GoodsCategory.Carriage) Then
+                        If GetTotalScore() >= 10 AndAlso [Shared].Stats.HasAvailableType(LabelTables.GoodsCategory.Carriage) Then
                             reached = True
                         End If
                     Case "観光施設制限"
@@ -2147,11 +2147,11 @@ Public Class KingdomState
                             reached = True
                         End If
                     Case "食堂制限"
-                        If [Shared].Stats.IsCategoryDiscovered(LabelTables.GoodsCategory.Dish) OrElse [Shared].Stats.IsCategoryDiscovered(LabelTables.GoodsCategory.Sweets) Then
+                        If [Shared].Stats.HasAvailableType(LabelTables.GoodsCategory.Dish) OrElse [Shared].Stats.HasAvailableType(LabelTables.GoodsCategory.Sweets) Then
                             reached = True
                         End If
                     Case "酒場制限"
-                        If [Shared].Stats.IsCategoryDiscovered(LabelTables.GoodsCategory.Liquor) Then
+                        If [Shared].Stats.HasAvailableType(LabelTables.GoodsCategory.Liquor) Then
                             reached = True
                         End If
                     Case "貴族施設制限"
@@ -2160,13 +2160,13 @@ Public Class KingdomState
                         End If
                     Case "工房制限"
                         For i As Integer = 8 To 12
-                            If [Shared].Stats.IsCategoryDiscovered(CType(i, LabelTables.GoodsCategory)) Then
+                            If [Shared].Stats.HasAvailableType(CType(i, LabelTables.GoodsCategory)) Then
                                 reached = True
                                 Exit For
                             End If
                         Next
                     Case "食品加工場制限"
-                        If [Shared].Stats.IsCategoryDiscovered(LabelTables.GoodsCategory.ProcessedFood) Then
+                        If [Shared].Stats.HasAvailableType(LabelTables.GoodsCategory.ProcessedFood) Then
                             reached = True
                         End If
                     Case "王国ポイント"
@@ -2174,7 +2174,7 @@ Public Class KingdomState
                             reached = True
                         End If
                     Case "改善"
-                        If [Shared].Kingdom.HasImprovement() Then
+                        If [Shared].Kingdom.HasUnstaffedSite() Then
                             reached = True
                         End If
                     Case "ユニット"
@@ -2184,7 +2184,7 @@ Public Class KingdomState
                     Case "建物"
                         reached = True
                     Case "宝珠"
-                        If [Shared].Player.Renown > 0 OrElse Me(LabelTables.RewardKind.OrbAid) > 0 OrElse [Shared].Military.HasOrb() Then
+                        If [Shared].Player.Renown > 0 OrElse Me(LabelTables.RewardKind.OrbAid) > 0 OrElse [Shared].Military.HasAnyExtraStat() Then
                             reached = True
                         End If
                     Case "観光客"
@@ -2196,11 +2196,11 @@ Public Class KingdomState
                             reached = True
                         End If
                     Case "タイル探索完了"
-                        If [Shared].Kingdom.IsFullyExplored() Then
+                        If [Shared].Kingdom.AllExplored() Then
                             reached = True
                         End If
                     Case "レシピコンプリート"
-                        If [Shared].Stats.AreAllRecipesDiscovered() Then
+                        If [Shared].Stats.AllUnlocked() Then
                             reached = True
                         End If
                     Case "パーフェクト馬車馬"
@@ -2208,19 +2208,19 @@ Public Class KingdomState
                             reached = True
                         End If
                     Case "迷宮"
-                        If [Shared].Military.HasFoundLabyrinth() Then
+                        If [Shared].Military.AnyMemberInRange() Then
                             reached = True
                         End If
                     Case "財宝コンプリート"
-                        If [Shared].Military.HasAllTreasures() Then
+                        If [Shared].Military.HasAllTreasuresCollected() Then
                             reached = True
                         End If
                     Case "財宝"
-                        If [Shared].Military.GetTreasureCount() > 0 Then
+                        If [Shared].Military.CountCollectedTreasures() > 0 Then
                             reached = True
                         End If
                     Case "馬車馬"
-                        If [Shared].Military.HasCaughtHorse() Then
+                        If [Shared].Military.AnyMemberHasPending() Then
                             reached = True
                         End If
                     Case "馬車馬2"
@@ -2236,19 +2236,19 @@ Public Class KingdomState
                             reached = True
                         End If
                     Case "錬金釜制限"
-                        If [Shared].Military.HasTreasure(29) Then
+                        If [Shared].Military.IsTreasureCollected(29) Then
                             reached = True
                         End If
                     Case "プラント制限"
-                        If [Shared].Stats.IsRecipeDiscovered(558) AndAlso [Shared].Stats.IsRecipeDiscovered(560) AndAlso [Shared].Stats.IsRecipeDiscovered(521) Then
+                        If [Shared].Stats.IsAvailable(558) AndAlso [Shared].Stats.IsAvailable(560) AndAlso [Shared].Stats.IsAvailable(521) Then
                             reached = True
                         End If
                     Case "ユニットスキル"
-                        If [Shared].Military.GetUnitSkillCount() > 0 Then
+                        If [Shared].Military.GetSkillTotal() > 0 Then
                             reached = True
                         End If
                     Case "ユニットスキルコンプリート"
-                        If [Shared].Military.HasAllUnitSkills() Then
+                        If [Shared].Military.HasAllRequiredSkills() Then
                             reached = True
                         End If
                     Case "条例"

@@ -780,7 +780,7 @@ Partial Public Class LabelTables
   End Function
 
   ''' <summary>
-  ''' All 18 keys from 0 to 17 are covered.
+  ''' All 20 keys from 0 to 19 are covered.
   ''' </summary>
   Public Function GetStatKeyLabel(ByVal e As StatKey) As String
     Dim g As String = ""
@@ -803,6 +803,8 @@ Partial Public Class LabelTables
       Case StatKey.WipeoutCount : g = "全滅回数"
       Case StatKey.Hunger : g = "空腹"
       Case StatKey.BlockSneakAttack : g = "ブロック不意打ち"
+      Case StatKey.RecruitedAttack : g = "雇用時攻撃力"
+      Case StatKey.CriticalHits : g = "必殺"
     End Select
     Return g
   End Function

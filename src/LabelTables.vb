@@ -1,10 +1,11 @@
 Option Strict On
 Partial Public Class LabelTables
   ''' <summary>
-  ''' Codes run 1 to 14. The default value 0 is not a trap, so GetTrapKindLabel returns an empty
-  ''' string for it.
+  ''' Codes run 1 to 14. The default value 0, None, is not a trap, so GetTrapKindLabel returns an
+  ''' empty string for it.
   ''' </summary>
   Public Enum TrapKind As Integer
+    None = 0
     Rockfall = 1
     BigRockfall = 2
     Confusion = 3
@@ -53,8 +54,8 @@ Partial Public Class LabelTables
   End Enum
 
   ''' <summary>
-  ''' Keys run from 0 to 17 with no gaps, so a zero-based array of 18 slots has room for one total
-  ''' per key.
+  ''' Keys run from 0 to 19 with no gaps, so PartyState's 20 counters hold one total per key. A
+  ''' key of 20 or more would need more counters there.
   ''' </summary>
   Public Enum StatKey As Integer '数値集計イベント項目
     DamageDealt = 0
@@ -75,5 +76,7 @@ Partial Public Class LabelTables
     WipeoutCount = 15
     Hunger = 16
     BlockSneakAttack = 17
+    RecruitedAttack = 18 '雇用時攻撃力
+    CriticalHits = 19 '必殺
   End Enum
 End Class

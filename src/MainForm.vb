@@ -120,7 +120,7 @@ Public Class MainForm
         fTitle = New TitleMenu(Me, False, True, CInt([Shared].Config("bgm")), CInt([Shared].Config("se")), Color.Black, Color.Red)
         If aaa Then
             Call fTitle.SetProgress("ゲームデータ読み込み")
-            Call [Shared].Events.LoadData("体験版　僕は王国行政官プラス")
+            Call [Shared].Events.LoadGameData("体験版　僕は王国行政官プラス")
 
         End If
 
@@ -147,7 +147,7 @@ Public Class MainForm
         ' The colour-depth check outranks a load failure. A non-32-bit screen always gets its own
         ' message and closes, whatever aaa is.
         If aaa AndAlso Screen.PrimaryScreen.BitsPerPixel = 32 Then
-            Call [Shared].Sounds.PlayBgm("街")
+            Call [Shared].Sounds.PlayTrack("街")
             Call fTitle.ShowMenu()
 
         ElseIf Screen.PrimaryScreen.BitsPerPixel <> 32 Then
@@ -195,7 +195,7 @@ Public Class MainForm
 
 
     Private Sub cMain_Finished() Handles cMain.Finished
-        Call [Shared].Sounds.PlayBgm("街")
+        Call [Shared].Sounds.PlayTrack("街")
         Call fTitle.ShowMenu()
     End Sub
     Private Sub cMain_Saved() Handles cMain.Saved

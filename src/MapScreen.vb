@@ -12,13 +12,13 @@ Public Class MapScreen
     ''' short of x = 1280. With 7 columns mapLeft is 280 and the last tile ends at 1250. The
     ''' left-side controls are sized from mapLeft - 50, so changing this resizes them too.
     ''' </summary>
-    Private mapLeft As Integer = 1280 - 140 * [Shared].Events.bqp() - 20
+    Private mapLeft As Integer = 1280 - 140 * [Shared].Events.ReadCounter3() - 20
     ''' <summary>
     ''' VB sizes this array to bqo*bqp + 1 elements. Index 0 is never laid out or drawn, so tile
     ''' numbers start at 1 and 0 means no tile in selectedTile and in the hover search. bqo and bqp
     ''' are called during field initialisation, so they must be ready before the constructor runs.
     ''' </summary>
-    Private tilePositions([Shared].Events.bqo() * [Shared].Events.bqp()) As Point
+    Private tilePositions([Shared].Events.ReadCounter2() * [Shared].Events.ReadCounter3()) As Point
     Private selectedTile As Integer = 0 '選択エリア
     Private isLeftDragging As Boolean = False '左ドラック中
     Private dragStart As New Point(0, 0)
@@ -61,7 +61,7 @@ Public Class MapScreen
                 Select Case e.KeyCode
                     Case Keys.Space, Keys.N
                         Dim tile As Integer = 0
-                        Dim area As Integer = [Shared].Military.bji(tile)
+                        Dim area As Integer = [Shared].Military.SelectActiveUnit(tile)
                         ' An area of 0 or less closes the screen instead of switching.
                         If area > 0 Then
                             EnterArea(area, tile)
@@ -69,7 +69,7 @@ Public Class MapScreen
                             HideScreen()
                         End If
                     Case Keys.B
-                        Dim unitTile As Integer = [Shared].Military.bjl([Shared].Kingdom.CurrentMapId)
+                        Dim unitTile As Integer = [Shared].Military.GetUnitIdByLine([Shared].Kingdom.CurrentMapId)
                         If unitTile > 0 Then
                             MoveCursorToTile(unitTile)
                         End If
@@ -100,7 +100,7 @@ Public Class MapScreen
                             HideScreen()
                         End If
                     Case Keys.V
-                        Dim eventId As Integer = [Shared].Military.ibg
+                        Dim eventId As Integer = [Shared].Military.CurrentUnitId
                         If eventId > 0 Then
                             Dim ctlrow As Integer
                             Dim ctlcol As Integer
@@ -129,7 +129,7 @@ Public Class MapScreen
     End Sub
     Private Sub DrawMap()
         Using gr As Graphics = Graphics.FromImage(Disp.Image)
-            Dim map2 As CharacterRecord = [Shared].Events.btp([Shared].Kingdom.CurrentMapId)
+            Dim map2 As CharacterRecord = [Shared].Events.FindUnit([Shared].Kingdom.CurrentMapId)
             ' The terrain image is cropped to the size of Disp, not scaled.
             gr.DrawImage([Shared].Images.Get([Shared].Catalog.GetTerrainLabel(map2.Speed)), 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
             Dim isc1 As Integer = [Shared].Population.egr(LabelTables.BuildingType.Workshop)
@@ -151,7 +151,7 @@ Public Class MapScreen
                     If .Stat05 > 0 Then
                         ' taipu is only read for tiles with Stat05 above zero, and the dungeon
                         ' block below needs its Value1 to be 7.
-                        Dim taipu As SextetRecord = [Shared].Events.btw(.Stat05)
+                        Dim taipu As SextetRecord = [Shared].Events.FindMap(.Stat05)
                         If taipu.Value3 > 0 Then
                             Dim str As String = [Shared].Satisfaction.eoi(.Stat01) & "/" & taipu.Value3
                             MiscTools.DrawTextWithOutline(gr, str, UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 20, tilePositions(ctlcnt).Y + 56, 60, 25, Color.SlateBlue, Color.Yellow, StringAlignment.Near, StringAlignment.Near)
@@ -174,33 +174,33 @@ Public Class MapScreen
                             gr.DrawImage([Shared].Images.Get("枠空欄"), tilePositions(ctlcnt).X + 0, tilePositions(ctlcnt).Y + 0, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
                             ' This is the same bli lookup on Stat16/Stat15 that ExploreDungeon and
                             ' the capture policy action use.
-                            Dim dungeonId As Integer = [Shared].Military.bli(.Stat02, .Stat16, .Stat15)
+                            Dim dungeonId As Integer = [Shared].Military.FindMemberId(.Stat02, .Stat16, .Stat15)
                             If dungeonId > 0 Then
-                                Dim monster As SextetNamedRecord = [Shared].Events.btq(dungeonId)
-                                If [Shared].Military.bmb(monster.Value4) Then
+                                Dim monster As SextetNamedRecord = [Shared].Events.FindTerrain(dungeonId)
+                                If [Shared].Military.IsTreasureCollected(monster.Value4) Then
                                     gr.DrawImage([Shared].Images.Get("ti" & monster.Value4.ToString("000")), tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                                 End If
                                 MiscTools.DrawTextWithOutline(gr, monster.Label, UiFonts.UiFont12, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, 124, 25, Color.Cyan, Color.Black, StringAlignment.Center, StringAlignment.Near)
                                 gr.DrawImage([Shared].Images.Get("探検アイコン"), tilePositions(ctlcnt).X + 0, tilePositions(ctlcnt).Y + 56, New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
-                                MiscTools.DrawTextWithOutline(gr, [Shared].Military.blq(dungeonId), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 20, tilePositions(ctlcnt).Y + 56, 60, 25, Color.Blue, Color.LightSteelBlue, StringAlignment.Near, StringAlignment.Near)
+                                MiscTools.DrawTextWithOutline(gr, [Shared].Military.GetMemberFatigue(dungeonId), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 20, tilePositions(ctlcnt).Y + 56, 60, 25, Color.Blue, Color.LightSteelBlue, StringAlignment.Near, StringAlignment.Near)
                                 gr.DrawImage([Shared].Images.Get("モンスター遭遇率"), tilePositions(ctlcnt).X + 2, tilePositions(ctlcnt).Y + 76, New Rectangle(0, 0, 18, 18), GraphicsUnit.Pixel)
-                                MiscTools.DrawTextWithOutline(gr, [Shared].Military.bla(monster.Value1), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 20, tilePositions(ctlcnt).Y + 76, 60, 25, Color.SlateBlue, Color.Yellow, StringAlignment.Near, StringAlignment.Near)
-                                MiscTools.DrawTextWithOutline(gr, [Shared].Military.blr(dungeonId), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, 50, 50, Color.LimeGreen, Color.White, StringAlignment.Near, StringAlignment.Far)
-                                MiscTools.DrawTextWithOutline(gr, [Shared].Military.bna(dungeonId), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, 50, 50, Color.OrangeRed, Color.White, StringAlignment.Near, StringAlignment.Near)
+                                MiscTools.DrawTextWithOutline(gr, [Shared].Military.GetMemberRank(monster.Value1), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 20, tilePositions(ctlcnt).Y + 76, 60, 25, Color.SlateBlue, Color.Yellow, StringAlignment.Near, StringAlignment.Near)
+                                MiscTools.DrawTextWithOutline(gr, [Shared].Military.GetMemberInjury(dungeonId), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, 50, 50, Color.LimeGreen, Color.White, StringAlignment.Near, StringAlignment.Far)
+                                MiscTools.DrawTextWithOutline(gr, [Shared].Military.GetMemberLimit(dungeonId), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, 50, 50, Color.OrangeRed, Color.White, StringAlignment.Near, StringAlignment.Near)
                                 ' blj must return 0, 1 or 2, because the value indexes
                                 ' capturePolicyNames directly.
-                                MiscTools.DrawTextWithOutline(gr, "方針:" & capturePolicyNames([Shared].Military.blj(dungeonId)), UiFonts.UiFont9, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 20, 127, 20, Color.Black, Color.YellowGreen, StringAlignment.Far, StringAlignment.Far)
+                                MiscTools.DrawTextWithOutline(gr, "方針:" & capturePolicyNames([Shared].Military.GetMemberKind(dungeonId)), UiFonts.UiFont9, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 20, 127, 20, Color.Black, Color.YellowGreen, StringAlignment.Far, StringAlignment.Far)
                             End If
                         End If
                     End If
 
                     If .Stat12 > 0 Then '　ユニット
                         Dim t As Integer = 100
-                        Dim unittype As LabelTables.ActionState = [Shared].Military.bkh(.Stat12)
+                        Dim unittype As LabelTables.ActionState = [Shared].Military.GetUnitState(.Stat12)
                         Dim file As String = ""
                         Select Case unittype
                             Case LabelTables.ActionState.Active
-                                If [Shared].Military.bki(.Stat12) > 0 Then
+                                If [Shared].Military.GetUnitHp(.Stat12) > 0 Then
                                     file = "兵士_5"
                                 Else
                                     file = "兵士_7"
@@ -263,12 +263,12 @@ Public Class MapScreen
                     Dim isc2 As String = ""
                     If .Stat23 > 0 Then
                         gr.DrawImage([Shared].Images.Get("枠特産品"), tilePositions(ctlcnt).X + 0, tilePositions(ctlcnt).Y + 0, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                        gr.DrawImage([Shared].Images.Get([Shared].Stats.exy(.Stat23)), tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                        gr.DrawImage([Shared].Images.Get([Shared].Stats.FormatCode(.Stat23)), tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                         If .Stat22 > 0 Then
                             MiscTools.DrawTextWithOutline(gr, .Stat22, UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, 50, 50, Color.Red, Color.Orange, StringAlignment.Near, StringAlignment.Near)
                         End If
 
-                        Dim tokusan As OctetRecord = [Shared].Events.btu(.Stat23)
+                        Dim tokusan As OctetRecord = [Shared].Events.FindSkill(.Stat23)
                         If tokusan.Value6 > 0 Then
                             isc2 = tokusan.Value6
                             If isc1 > 0 Then
@@ -290,8 +290,8 @@ Public Class MapScreen
                     End If
                     If .Stat08 > 0 AndAlso .Stat04 >= 40 Then
                         gr.DrawImage([Shared].Images.Get("枠船アイテム"), tilePositions(ctlcnt).X + 130 - 56, tilePositions(ctlcnt).Y + 0, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                        gr.DrawImage([Shared].Images.Get([Shared].Stats.exy(.Stat08)), tilePositions(ctlcnt).X + 130 - 56 + 3, tilePositions(ctlcnt).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
-                        Dim mybottle As QuadRecord = [Shared].Events.btv(.Stat08)
+                        gr.DrawImage([Shared].Images.Get([Shared].Stats.FormatCode(.Stat08)), tilePositions(ctlcnt).X + 130 - 56 + 3, tilePositions(ctlcnt).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                        Dim mybottle As QuadRecord = [Shared].Events.FindScenario(.Stat08)
                         If mybottle.Value4 > 0 Then
                             isc2 = mybottle.Value4
                             MiscTools.DrawTextWithOutline(gr, isc2, UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 130 - 56 + 3, tilePositions(ctlcnt).Y + 3, 50, 50, Color.LimeGreen, Color.Green, StringAlignment.Far, StringAlignment.Far)
@@ -301,9 +301,9 @@ Public Class MapScreen
                     ' top-left corner.
                     If .Stat05 = 10 Then 　'準都市
                         gr.DrawImage([Shared].Images.Get("枠特産品"), tilePositions(ctlcnt).X + 0, tilePositions(ctlcnt).Y + 0, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                        gr.DrawImage([Shared].Images.Get([Shared].Stats.exy(88)), tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                        gr.DrawImage([Shared].Images.Get([Shared].Stats.FormatCode(88)), tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                     End If
-                    If [Shared].Stats.ezu(.Stat01) Then '　長期契約
+                    If [Shared].Stats.HasTask(.Stat01) Then '　長期契約
                         Dim e As Integer = tilePositions(ctlcnt).X + 3
                         Dim f As Integer = tilePositions(ctlcnt).Y + 3
                         ' Contract text moves 74 px right only on tiles without goods whose Stat05
@@ -315,7 +315,7 @@ Public Class MapScreen
                                     e += 74
                             End Select
                         End If
-                        MiscTools.DrawTextWithOutline(gr, [Shared].Stats.ezy(.Stat01), UiFonts.UiFont14, 2, e, f, 50, 50, Color.Blue, Color.Cyan, StringAlignment.Far, StringAlignment.Near)
+                        MiscTools.DrawTextWithOutline(gr, [Shared].Stats.GetRemaining(.Stat01), UiFonts.UiFont14, 2, e, f, 50, 50, Color.Blue, Color.Cyan, StringAlignment.Far, StringAlignment.Near)
                     End If
                     If .Stat04 >= 40 Then
                         Dim y As Integer = tilePositions(ctlcnt).Y + 120 - 27
@@ -430,19 +430,19 @@ Public Class MapScreen
                     ' at (0,0), so the tip's location is also its position in Disp.Image.
                     gr.DrawImage(Disp.Image, 0, 0, New Rectangle(pbUnitTips.Left, pbUnitTips.Top, pbUnitTips.Width, pbUnitTips.Height), GraphicsUnit.Pixel)
 
-                    Dim unit As SettingsRecord = [Shared].Military.bjy(.Stat12)
+                    Dim unit As SettingsRecord = [Shared].Military.FindUnit(.Stat12)
                     Dim last As String = " /行動中"
                     MiscTools.DrawTintedRectangle(gr, New Point(0, 0), pbUnitTips.Size, Color.Black, 50)
                     Dim yayoi As String = "行動力 " & unit.Channel4
                     If 3 = unit.Channel11 Then last = " /休息中"
                     MiscTools.DrawStringSmooth(gr, "ユニット" & unit.Channel0 & last, UiFonts.UiFont14, New RectangleF(0, 0, pbUnitTips.Width, 20), Color.White, StringAlignment.Center, StringAlignment.Center, False)
                     MiscTools.DrawStringSmooth(gr, yayoi, UiFonts.UiFont12, New RectangleF(0, 30, pbUnitTips.Width, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
-                    Dim mybusho As NamedScoreRecord = [Shared].Events.bue(unit.Channel1)
+                    Dim mybusho As NamedScoreRecord = [Shared].Events.FindWeapon(unit.Channel1)
                     MiscTools.DrawStringSmooth(gr, mybusho.Label & " Lv" & unit.Channel18, UiFonts.UiFont12, New RectangleF(100, 30, pbUnitTips.Width, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
                     ' Food use per step is lowered by the FoodSaving trait and never drops below
                     ' 1. ScoreValue2 = 2 with a trait of 4 gives 2+1-4 = -1, which is shown as 1.
-                    Dim step1 As Integer = mybusho.ScoreValue2 + 1 - [Shared].Military.bmv(unit.Channel0, LabelTables.Trait.FoodSaving)
+                    Dim step1 As Integer = mybusho.ScoreValue2 + 1 - [Shared].Military.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.FoodConsumptionDown)
                     If step1 < 1 Then
                         step1 = 1
                     End If
@@ -453,13 +453,13 @@ Public Class MapScreen
                     End If
                     MiscTools.DrawStringSmooth(gr, "探索 " & unit.Channel6, UiFonts.UiFont12, New RectangleF(0, 70, pbUnitTips.Width, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
                     Dim waru As String = ""
-                    If [Shared].Military.bmv(.Stat12, LabelTables.Trait.StealthBonus) > 0 Then
-                        waru = "+" & [Shared].Military.bmv(.Stat12, LabelTables.Trait.StealthBonus)
+                    If [Shared].Military.CalcEquipmentBonus(.Stat12, LabelTables.Trait.EncounterDown) > 0 Then
+                        waru = "+" & [Shared].Military.CalcEquipmentBonus(.Stat12, LabelTables.Trait.EncounterDown)
                     End If
                     MiscTools.DrawStringSmooth(gr, "隠密 " & unit.Channel7 & waru, UiFonts.UiFont12, New RectangleF(0, 90, pbUnitTips.Width, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
-                    MiscTools.DrawStringSmooth(gr, "資源 " & unit.Channel16 & "/" & [Shared].Military.bjr(unit.Channel1) + [Shared].Military.bmv(unit.Channel0, LabelTables.Trait.CarryCapacity), UiFonts.UiFont12, New RectangleF(0, 110, pbUnitTips.Width, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+                    MiscTools.DrawStringSmooth(gr, "資源 " & unit.Channel16 & "/" & [Shared].Military.GetUnitCapacity(unit.Channel1) + [Shared].Military.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.Strength), UiFonts.UiFont12, New RectangleF(0, 110, pbUnitTips.Width, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
-                    Dim hhh As Collection = [Shared].Military.bju(.Stat12)
+                    Dim hhh As Collection = [Shared].Military.GetUnitsByGroup(.Stat12)
                     For Each rr As ExtendedRecord In hhh
                         Dim ss As String = ""
                         ' The ratio is computed in Double, so a zero Balance yields Infinity or
@@ -480,7 +480,7 @@ Public Class MapScreen
                     ' column at x = 250.
                     For ctlcnt As Integer = 0 To 5
                         If unit(ctlcnt) > 0 Then
-                            Dim monster As LabeledPairRecord = [Shared].Events.__(unit(ctlcnt))
+                            Dim monster As LabeledPairRecord = [Shared].Events.FindChapter(unit(ctlcnt))
                             MiscTools.DrawStringSmooth(gr, monster.Label, UiFonts.UiFont12, New RectangleF(250, (30 + ctlcnt * 20), pbUnitTips.Width, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
                         End If
                     Next
@@ -568,7 +568,7 @@ Public Class MapScreen
             ' Tiles are numbered row by row from 1, with bqp tiles per row. Each tile is 130 by
             ' 120 with a 10 px gap, so the pitch is 140 across and 130 down. For rows of 7, tile 9
             ' is column 1, row 1, at (mapLeft + 140, 190).
-            tilePositions(ctlcnt) = New Point(mapLeft + ((ctlcnt - 1) Mod [Shared].Events.bqp()) * 130 + 10 * ((ctlcnt - 1) Mod [Shared].Events.bqp()), 60 + ((ctlcnt - 1) \ [Shared].Events.bqp()) * 120 + ((ctlcnt - 1) \ [Shared].Events.bqp()) * 10)
+            tilePositions(ctlcnt) = New Point(mapLeft + ((ctlcnt - 1) Mod [Shared].Events.ReadCounter3()) * 130 + 10 * ((ctlcnt - 1) Mod [Shared].Events.ReadCounter3()), 60 + ((ctlcnt - 1) \ [Shared].Events.ReadCounter3()) * 120 + ((ctlcnt - 1) \ [Shared].Events.ReadCounter3()) * 10)
         Next
         Dim btm1(moveIcons.Count - 1) As Bitmap
         For sb As Integer = 0 To moveIcons.Count - 1
@@ -831,7 +831,7 @@ Public Class MapScreen
         Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, xx)
         With map
             If .Stat12 > 0 Then
-                If [Shared].Military.bkh(.Stat12) = LabelTables.ActionState.Active Then
+                If [Shared].Military.GetUnitState(.Stat12) = LabelTables.ActionState.Active Then
                     For ctlcnt As Integer = 0 To 3
                         If [Shared].Kingdom.CanUpgradeInDirection(map, ctlcnt) = True Then
                             ' The loop index is used as the direction value and as the moveIcons
@@ -917,7 +917,7 @@ Public Class MapScreen
                     ' On tiles with Stat05 = 7, Produce sets the dungeon's capture policy. When no
                     ' dungeon is found, the coordinates are logged and nothing changes.
                     If map.Stat05 = 7 Then
-                        Dim dungeonId As Integer = [Shared].Military.bli(map.Stat02, map.Stat16, map.Stat15)
+                        Dim dungeonId As Integer = [Shared].Military.FindMemberId(map.Stat02, map.Stat16, map.Stat15)
                         If dungeonId > 0 Then
                             SelectCapturePolicy(dungeonId)
                         Else
@@ -929,9 +929,9 @@ Public Class MapScreen
                 Case LabelTables.UnitAction.Logging
                     Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     Dim y As Integer = [Shared].Kingdom.GetCompletionCost([Shared].Kingdom.CurrentMapId, selectedTile)
-                    ' The logging cost is checked against Player.ina before any prompt, and a
+                    ' The logging cost is checked against Player.Funds before any prompt, and a
                     ' shortfall only shows a message.
-                    If y > [Shared].Player.ina Then
+                    If y > [Shared].Player.Funds Then
                         ShowMessage("伐採費用" & y & "が必要です")
                         Exit Select
                     End If
@@ -960,7 +960,7 @@ Public Class MapScreen
                     Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     ' A tile under a long-term contract has its contract released instead of being
                     ' demolished.
-                    If [Shared].Stats.ezu(map.Stat01) = False Then
+                    If [Shared].Stats.HasTask(map.Stat01) = False Then
                         Select Case ShowMessage([Shared].Kingdom.GetDismantleMessage([Shared].Kingdom.CurrentMapId, selectedTile), True)
                             Case Windows.Forms.DialogResult.OK
                                 [Shared].Kingdom.Dismantle(click)
@@ -971,7 +971,7 @@ Public Class MapScreen
                     Else
                         Select Case ShowMessage("長期契約を解除しますか" & vbCrLf & "命令書を一枚消費します", True)
                             Case Windows.Forms.DialogResult.OK
-                                [Shared].Stats.ezw(map.Stat01)
+                                [Shared].Stats.RemoveTask(map.Stat01)
                                 bubun = True
                             Case Else
                                 Exit Select
@@ -983,7 +983,7 @@ Public Class MapScreen
                         Select Case ShowMessage(naiyou, True)
                             Case Windows.Forms.DialogResult.OK
                                 [Shared].Kingdom.Repair([Shared].Kingdom.CurrentMapId, click)
-                                [Shared].Sounds.sf("建設")
+                                [Shared].Sounds.PlayTrack("建設")
                                 bubun = True
                             Case Else
                                 Exit Select
@@ -1005,8 +1005,8 @@ Public Class MapScreen
                         bb = True
                     End If
                     If bb Then
-                        [Shared].Military.bkg([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.Resting)
-                        [Shared].Military.bkj([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click))
+                        [Shared].Military.SetUnitState([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.Resting)
+                        [Shared].Military.MarkUnitChanged([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click))
                         bubun = True
                     Else
                         Exit Select
@@ -1023,8 +1023,8 @@ Public Class MapScreen
                         bb = True
                     End If
                     If bb Then
-                        [Shared].Military.bkg([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.Returning)
-                        [Shared].Military.bkj([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click))
+                        [Shared].Military.SetUnitState([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.Returning)
+                        [Shared].Military.MarkUnitChanged([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click))
                         [Shared].Kingdom.SetPlotLevel([Shared].Kingdom.CurrentMapId, click, 0)
                         bubun = True
                     Else
@@ -1095,16 +1095,16 @@ Public Class MapScreen
     End Sub
 
     Private Sub Explore(tt As LabelTables.UnitAction, map As PlayerStatus, Optional nana As Boolean = False, Optional bbb As Integer = 1)
-        Dim hajime As Collection = [Shared].Military.bju([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
-        Dim ginza As SettingsRecord = [Shared].Military.bjy([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
-        [Shared].Military.bjk(map.Stat12)
+        Dim hajime As Collection = [Shared].Military.GetUnitsByGroup([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
+        Dim ginza As SettingsRecord = [Shared].Military.FindUnit([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
+        [Shared].Military.SetCurrentUnitId(map.Stat12)
         ' Channel12 is multiplied by the repeat count, so a double exploration doubles it. A
         ' starving unit (Channel17 above zero) gets 2 whatever the count and is counted under
         ' StarvingExploration.
-        ginza.Channel12 = [Shared].Military.bky(map.Stat02, ginza.Channel6, nana) * bbb
+        ginza.Channel12 = [Shared].Military.CalcPersonCapacity(map.Stat02, ginza.Channel6, nana) * bbb
         If ginza.Channel17 > 0 Then
             ginza.Channel12 = 2
-            [Shared].Military.AddStatistic(LabelTables.StatKey.StarvingExploration, 1)
+            [Shared].Military.AddParameter(LabelTables.StatKey.Hunger, 1)
         End If
         Dim rena As String = [Shared].Kingdom.GetLandName([Shared].Kingdom.CurrentMapId, map.Stat03)
         Dim sand1 As Integer = [Shared].Kingdom.GetRemainingCapacity(map.Stat02, map.Stat03)
@@ -1116,18 +1116,18 @@ Public Class MapScreen
         ' name becomes "迷宮".
         If nana = False Then
             rrr = [Shared].Kingdom.CurrentMapId
-            [Shared].Military.AddStatistic(LabelTables.StatKey.AreaExploration, 1)
+            [Shared].Military.AddParameter(LabelTables.StatKey.ExploreCount, 1)
         Else
-            rrr = [Shared].Military.bli([Shared].Kingdom.CurrentMapId, map.Stat16, map.Stat15)
-            [Shared].Military.bln(rrr)
+            rrr = [Shared].Military.FindMemberId([Shared].Kingdom.CurrentMapId, map.Stat16, map.Stat15)
+            [Shared].Military.IncrementMemberRetry(rrr)
             rena = "迷宮"
             fuyana = MapScreen2.EncounterMode.Dungeon
-            sand1 = [Shared].Military.bla(rrr)
+            sand1 = [Shared].Military.GetMemberRank(rrr)
         End If
 
         Dim kainou As EightFieldRecord = fSearch.gpl(rrr, fuyana, ginza, hajime, rena, sand1, map.Stat03)
 
-        [Shared].Sounds.sf("エリア")
+        [Shared].Sounds.PlayTrack("エリア")
         ' A set Flag is the defeat path. It is counted under StatKey.Defeat and the tile's unit
         ' slot is cleared to 0.
         If kainou.Flag = False Then
@@ -1143,24 +1143,24 @@ Public Class MapScreen
             ginza.IncrementChannel16(kainou.Field5)
             ' The cap is the same bjr plus CarryCapacity sum the unit tip shows after Channel16,
             ' so collected resources never exceed the displayed limit.
-            If [Shared].Military.bjr(ginza.Channel1) + [Shared].Military.bmv(ginza.Channel0, LabelTables.Trait.CarryCapacity) < ginza.Channel16 Then ginza.Channel16 = [Shared].Military.bjr(ginza.Channel1) + [Shared].Military.bmv(ginza.Channel0, LabelTables.Trait.CarryCapacity)
+            If [Shared].Military.GetUnitCapacity(ginza.Channel1) + [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.Strength) < ginza.Channel16 Then ginza.Channel16 = [Shared].Military.GetUnitCapacity(ginza.Channel1) + [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.Strength)
 
             ' The charge grows with both the area value and the repeat count. With GetRegionDifficulty returning
             ' 3, a single run gives 2*3*1+1-1 = 6 and a double run gives 2*3*2+2-1 = 13. A dungeon
             ' run adds bbb more, giving 7 and 15.
             Dim qw As Integer = 2 * [Shared].Kingdom.GetRegionDifficulty(map.Stat02) * bbb + bbb - 1
             If fuyana = MapScreen2.EncounterMode.Dungeon Then qw += bbb
-            [Shared].Military.bkv(ginza.Channel0, qw, bbb)
+            [Shared].Military.AddLineExp(ginza.Channel0, qw, bbb)
 
-            ginza.DecrementChannel4([Shared].Military.bkk(tt, map.Stat07, map.Stat17, map.Stat02))
+            ginza.DecrementChannel4([Shared].Military.CalcSkillPower(tt, map.Stat07, map.Stat17, map.Stat02))
             ' The EncounterReduction trait is multiplied by the repeat count. It is applied to the
             ' area through AddPlotProgress or to the dungeon through blb, matching what rrr holds.
-            Dim hisa As Integer = [Shared].Military.bmv(ginza.Channel0, LabelTables.Trait.EncounterReduction) * bbb
+            Dim hisa As Integer = [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.EncounterRateDown) * bbb
             If hisa > 0 Then
                 If nana = False Then
                     [Shared].Kingdom.AddPlotProgress(rrr, map.Stat03, hisa)
                 Else
-                    [Shared].Military.blb(rrr, hisa)
+                    [Shared].Military.SetMemberRank(rrr, hisa)
                 End If
             End If
             Dim fumei As String = ""
@@ -1183,7 +1183,7 @@ Public Class MapScreen
                     Case 2
                         [Shared].Turns.fhf(kainou.Field6)
                     Case 3
-                        Select Case [Shared].Military.blj(rrr)
+                        Select Case [Shared].Military.GetMemberKind(rrr)
                             Case LabelTables.CapturePolicy.IfSpace
                                 If [Shared].Turns.fgf() = False Then
                                     [Shared].Turns.fhf(kainou.Field6)
@@ -1202,9 +1202,9 @@ Public Class MapScreen
             If kainou.Field6 > 0 Then
                 [Shared].Turns.fhf(kainou.Field6)
             End If
-            [Shared].Military.bjt(ginza.Channel0)
+            [Shared].Military.DismissUnit(ginza.Channel0)
             [Shared].Kingdom.SetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03, 0)
-            [Shared].Military.AddStatistic(LabelTables.StatKey.Defeat, 1)
+            [Shared].Military.AddParameter(LabelTables.StatKey.WipeoutCount, 1)
         End If
     End Sub
     Private Sub MoveIcon_MouseEnter(sender As Object, e As EventArgs)
@@ -1228,7 +1228,7 @@ Public Class MapScreen
         End If
         Dim syoku As LabelTables.Direction = CType(sender, PictureBox).Tag
         Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
-        [Shared].Military.bjk(map.Stat12)
+        [Shared].Military.SetCurrentUnitId(map.Stat12)
         If ConfirmNoFood(map.Stat12) = False Then
             Exit Sub
         End If
@@ -1240,13 +1240,13 @@ Public Class MapScreen
             If [Shared].Kingdom.CanMove(xx, yy, syoku) Then
                 [Shared].Kingdom.StepDirection(xx, yy, syoku)
                 Dim newmap As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, xx, yy)
-                [Shared].Military.bkj(.Stat12)
-                [Shared].Military.bkd(.Stat12, [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction))
+                [Shared].Military.MarkUnitChanged(.Stat12)
+                [Shared].Military.SetUnitAmount(.Stat12, [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.CalcEquipmentBonus(.Stat12, LabelTables.Trait.MoveCostDown))
 
-                Dim y As Integer = [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction)
+                Dim y As Integer = [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.CalcEquipmentBonus(.Stat12, LabelTables.Trait.MoveCostDown)
                 ' Only a positive amount is added to the MoveCost statistic.
                 If y > 0 Then
-                    [Shared].Military.AddStatistic(LabelTables.StatKey.MoveCost, y)
+                    [Shared].Military.AddParameter(LabelTables.StatKey.TotalMoveActionPoints, y)
                 End If
 
                 ' The unit is written to its new tile before the old one is cleared.
@@ -1259,11 +1259,11 @@ Public Class MapScreen
                         [Shared].Kingdom.GetOppositeDirection(.Stat15, .Stat16, xx, yy)
                         If [Shared].Kingdom.IsPlotOpen(next1, xx, yy) Then
                             Dim newmap As PlayerStatus = [Shared].Kingdom.FindPlot(next1, xx, yy)
-                            [Shared].Military.bkj(.Stat12)
-                            [Shared].Military.bkd(.Stat12, [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction))
-                            Dim y As Integer = [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.bmv(.Stat12, LabelTables.Trait.MoveCostReduction)
+                            [Shared].Military.MarkUnitChanged(.Stat12)
+                            [Shared].Military.SetUnitAmount(.Stat12, [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.CalcEquipmentBonus(.Stat12, LabelTables.Trait.MoveCostDown))
+                            Dim y As Integer = [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.CalcEquipmentBonus(.Stat12, LabelTables.Trait.MoveCostDown)
                             If y > 0 Then
-                                [Shared].Military.AddStatistic(LabelTables.StatKey.MoveCost, y)
+                                [Shared].Military.AddParameter(LabelTables.StatKey.TotalMoveActionPoints, y)
                             End If
                             [Shared].Kingdom.SetPlotLevel(next1, xx, yy, .Stat12)
                             [Shared].Kingdom.SetPlotLevel(.Stat02, .Stat03, 0)
@@ -1284,7 +1284,7 @@ Public Class MapScreen
         ' Confirmation is asked only when Config("checknofood") is "0" and bkn returns True for
         ' the unit. Only Cancel stops the action.
         If [Shared].Config("checknofood") = "0" Then
-            If [Shared].Military.bkn(unit) Then
+            If [Shared].Military.IsUnitReady(unit) Then
                 Dim kif As String = "食料がありませんが、行動しますか?"
                 If ShowMessage(kif, True) = Windows.Forms.DialogResult.Cancel Then
                     okr = False
@@ -1323,9 +1323,9 @@ Public Class MapScreen
             Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
             Select Case tt
                 Case LabelTables.UnitAction.ExploreDungeon
-                    names = "迷宮を探検します" & " 消費行動力" & [Shared].Military.bkk(tt, 0, 0, map.Stat02)
+                    names = "迷宮を探検します" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, 0, 0, map.Stat02)
                 Case LabelTables.UnitAction.ExploreDungeonTwice
-                    names = "迷宮を探検します" & " 消費行動力" & [Shared].Military.bkk(tt, 0, 0, map.Stat02)
+                    names = "迷宮を探検します" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, 0, 0, map.Stat02)
                 Case LabelTables.UnitAction.Improve
                     names = "改善を設置します"
                 Case LabelTables.UnitAction.Produce
@@ -1337,7 +1337,7 @@ Public Class MapScreen
                 Case LabelTables.UnitAction.Logging
                     names = "森林を伐採します"
                 Case LabelTables.UnitAction.Demolish
-                    If [Shared].Stats.ezu(map.Stat01) = False Then
+                    If [Shared].Stats.HasTask(map.Stat01) = False Then
                         names = "改善を解体します"
                     Else
                         names = "長期契約を解除します"
@@ -1349,11 +1349,11 @@ Public Class MapScreen
                 Case LabelTables.UnitAction.Rest
                     names = "ユニットを休息させます　行動力が多いほど体力が回復します"
                 Case LabelTables.UnitAction.ReturnHome
-                    names = "ユニットを帰還させます" & " 消費行動力" & [Shared].Military.bkk(tt, 0, 0, map.Stat02)
+                    names = "ユニットを帰還させます" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, 0, 0, map.Stat02)
                 Case LabelTables.UnitAction.Explore
-                    names = "タイルを探索します" & " 消費行動力" & [Shared].Military.bkk(tt, map.Stat07, map.Stat17, map.Stat02)
+                    names = "タイルを探索します" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, map.Stat07, map.Stat17, map.Stat02)
                 Case LabelTables.UnitAction.ExploreTwice
-                    names = "タイルを探索します" & " 消費行動力" & [Shared].Military.bkk(tt, map.Stat07, map.Stat17, map.Stat02)
+                    names = "タイルを探索します" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, map.Stat07, map.Stat17, map.Stat02)
                 Case LabelTables.UnitAction.Cannon
                     If [Shared].Kingdom.IsSettlement(selectedTile) = True Then
                         names = "大砲を配備します"
@@ -1444,10 +1444,10 @@ Public Class MapScreen
         Next
         ' The ID column carries the list index, so mess1 is "0" to "2". An empty result means the
         ' dialog was not confirmed, and nothing is stored.
-        Dim mess1 As String = ShowChoiceDialog(naiyou, [Shared].Texts.abq("馬車馬方針"), ary, "ID", InputDialog.CallbackKind.None, Nothing)
+        Dim mess1 As String = ShowChoiceDialog(naiyou, [Shared].Texts.GetColumnLayout("馬車馬方針"), ary, "ID", InputDialog.CallbackKind.None, Nothing)
 
         If mess1 <> "" Then
-            [Shared].Military.blk(dungeonId, CInt(mess1))
+            [Shared].Military.SetMemberKind(dungeonId, CInt(mess1))
             DrawMap()
         End If
 
@@ -1479,7 +1479,7 @@ Public Class MapScreen
         ' trail.
         Dim nowpic As Bitmap = GraphicsHelpers.CaptureControlBitmap(Disp)
         Dim kaisuu As Integer = 5
-        [Shared].Sounds.sf("発射")
+        [Shared].Sounds.PlayTrack("発射")
         Using g As Graphics = Graphics.FromImage(Disp.Image)
             For ctlcnt As Integer = 1 To kaisuu
                 ' Five frames move the shell in steps of 65\5 = 13 and 80\5 = 16 px, from (X+8,
@@ -1524,7 +1524,7 @@ Public Class MapScreen
         EnterArea([Shared].Kingdom.CurrentMapId)
     End Sub
     Private Sub UpdateExploreSpeed()
-        Dim xx As Integer = [Shared].Military.ibd
+        Dim xx As Integer = [Shared].Military.PrimaryResource
         If xx >= 0 AndAlso xx < 5 Then
             If xx > 0 Then
                 For sb As Integer = 0 To xx
@@ -1544,7 +1544,7 @@ Public Class MapScreen
         Next
     End Sub
     Private Sub UpdateBattleSpeed()
-        Dim xx As Integer = [Shared].Military.ibe
+        Dim xx As Integer = [Shared].Military.SecondaryResource
         If xx >= 0 AndAlso xx < 5 Then
             If xx > 0 Then
                 For sb As Integer = 0 To xx
@@ -1563,12 +1563,12 @@ Public Class MapScreen
     End Sub
     Private Sub ExploreSpeed_MouseClick(sender As Object, e As MouseEventArgs)
         Dim xx As Integer = CType(sender, PictureBox).Tag
-        [Shared].Military.ibd = xx
+        [Shared].Military.PrimaryResource = xx
         UpdateExploreSpeed()
     End Sub
     Private Sub BattleSpeed_MouseClick(sender As Object, e As MouseEventArgs)
         Dim xx As Integer = CType(sender, PictureBox).Tag
-        [Shared].Military.ibe = xx
+        [Shared].Military.SecondaryResource = xx
         UpdateBattleSpeed()
     End Sub
     Private Sub lbCity_Click(sender As Object, e As EventArgs) Handles lbCity.Click

@@ -83,9 +83,9 @@ Public Class MapScreen2
 		Dim ret As Integer = 0
 
 		If eMode = EncounterMode.Dungeon Then
-			ret = [Shared].Military.GetDungeonLevel(lTargetID)
+			ret = [Shared].Military.GetGroupCapacity(lTargetID)
 		Else
-			ret = [Shared].Events.GetEntry(lTargetID).Level
+			ret = [Shared].Events.FindUnit(lTargetID).Health
 		End If
 
 		Return ret
@@ -135,7 +135,7 @@ Public Class MapScreen2
 	End Sub
 
 	Private Sub drawScreen(ByRef g As Graphics)
-		g.DrawImage([Shared].Images.GetImage(lArea), 0, 0, New Rectangle(0, 0, 1280, 720), GraphicsUnit.Pixel)
+		g.DrawImage([Shared].Images.Get(lArea), 0, 0, New Rectangle(0, 0, 1280, 720), GraphicsUnit.Pixel)
 
 		Call drawPartyStatus(g)
 
@@ -201,18 +201,18 @@ Public Class MapScreen2
 
 		ret = CType(kinds(MiscTools.NextSeededRandom(0, kinds.Count() - 1, seed)), LabelTables.TrapKind)
 
-		Dim avoid As Integer = 0 + [Shared].Military.GetTraitLevel(cSetting.Channel0, LabelTables.Trait.TrapSense) * 10
+		Dim avoid As Integer = 0 + [Shared].Military.CalcEquipmentBonus(cSetting.Channel0, LabelTables.Trait.TrapEvade) * 10
 
 		Select Case ret
-			Case LabelTables.TrapKind.FallingRock
+			Case LabelTables.TrapKind.Rockfall
 				avoid = 10
 			Case LabelTables.TrapKind.Confusion
 				avoid = 25
 			Case LabelTables.TrapKind.BearTrap
 				avoid = 20
-			Case LabelTables.TrapKind.Arrow
+			Case LabelTables.TrapKind.WoodArrow
 				avoid = 15
-			Case LabelTables.TrapKind.ArrowVolley
+			Case LabelTables.TrapKind.PoisonArrow
 				avoid = 20
 			Case LabelTables.TrapKind.RollingStone
 				avoid = 15
@@ -230,7 +230,7 @@ Public Class MapScreen2
 		If avoid > 0 AndAlso avoid > seed Then
 			ret = LabelTables.TrapKind.None
 
-			Call [Shared].Military.AddRecord(LabelTables.StatKey.TrapAvoided, 1)
+			Call [Shared].Military.AddParameter(LabelTables.StatKey.TrapEvaded, 1)
 
 			' An avoided rolling stone starts its animation at frame 1 instead of 0.
 			If kind = LabelTables.TrapKind.RollingStone Then
@@ -242,7 +242,7 @@ Public Class MapScreen2
 		' drawn at that member's slot.
 		Dim victim As ExtendedRecord = CType(gcPB(MiscTools.NextRandom(1, gcPB.Count)), ExtendedRecord)
 
-		Call [Shared].Events.Proceed()
+		Call [Shared].Events.GetUnits()
 
 		If bVisualEffect Then
 			Call drawScreen(g)
@@ -264,37 +264,37 @@ Public Class MapScreen2
 			' no animation or damage here; the caller sees them through the return value. Bear
 			' trap shows one frame held for 300 ms.
 			Select Case kind
-				Case LabelTables.TrapKind.Mine
+				Case LabelTables.TrapKind.BigLandmine
 					frames = 7
-					Call [Shared].Sounds.Play("罠地雷")
-				Case LabelTables.TrapKind.Pit
+					Call [Shared].Sounds.PlayTrack("罠地雷")
+				Case LabelTables.TrapKind.BigRockfall
 					frames = 6
-				Case LabelTables.TrapKind.Arrow, LabelTables.TrapKind.Crossbow, LabelTables.TrapKind.ArrowVolley
-					Call [Shared].Sounds.Play("弓攻撃")
+				Case LabelTables.TrapKind.WoodArrow, LabelTables.TrapKind.IronArrow, LabelTables.TrapKind.PoisonArrow
+					Call [Shared].Sounds.PlayTrack("弓攻撃")
 					frames = 5
-				Case LabelTables.TrapKind.Bomb
+				Case LabelTables.TrapKind.Landmine
 					frames = 8
-					Call [Shared].Sounds.Play("罠地雷")
-				Case LabelTables.TrapKind.Alarm
-					Call [Shared].Sounds.Play("罠警報")
+					Call [Shared].Sounds.PlayTrack("罠地雷")
+				Case LabelTables.TrapKind.AlarmSwitch
+					Call [Shared].Sounds.PlayTrack("罠警報")
 				Case LabelTables.TrapKind.Confusion
 					frames = 15
-					Call [Shared].Sounds.Play("罠混乱")
+					Call [Shared].Sounds.PlayTrack("罠混乱")
 				Case LabelTables.TrapKind.SleepGas
 					frames = 10
-					Call [Shared].Sounds.Play("罠眠りガス")
+					Call [Shared].Sounds.PlayTrack("罠眠りガス")
 				Case LabelTables.TrapKind.Curse
 					frames = 10
-					Call [Shared].Sounds.Play("罠呪い")
-				Case LabelTables.TrapKind.FallingRock
+					Call [Shared].Sounds.PlayTrack("罠呪い")
+				Case LabelTables.TrapKind.Rockfall
 					frames = 6
-					Call [Shared].Sounds.Play("罠落石")
+					Call [Shared].Sounds.PlayTrack("罠落石")
 				Case LabelTables.TrapKind.Summon
-					Call [Shared].Sounds.Play("罠召還")
+					Call [Shared].Sounds.PlayTrack("罠召還")
 				Case LabelTables.TrapKind.BearTrap
 					frames = 1
 					wait = 300
-					Call [Shared].Sounds.Play("罠トラバサミ")
+					Call [Shared].Sounds.PlayTrack("罠トラバサミ")
 			End Select
 
 			If frames > 0 Then
@@ -313,10 +313,10 @@ Public Class MapScreen2
 				damage = 0
 
 				Select Case kind
-					Case LabelTables.TrapKind.Arrow, LabelTables.TrapKind.Crossbow, LabelTables.TrapKind.ArrowVolley
-						If kind = LabelTables.TrapKind.Arrow Then
+					Case LabelTables.TrapKind.WoodArrow, LabelTables.TrapKind.IronArrow, LabelTables.TrapKind.PoisonArrow
+						If kind = LabelTables.TrapKind.WoodArrow Then
 							damage = 10
-						ElseIf kind = LabelTables.TrapKind.Crossbow Then
+						ElseIf kind = LabelTables.TrapKind.IronArrow Then
 							damage = 25
 						Else
 							' Volley hits for a fifth of max HP, for example 120 \ 5 = 24.
@@ -327,7 +327,7 @@ Public Class MapScreen2
 						victim.Title = CStr(damage)
 						damaged = True
 
-					Case LabelTables.TrapKind.Mine
+					Case LabelTables.TrapKind.BigLandmine
 						For Each member As ExtendedRecord In gcPB
 							' Members whose Gain equals the victim's take the victim's share.
 							' Mine example: max HP 120 gives 120 \ 4 * 3 = 90, and another
@@ -343,7 +343,7 @@ Public Class MapScreen2
 						Next
 						damaged = True
 
-					Case LabelTables.TrapKind.Bomb
+					Case LabelTables.TrapKind.Landmine
 						For Each member As ExtendedRecord In gcPB
 							If member.Gain = victim.Gain Then
 								' Bomb example: max HP 120 gives 120 \ 5 * 2 = 48, and another
@@ -358,13 +358,13 @@ Public Class MapScreen2
 						Next
 						damaged = True
 
-					Case LabelTables.TrapKind.FallingRock
+					Case LabelTables.TrapKind.Rockfall
 						damage = 40
 						victim.DecrementOffset(40)
 						victim.Title = CStr(damage)
 						damaged = True
 
-					Case LabelTables.TrapKind.Pit
+					Case LabelTables.TrapKind.BigRockfall
 						For Each member As ExtendedRecord In gcPB
 							If member.Gain = victim.Gain Then
 								damage = 60
@@ -390,7 +390,7 @@ Public Class MapScreen2
 			End If
 		Else
 			Select Case kind
-				Case LabelTables.TrapKind.Arrow, LabelTables.TrapKind.Crossbow, LabelTables.TrapKind.ArrowVolley
+				Case LabelTables.TrapKind.WoodArrow, LabelTables.TrapKind.IronArrow, LabelTables.TrapKind.PoisonArrow
 					' Avoided arrows still fly across: 9 frames at 10 ms each.
 					frames = 9
 
@@ -424,7 +424,7 @@ Public Class MapScreen2
 		Dim ret As Boolean = False
 		' Each Scouting trait level adds 5 points to the find chance. Areas not listed never
 		' find anything.
-		Dim bonus As Integer = [Shared].Military.GetTraitLevel(cSetting.Channel0, LabelTables.Trait.Scouting) * 5
+		Dim bonus As Integer = [Shared].Military.CalcEquipmentBonus(cSetting.Channel0, LabelTables.Trait.TileExploreUp) * 5
 
 		Select Case lArea
 			Case "海", "森"
@@ -450,7 +450,7 @@ Public Class MapScreen2
 		Dim ret As Boolean = False
 		' Scouting lowers the ambush chance by 5 per level. For example, level 2 in the
 		' default case gives 50 - 10 = 40%.
-		Dim bonus As Integer = [Shared].Military.GetTraitLevel(cSetting.Channel0, LabelTables.Trait.Scouting) * 5
+		Dim bonus As Integer = [Shared].Military.CalcEquipmentBonus(cSetting.Channel0, LabelTables.Trait.TileExploreUp) * 5
 
 		Select Case lArea
 			Case "湿地", "海"

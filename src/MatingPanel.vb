@@ -17,7 +17,7 @@ Public Class MatingPanel
 
         Dim items As ArrayList = [Shared].Turns.ListMateCandidates(fSelect, CType(arg_mode, HorseRanch.BreedingRole))
         If items.Count > 0 Then
-            Call ShowList(items, [Shared].Texts.abq(_listTitle))
+            Call ShowList(items, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             If fMode = MatingSex.Stallion Then
                 GraphicsHelpers.AddTextBlock(_messages, "交配できる牡馬がいません", -10000, "", "", OriginX, OriginY, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "")
@@ -44,7 +44,7 @@ Public Class MatingPanel
         fTarget = 0
         If List(IndexNumber) Then
             OkButton.Enabled = True
-            fTarget = CInt(List.aio(IndexNumber, "ID"))
+            fTarget = CInt(List.GetCellByHeader(IndexNumber, "ID"))
         Else
             OkButton.Enabled = False
         End If
@@ -54,7 +54,7 @@ Public Class MatingPanel
     End Sub
 
     Private Sub Me_RowSelected(ByVal IndexNumber As Integer, ByVal shift As Integer) Handles MyBase.RowSelected
-        Dim id As Integer = CInt(List.aio(IndexNumber, "ID"))
+        Dim id As Integer = CInt(List.GetCellByHeader(IndexNumber, "ID"))
         Call DrawHorse(id)
     End Sub
     Private Sub Me_OkClicked() Handles Me.OkClicked

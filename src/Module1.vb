@@ -187,6 +187,13 @@ Public Class SoundManager
             End If
         Next
     End Sub
+    '鳴っている音をすべて止める
+    Public Sub StopAll()
+        For Each track As SoundTrack In tracks
+            If SoundToolsNative.STNumPlaying(track.Handle) > 0 Then SoundToolsNative.STStop(track.Handle, 0)
+        Next
+        currentBgm = ""
+    End Sub
     Public Function IsTrackPlaying(ByVal name As String) As Boolean
         Dim playing As Boolean = False
         Try
@@ -340,6 +347,26 @@ Public Class ConfigStore
         Catch ex As XmlException
         End Try
     End Sub
+    ''' <summary>
+    ''' Remembers path for Save and reads the file in the form Save writes
+    ''' (<Setting><List><Key/><Value/></List>…</Setting>). Returns True when the file was read.
+    ''' </summary>
+    Public Function Load(ByVal path As String) As Boolean
+        filePath = path
+        If Not System.IO.File.Exists(path) Then Return False
+        Dim doc As New XmlDocument()
+        Try
+            doc.Load(path)
+        Catch ex As XmlException
+            Return False
+        End Try
+        For Each listElement As XmlNode In doc.SelectNodes("/Setting/List")
+            Dim keyNode As XmlNode = listElement.SelectSingleNode("Key")
+            Dim valueNode As XmlNode = listElement.SelectSingleNode("Value")
+            If keyNode IsNot Nothing AndAlso valueNode IsNot Nothing Then Item(keyNode.InnerText) = valueNode.InnerText
+        Next
+        Return True
+    End Function
     Public Function HasKey(ByVal key As String) As Boolean
         Dim exists As Boolean = values.ContainsKey(key)
         Return exists

@@ -377,7 +377,7 @@ Public Class PartyState
             If nextId > 0 Then
                 Dim positionRow As Integer = 0
                 Dim positionColumn As Integer = 0
-                [Shared].Kingdom.GetUnitPosition(nextId, positionRow, positionColumn)
+                [Shared].Kingdom.FindPlotCoordinates(nextId, positionRow, positionColumn)
                 Me.activeUnitId = nextId
                 row = positionRow
                 column = positionColumn
@@ -405,7 +405,7 @@ Public Class PartyState
         For Each unit As SettingsRecord In Me.units
             If unit.Channel11 = 1 AndAlso unit.Channel4 > 0 Then
                 Dim positionRow, positionColumn As Integer
-                [Shared].Kingdom.GetUnitPosition(unit.Channel0, positionRow, positionColumn)
+                [Shared].Kingdom.FindPlotCoordinates(unit.Channel0, positionRow, positionColumn)
                 If row = positionRow Then
                     column = positionColumn
                     Exit For
@@ -422,11 +422,11 @@ Public Class PartyState
     ''' </summary>
     Public Sub RefreshFromMasterData()
         Me.ClearAll()
-        Dim personList As Collection = [Shared].Events.GetPersonList()
+        Dim personList As Collection = [Shared].Events.GetArmors()
         For Each person As NamedScoreRecord In personList
             Me.RegisterLine(person.ScoreValue1)
         Next
-        Dim siteList As Collection = [Shared].Events.GetSiteList()
+        Dim siteList As Collection = [Shared].Events.GetTerrains()
         For Each site As SextetNamedRecord In siteList
             Dim member As New ProgressData("体験版　僕は王国行政官プラス")
             member.Population = site.Value1
@@ -451,12 +451,12 @@ Public Class PartyState
         Me.activeUnitId = 0
         Dim returnedCount As Integer = 0
         For Each unit As SettingsRecord In Me.units
-            Dim person As NamedScoreRecord = [Shared].Events.GetPerson(unit.Channel1)
+            Dim person As NamedScoreRecord = [Shared].Events.FindWeapon(unit.Channel1)
             Dim state As Integer = unit.Channel11
             ' Food per turn is the person's ScoreValue2 plus one, less the FoodUpkeep skills
             ' in the unit's slots, and never below 1. For ScoreValue2 3 with FoodUpkeepDown2
             ' equipped: 3 + 1 - 2 = 2.
-            Dim foodNeeded As Integer = person.ScoreValue2 + 1 - Me.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.FoodUpkeep)
+            Dim foodNeeded As Integer = person.ScoreValue2 + 1 - Me.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.FoodConsumptionDown)
             If foodNeeded < 1 Then foodNeeded = 1
             ' A unit short of food zeroes its stock and adds the shortfall to Channel17: with
             ' stock 1 and need 3, Channel17 grows by 2. A unit that can pay clears Channel17.
@@ -482,13 +482,13 @@ Public Class PartyState
                     isReturning = True
                 End If
                 If isReturning Then
-                    [Shared].Player.RefundCost(unit.Channel16)
-                    [Shared].Player.RefundUpkeep(unit.Channel16)
+                    [Shared].Player.AddMaterials(unit.Channel16)
+                    [Shared].Player.AddArtisans(unit.Channel16)
                     ' The tile is cleared by looking up the unit's position by id. The unit's
                     ' equipment is removed with it, so no equipment keeps a Revision pointing
                     ' to a removed unit.
-                    [Shared].Kingdom.GetUnitPosition(unit.Channel0, row, column)
-                    [Shared].Kingdom.SetTileUnit(row, column, 0)
+                    [Shared].Kingdom.FindPlotCoordinates(unit.Channel0, row, column)
+                    [Shared].Kingdom.SetPlotLevel(row, column, 0)
                     Me.RemoveEquipmentsOf(unit.Channel0)
                     Me.units.Remove(counter)
                     returnedCount += 1
@@ -504,11 +504,11 @@ Public Class PartyState
             Dim recovery As Integer = unit.Channel4 * 2
             If state = 3 Then
                 recovery = unit.Channel4 * 6
-                Dim rate As Double = 1 + (Me.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.RestRecovery) / 10)
+                Dim rate As Double = 1 + (Me.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.RecoveryUp) / 10)
                 recovery = CInt(Fix(recovery * rate))
                 ' Rests grows by Channel4 for each resting unit. This is the stat that
                 ' RestRecoveryUp20 and RestRecoveryUp50 test.
-                Me.AddParameter(LabelTables.StatKey.Rests, unit.Channel4)
+                Me.AddParameter(LabelTables.StatKey.RestActionPoints, unit.Channel4)
             End If
             ' Any food shortfall cancels recovery for the turn, rest included.
             If unit.Channel17 > 0 Then
@@ -525,7 +525,7 @@ Public Class PartyState
         Next
         Dim levelUpCount As Integer = 0
         For Each formation As ThreeCounterSet In Me.lines
-            Dim person As NamedScoreRecord = [Shared].Events.GetPerson(formation.Counter1)
+            Dim person As NamedScoreRecord = [Shared].Events.FindWeapon(formation.Counter1)
             ' A formation gains at most one level per turn, and level 10 is the cap.
             ' Experience above the requirement carries over: at level 2 rank 3 the requirement
             ' is 120, so 130 experience leaves 10 at level 3.
@@ -537,7 +537,7 @@ Public Class PartyState
             End If
         Next
         [Shared].AddTextEntry(messages, "linelvup", levelUpCount, "陣形がレベルアップしています", True, 0, "00ffff")
-        Dim skillList As Collection = [Shared].Events.GetSkillList()
+        Dim skillList As Collection = [Shared].Events.GetChapters()
         '報酬メッセージを出していく
         Dim acquiredCount As Integer = 0
         For Each skill As LabeledPairRecord In skillList
@@ -559,7 +559,7 @@ Public Class PartyState
                             granted = True
                         End If
                     Case LabelTables.Skill.Dash
-                        If Me.GetParameter(LabelTables.StatKey.TilesMoved) >= 500 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.TotalMoveActionPoints) >= 500 Then granted = True
                     Case LabelTables.Skill.Concealment
                         If Me.GetParameter(LabelTables.StatKey.RecruitedAttack) >= 500 Then granted = True
                     Case LabelTables.Skill.PresenceCut
@@ -567,9 +567,9 @@ Public Class PartyState
                             granted = True
                         End If
                     Case LabelTables.Skill.Vigilance
-                        If Me.GetParameter(LabelTables.StatKey.SurpriseTaken) >= 50 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.SneakAttack) >= 50 Then granted = True
                     Case LabelTables.Skill.DangerSense
-                        If Me.GetSkillCount(LabelTables.Skill.Vigilance) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.SurpriseTaken) >= 200 Then
+                        If Me.GetSkillCount(LabelTables.Skill.Vigilance) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.SneakAttack) >= 200 Then
                             granted = True
                         End If
                     Case LabelTables.Skill.AttackBoost
@@ -579,7 +579,7 @@ Public Class PartyState
                     Case LabelTables.Skill.AttackBoostPlusPlus
                         If Me.GetSkillCount(LabelTables.Skill.AttackBoostPlus) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.DamageDealt) >= 200000 Then granted = True
                     Case LabelTables.Skill.Luck
-                        Dim personList As Collection = [Shared].Events.GetPersonList()
+                        Dim personList As Collection = [Shared].Events.GetArmors()
                         Dim allTrained As Boolean = True
                         For Each person As NamedScoreRecord In personList
                             ' Luck1 needs every person of rank 2 or lower to have line level 2
@@ -591,7 +591,7 @@ Public Class PartyState
                         Next
                         granted = allTrained
                     Case LabelTables.Skill.LuckPlus
-                        Dim personList As Collection = [Shared].Events.GetPersonList()
+                        Dim personList As Collection = [Shared].Events.GetArmors()
                         Dim allTrained As Boolean = True
                         For Each person As NamedScoreRecord In personList
                             ' Luck2 raises the bar to rank 3 or lower at level 4, and also
@@ -607,7 +607,7 @@ Public Class PartyState
                             End If
                         End If
                     Case LabelTables.Skill.LuckPlusPlus
-                        Dim personList As Collection = [Shared].Events.GetPersonList()
+                        Dim personList As Collection = [Shared].Events.GetArmors()
                         Dim allTrained As Boolean = True
                         For Each person As NamedScoreRecord In personList
                             If person.ScoreValue18 <= 4 AndAlso Me.GetLineLevel(person.ScoreValue1) < 6 Then
@@ -629,47 +629,47 @@ Public Class PartyState
                     Case LabelTables.Skill.LabyrinthThinking
                         If Me.GetSkillCount(LabelTables.Skill.LabyrinthLore) >= 100 AndAlso Me.CountCollectedTreasures() >= 10 AndAlso Me.SumInjuredMembers() >= 100 Then granted = True
                     Case LabelTables.Skill.Perception
-                        If Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 500 AndAlso Me.GetParameter(LabelTables.StatKey.FormationChanges) >= 10 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.BattleCount) >= 500 AndAlso Me.GetParameter(LabelTables.StatKey.FormationCount) >= 10 Then granted = True
                     Case LabelTables.Skill.Mining
-                        If [Shared].Player.ResourcesGained >= 2000 Then granted = True
+                        If [Shared].Player.Artisans >= 2000 Then granted = True
                     Case LabelTables.Skill.MiningArt
-                        If Me.GetSkillCount(LabelTables.Skill.Mining) >= 50 AndAlso [Shared].Player.ResourcesGained >= 20000 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.Mining) >= 50 AndAlso [Shared].Player.Artisans >= 20000 Then granted = True
                     Case LabelTables.Skill.Gathering
-                        If Me.GetParameter(LabelTables.StatKey.FoodFound) >= 500 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.FoodGained) >= 500 Then granted = True
                     Case LabelTables.Skill.GatheringArt
-                        If Me.GetSkillCount(LabelTables.Skill.Gathering) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.FoodFound) >= 2000 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.Gathering) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.FoodGained) >= 2000 Then granted = True
                     Case LabelTables.Skill.Survival
-                        If Me.GetSkillCount(LabelTables.Skill.Endurance) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.Rests) >= 10000 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.Endurance) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.RestActionPoints) >= 10000 Then granted = True
                     Case LabelTables.Skill.FoodPreservation
-                        If Me.GetSkillCount(LabelTables.Skill.FoodStorage) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.FoodConsumed) >= 3000 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.FoodStorage) >= 100 AndAlso Me.GetParameter(LabelTables.StatKey.FoodLost) >= 3000 Then granted = True
                     Case LabelTables.Skill.Sprint
-                        If Me.GetSkillCount(LabelTables.Skill.Dash) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TilesMoved) >= 2500 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.Dash) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TotalMoveActionPoints) >= 2500 Then granted = True
                     Case LabelTables.Skill.FoodStorage
-                        If Me.GetParameter(LabelTables.StatKey.FoodConsumed) >= 500 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.FoodLost) >= 500 Then granted = True
                     Case LabelTables.Skill.Embodiment
-                        If Me.GetSkillCount(LabelTables.Skill.Perception) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 2000 AndAlso Me.GetParameter(LabelTables.StatKey.FormationChanges) >= 50 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.Perception) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.BattleCount) >= 2000 AndAlso Me.GetParameter(LabelTables.StatKey.FormationCount) >= 50 Then granted = True
                     Case LabelTables.Skill.Endurance
-                        If Me.GetParameter(LabelTables.StatKey.Rests) >= 1000 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.RestActionPoints) >= 1000 Then granted = True
                     Case LabelTables.Skill.HawkEye
-                        If Me.GetSkillCount(LabelTables.Skill.Geology) >= 100 AndAlso [Shared].Kingdom.CountExploredTiles() >= 200 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.Geology) >= 100 AndAlso [Shared].Kingdom.CountFullyBuilt() >= 200 Then granted = True
                     Case LabelTables.Skill.Geology
-                        If [Shared].Kingdom.CountExploredTiles() >= 50 Then granted = True
+                        If [Shared].Kingdom.CountFullyBuilt() >= 50 Then granted = True
                     Case LabelTables.Skill.TrapFind
-                        If Me.GetParameter(LabelTables.StatKey.TrapsTriggered) >= 25 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.TrapTriggered) >= 25 Then granted = True
                     Case LabelTables.Skill.TrapEvade
-                        If Me.GetParameter(LabelTables.StatKey.TrapsEvaded) >= 25 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.TrapEvaded) >= 25 Then granted = True
                     Case LabelTables.Skill.TrapGodEvade
-                        If Me.GetSkillCount(LabelTables.Skill.TrapEvade) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TrapsEvaded) >= 100 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.TrapEvade) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TrapEvaded) >= 100 Then granted = True
                     Case LabelTables.Skill.TrapSeeThrough
-                        If Me.GetSkillCount(LabelTables.Skill.TrapFind) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TrapsTriggered) >= 200 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.TrapFind) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.TrapTriggered) >= 200 Then granted = True
                     Case LabelTables.Skill.Jockey
-                        If [Shared].Player.HorsesFound >= 50 Then granted = True
+                        If [Shared].Player.Farmers >= 50 Then granted = True
                     Case LabelTables.Skill.GreatJockey
-                        If Me.GetSkillCount(LabelTables.Skill.Jockey) >= 50 AndAlso [Shared].Player.HorsesFound >= 250 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.Jockey) >= 50 AndAlso [Shared].Player.Farmers >= 250 Then granted = True
                     Case LabelTables.Skill.ForestDweller
-                        If [Shared].Kingdom.CountForestTiles() >= 5 Then granted = True
+                        If [Shared].Kingdom.CountCompletedForests() >= 5 Then granted = True
                     Case LabelTables.Skill.Ranger
-                        If Me.GetSkillCount(LabelTables.Skill.ForestDweller) >= 25 AndAlso [Shared].Kingdom.CountForestTiles() >= 20 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.ForestDweller) >= 25 AndAlso [Shared].Kingdom.CountCompletedForests() >= 20 Then granted = True
                     Case LabelTables.Skill.Intimidate
                         If Me.SumCatalogCounts() >= 100 Then granted = True
                     Case LabelTables.Skill.Threaten
@@ -677,13 +677,13 @@ Public Class PartyState
                     Case LabelTables.Skill.Awe
                         If Me.SumCatalogCounts() >= 5000 AndAlso Me.GetSkillCount(LabelTables.Skill.Threaten) >= 50 Then granted = True
                     Case LabelTables.Skill.Dismantle
-                        If Me.GetParameter(LabelTables.StatKey.FoodDrops) >= 10 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.FoodGained) >= 10 Then granted = True
                     Case LabelTables.Skill.DismantleMaster
-                        If Me.GetParameter(LabelTables.StatKey.FoodDrops) >= 50 AndAlso Me.GetSkillCount(LabelTables.Skill.Dismantle) >= 50 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.FoodGained) >= 50 AndAlso Me.GetSkillCount(LabelTables.Skill.Dismantle) >= 50 Then granted = True
                     Case LabelTables.Skill.Skinning
-                        If Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 100 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.BattleCount) >= 100 Then granted = True
                     Case LabelTables.Skill.SkinningMaster
-                        If Me.GetParameter(LabelTables.StatKey.BattlesWon) >= 400 AndAlso Me.GetSkillCount(LabelTables.Skill.Skinning) >= 50 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.BattleCount) >= 400 AndAlso Me.GetSkillCount(LabelTables.Skill.Skinning) >= 50 Then granted = True
                     Case LabelTables.Skill.CriticalStrike
                         If Me.GetParameter(LabelTables.StatKey.Ambush) >= 250 AndAlso Me.GetParameter(LabelTables.StatKey.CriticalHits) >= 20 Then granted = True
                     Case LabelTables.Skill.AssassinArt
@@ -699,9 +699,9 @@ Public Class PartyState
                             End If
                         End If
                     Case LabelTables.Skill.StrongMan
-                        If [Shared].Player.ResourceStock >= 32 Then granted = True
+                        If [Shared].Player.Materials >= 32 Then granted = True
                     Case LabelTables.Skill.GreatStrength
-                        If Me.GetSkillCount(LabelTables.Skill.StrongMan) >= 50 AndAlso [Shared].Player.ResourceStock >= 160 Then granted = True
+                        If Me.GetSkillCount(LabelTables.Skill.StrongMan) >= 50 AndAlso [Shared].Player.Materials >= 160 Then granted = True
                 End Select
                 ' Each grant gets its own numbered message key. The summary below uses the
                 ' bare key.
@@ -735,7 +735,7 @@ Public Class PartyState
             End If
         Next
         For Each member As ProgressData In Me.members
-            Dim site As SextetNamedRecord = [Shared].Events.GetSite(member.Population)
+            Dim site As SextetNamedRecord = [Shared].Events.FindTerrain(member.Population)
             ' The cap is checked before the random amount is added, so Reserve may finish a
             ' little above site.Value5.
             If member.Reserve < site.Value5 Then member.Reserve += MiscTools.NextRandom(1, 3)
@@ -775,7 +775,7 @@ Public Class PartyState
         ' Any exception from the person lookup is swallowed and 0 is returned.
         Dim capacity As Integer = 0
         Try
-            capacity = [Shared].Events.GetPerson(personId).ScoreValue2 * 50
+            capacity = [Shared].Events.FindWeapon(personId).ScoreValue2 * 50
         Catch ex As Exception
 
         End Try
@@ -791,15 +791,15 @@ Public Class PartyState
         Dim newId As Integer
         Dim unit As New SettingsRecord("体験版　僕は王国行政官プラス")
         Dim level As Integer = Me.GetLineLevel(personId)
-        Dim person As NamedScoreRecord = [Shared].Events.GetPerson(personId)
-        [Shared].Player.PayCost(person.ScoreValue11)
+        Dim person As NamedScoreRecord = [Shared].Events.FindWeapon(personId)
+        [Shared].Player.SpendFunds(person.ScoreValue11)
         With unit
             .Channel0 = Me.FindFreeUnitId()
             .Channel1 = personId
             .Channel18 = level
             .Channel5 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Supply)
             .Channel9 = .Channel5
-            [Shared].Player.AddUpkeep(.Channel9)
+            [Shared].Player.RemoveFood(.Channel9)
             .Channel4 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Mobility, level) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Mobility)
             .Channel8 = .Channel4
             ' Melee includes the AttackBonus from completed treasure combos. It is fixed at
@@ -838,7 +838,7 @@ Public Class PartyState
         ' Added after its equipment exists, under the key DismissUnit removes by.
         Me.units.Add(unit, "ID" & unit.Channel0)
         newId = unit.Channel0
-        Me.AddParameter(LabelTables.StatKey.UnitsRecruited, 1)
+        Me.AddParameter(LabelTables.StatKey.FormationCount, 1)
         Return newId
     End Function
     '雇用を解除する
@@ -877,7 +877,7 @@ Public Class PartyState
         Dim level As Integer = 0
         Dim unit As SettingsRecord = Me.FindUnit(unitId)
         If unit.Channel1 > 0 Then
-            level = [Shared].Events.GetPerson(unit.Channel1).ScoreValue2
+            level = [Shared].Events.FindWeapon(unit.Channel1).ScoreValue2
         End If
         Return level
     End Function
@@ -905,10 +905,10 @@ Public Class PartyState
         Loop
         Dim equipment As New ExtendedRecord("体験版　僕は王国行政官プラス")
         Dim level As Integer = Me.GetLineLevel(personId)
-        Dim person As NamedScoreRecord = [Shared].Events.GetPerson(personId)
-        Dim strength As Integer = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Strength, level) + [Shared].Player.GetDefenseBonus() + Me.GetExtraStat(personId, LabelTables.SkillCategory.Strength)
-        Dim effectList As Collection = [Shared].Events.GetStatusEffectList()
-        Dim layoutList As Collection = [Shared].Events.GetFormationLayoutList()
+        Dim person As NamedScoreRecord = [Shared].Events.FindWeapon(personId)
+        Dim strength As Integer = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Strength, level) + [Shared].Player.GetProgressLevel() + Me.GetExtraStat(personId, LabelTables.SkillCategory.Strength)
+        Dim effectList As Collection = [Shared].Events.GetEnemies()
+        Dim layoutList As Collection = [Shared].Events.GetSpells()
         With equipment
             .Gain = newId
             .Volume = slot
@@ -1113,7 +1113,7 @@ Public Class PartyState
         Dim power As Integer = 0
         Dim areaLevel As Integer = 0
         If areaId > 0 Then
-            areaLevel = [Shared].Events.GetArea(areaId).Health
+            areaLevel = [Shared].Events.FindUnit(areaId).Health
         End If
         Select Case action
             Case LabelTables.UnitAction.Sorcery
@@ -1151,7 +1151,7 @@ Public Class PartyState
     ''' </summary>
     Public Function BuildSkillMenu(Optional ByVal mode As Integer = 0, Optional ByVal selectedId As Integer = 0) As ArrayList
         Dim rows As New ArrayList
-        Dim personList As Collection = [Shared].Events.GetPersonList()
+        Dim personList As Collection = [Shared].Events.GetArmors()
         Dim maxRank As Integer = 1
         ' Each rank needs the rewards for every rank below it. A higher reward alone raises
         ' nothing.
@@ -1182,12 +1182,12 @@ Public Class PartyState
                         row.AppendText = CStr(person.ScoreValue2)
                         ' Red marks a row whose cost exceeds money or whose supply exceeds
                         ' food stock. Either check sets the same colour.
-                        If person.ScoreValue11 > [Shared].Player.Money Then row.AltText = "ff0000"
+                        If person.ScoreValue11 > [Shared].Player.Funds Then row.AltText = "ff0000"
                         row.AppendText = CStr(person.ScoreValue11)
                         row.AppendText = CStr(Me.GetLineLevel(person.ScoreValue1))
                         row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Mobility, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Mobility) & "(" & person.ScoreValue6 & ")"
                         row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Strength, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Strength) & "(" & person.ScoreValue8 & ")"
-                        If Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Supply) > [Shared].Player.FoodStock Then
+                        If Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Supply) > [Shared].Player.Food Then
                             row.AltText = "ff0000"
                         End If
                         row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Supply) & "(" & person.ScoreValue7 & ")"
@@ -1245,9 +1245,9 @@ Public Class PartyState
     ''' </summary>
     Public Function RecruitUnitToGroup(ByVal personId As Integer, ByVal row As Integer) As Integer
         Dim unitId As Integer = Me.RecruitUnit(personId)
-        Dim column As Integer = [Shared].Kingdom.FindFreeColumn(row, False)
-        [Shared].Kingdom.SetTileUnit(row, column, unitId)
-        [Shared].Player.AddRecruitCount(1)
+        Dim column As Integer = [Shared].Kingdom.FindFarmColumn(row, False)
+        [Shared].Kingdom.SetPlotLevel(row, column, unitId)
+        [Shared].Player.AddTourists(1)
         Dim result As Integer = unitId
         Me.SetCurrentUnitId(unitId)
         Return result
@@ -1285,7 +1285,7 @@ Public Class PartyState
 
     Public Function GetPersonName(ByVal personId As Integer) As String
         Dim name As String = ""
-        name = [Shared].Events.GetPerson(personId).Label
+        name = [Shared].Events.FindWeapon(personId).Label
         Return name
     End Function
 
@@ -1332,7 +1332,7 @@ Public Class PartyState
 
     Public Function GetPersonCost(ByVal personId As Integer) As Integer
         Dim cost As Integer = 0
-        cost = [Shared].Events.GetPerson(personId).ScoreValue11
+        cost = [Shared].Events.FindWeapon(personId).ScoreValue11
         Return cost
     End Function
     'ユニットの能力について参照する
@@ -1342,7 +1342,7 @@ Public Class PartyState
         ' instead, and a category not listed gives 0.
         Dim value As Integer = 0
         Dim person As NamedScoreRecord
-        person = [Shared].Events.GetPerson(personId)
+        person = [Shared].Events.FindWeapon(personId)
         Dim divisor As Integer = 4
         Select Case category
             Case LabelTables.SkillCategory.Strength
@@ -1376,7 +1376,7 @@ Public Class PartyState
             If unit.Channel0 = unitId Then
                 For Each formation As ThreeCounterSet In Me.lines
                     If formation.Counter1 = unit.Channel1 Then
-                        amount = amount + (Me.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.FormationExp) * multiplier)
+                        amount = amount + (Me.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.ExpUp) * multiplier)
                         formation.IncreaseCounter3(amount)
                         Return
                     End If
@@ -1403,7 +1403,7 @@ Public Class PartyState
         For Each formation As ThreeCounterSet In Me.lines
             If formation.Counter1 = personId Then
                 Dim person As NamedScoreRecord
-                person = [Shared].Events.GetPerson(formation.Counter1)
+                person = [Shared].Events.FindWeapon(formation.Counter1)
                 ' At level 10 GetExpRequired gives 0, so the max-level text replaces the
                 ' ratio.
                 text = "経験値 " & formation.Counter3 & "/" & Me.GetExpRequired(formation.Counter2, person.ScoreValue18)
@@ -1420,7 +1420,7 @@ Public Class PartyState
     Public Function CalcPersonCapacity(ByVal areaId As Integer, ByVal amount As Integer, ByVal flag As Boolean) As Integer
         Dim capacity As Integer = 0
         Dim area As CharacterRecord
-        area = [Shared].Events.GetArea(areaId)
+        area = [Shared].Events.FindUnit(areaId)
         ' Each Health level above 1 takes 4 off amount before dividing by 3, with a floor of
         ' 2. Amount 20 at Health 3 gives (20 - 8) \ 3 = 4.
         capacity = (amount - ((area.Health - 1) * 4)) \ 3
@@ -1486,7 +1486,7 @@ Public Class PartyState
 
     Public Sub ResetMemberRanks()
         For Each member As ProgressData In Me.members
-            Dim site As SextetNamedRecord = [Shared].Events.GetSite(member.Population)
+            Dim site As SextetNamedRecord = [Shared].Events.FindTerrain(member.Population)
             member.Reserve = site.Value5
         Next
     End Sub
@@ -1541,7 +1541,7 @@ Public Class PartyState
     ''' </summary>
     Public Function GetMemberIdsOfGroup(ByVal groupId As Integer) As Collection
         Dim result As New Collection
-        Dim siteList As Collection = [Shared].Events.GetSiteList()
+        Dim siteList As Collection = [Shared].Events.GetTerrains()
         For Each site As SextetNamedRecord In siteList
             If site.Value3 = groupId Then
                 result.Add(site.Value1)
@@ -1552,7 +1552,7 @@ Public Class PartyState
     End Function
 
     ''' <summary>
-    ''' Gold, Food and Soldiers together act as the member's map position; GetTile receives them
+    ''' Gold, Food and Soldiers together act as the member's map position; Kingdom.FindPlot receives them
     ''' in the order Gold, Soldiers, Food. Returns 0 when none match.
     ''' </summary>
     Public Function FindMemberId(ByVal gold As Integer, ByVal food As Integer, ByVal soldiers As Integer) As Integer
@@ -1589,8 +1589,8 @@ Public Class PartyState
 
     Public Function GetGroupCapacity(ByVal memberId As Integer) As Integer
         Dim capacity As Integer = 1
-        Dim site As SextetNamedRecord = [Shared].Events.GetSite(memberId)
-        capacity = [Shared].Events.GetArea(site.Value3).Health
+        Dim site As SextetNamedRecord = [Shared].Events.FindTerrain(memberId)
+        capacity = [Shared].Events.FindUnit(site.Value3).Health
         Return capacity
     End Function
 
@@ -1607,7 +1607,7 @@ Public Class PartyState
                 member.IncreaseMorale(1)
                 member.Wood = 0
                 leveledUp = True
-                Dim site As SextetNamedRecord = [Shared].Events.GetSite(memberId)
+                Dim site As SextetNamedRecord = [Shared].Events.FindTerrain(memberId)
                 ' A new treasure is found when a 1 to 100 roll is at most Morale × 20 plus the
                 ' Luck bonus × 5. Morale 2 with Luck2 slotted gives 50, and from Morale 5
                 ' every roll succeeds. A treasure already collected ends the attempt.
@@ -1675,13 +1675,13 @@ Public Class PartyState
     Public Function BuildMemberReport() As ArrayList
         Dim rows As New ArrayList
         For Each member As ProgressData In Me.members
-            ' Only sites whose tile Progress is 20 or more are listed. AnyMemberInRange uses
+            ' Only sites whose tile exploration (Stat04) is 20 or more are listed. AnyMemberInRange uses
             ' the same threshold and must change with it.
-            If [Shared].Kingdom.GetTile(member.Gold, member.Soldiers, member.Food).Progress >= 20 Then
-                Dim site As SextetNamedRecord = [Shared].Events.GetSite(member.Population)
+            If [Shared].Kingdom.FindPlot(member.Gold, member.Soldiers, member.Food).Stat04 >= 20 Then
+                Dim site As SextetNamedRecord = [Shared].Events.FindTerrain(member.Population)
                 Dim row As New FieldRow(20, False)
                 row.AppendText = site.Label
-                row.AppendText = [Shared].Kingdom.GetAreaName(member.Gold)
+                row.AppendText = [Shared].Kingdom.GetRegionLabel(member.Gold)
                 row.AppendText = CStr(member.Wood)
                 row.AppendText = CStr(member.Stone)
                 row.AppendText = CStr(member.Morale)
@@ -1712,7 +1712,7 @@ Public Class PartyState
     Public Function AnyMemberInRange() As Boolean
         Dim found As Boolean = False
         For Each member As ProgressData In Me.members
-            If [Shared].Kingdom.GetTile(member.Gold, member.Soldiers, member.Food).Progress >= 20 Then
+            If [Shared].Kingdom.FindPlot(member.Gold, member.Soldiers, member.Food).Stat04 >= 20 Then
                 found = True
                 Exit For
             End If
@@ -1733,7 +1733,7 @@ Public Class PartyState
     Public Function GetTreasureName(ByVal treasureId As Integer) As String
         Dim name As String = ""
         Try
-            name = [Shared].Events.GetTreasure(treasureId).Label
+            name = [Shared].Events.FindEffect(treasureId).Label
         Catch ex As Exception
         End Try
         Return name
@@ -1769,7 +1769,7 @@ Public Class PartyState
             isMet = False
         Else
             isMet = True
-            For Each treasure As NamedPairRecord In [Shared].Events.GetTreasureList()
+            For Each treasure As NamedPairRecord In [Shared].Events.GetEffects()
                 If treasure.SecondValue = comboId Then
                     If Me.IsTreasureCollected(treasure.FirstValue) = False Then
                         isMet = False
@@ -1787,8 +1787,8 @@ Public Class PartyState
     ''' </summary>
     Public Function SumTreasureBonus(ByVal bonus As LabelTables.PolicyBonus) As Integer
         Dim total As Integer = 0
-        Dim comboList As Collection = [Shared].Events.GetComboList()
-        Dim treasureList As Collection = [Shared].Events.GetTreasureList()
+        Dim comboList As Collection = [Shared].Events.GetBonuses()
+        Dim treasureList As Collection = [Shared].Events.GetEffects()
         For Each combo As NamedTripleRecord In comboList
             If combo.SecondValue = bonus Then
                 Dim isComplete As Boolean = True
@@ -1839,15 +1839,15 @@ Public Class PartyState
             ' Added before AreRequirementsMet runs, so the new treasure counts toward its own
             ' combo.
             Me.treasures.Add(newTreasure, "ID" & newTreasure.TurnCount)
-            Dim treasureData As NamedPairRecord = [Shared].Events.GetTreasure(treasureId)
+            Dim treasureData As NamedPairRecord = [Shared].Events.FindEffect(treasureId)
             If treasureData.SecondValue > 0 AndAlso Me.AreRequirementsMet(treasureData.SecondValue) = True AndAlso Me.IsUnlocked(treasureData.SecondValue) = False Then
                 Me.AddUnlockedId(treasureData.SecondValue)
                 comboId = treasureData.SecondValue
-                Dim combo As NamedTripleRecord = [Shared].Events.GetCombo(treasureData.SecondValue)
+                Dim combo As NamedTripleRecord = [Shared].Events.FindBonus(treasureData.SecondValue)
                 ' Bonus kind 7 is paid to the player once, here. Other bonus kinds are read on
                 ' demand through SumTreasureBonus.
                 If combo.SecondValue = 7 Then
-                    [Shared].Player.AddComboBonus(combo.ThirdValue)
+                    [Shared].Player.AddOrders(combo.ThirdValue)
                 End If
             End If
         Else
@@ -1858,11 +1858,11 @@ Public Class PartyState
     '既に持っている財宝とComboについて一覧
     Public Function BuildTreasureMenu() As ArrayList
         Dim rows As New ArrayList
-        Dim siteList As Collection = [Shared].Events.GetSiteList()
+        Dim siteList As Collection = [Shared].Events.GetTerrains()
         For Each treasure As TurnState In Me.treasures
             If treasure.IsPlayerTurn = True Then
                 Dim row As New FieldRow(20, False)
-                Dim treasureData As NamedPairRecord = [Shared].Events.GetTreasure(treasure.TurnCount)
+                Dim treasureData As NamedPairRecord = [Shared].Events.FindEffect(treasure.TurnCount)
                 row.AppendText = treasureData.Label
                 For Each site As SextetNamedRecord In siteList
                     ' When no site holds the treasure, no site column is added and the later
@@ -1873,7 +1873,7 @@ Public Class PartyState
                     End If
                 Next
                 If treasureData.SecondValue > 0 Then
-                    Dim combo As NamedTripleRecord = [Shared].Events.GetCombo(treasureData.SecondValue)
+                    Dim combo As NamedTripleRecord = [Shared].Events.FindBonus(treasureData.SecondValue)
                     ' Shows k/n: this treasure's position among its combo's treasures in
                     ' master list order, over the combo's size.
                     row.AppendText = combo.Label & "(" & Me.CountTreasureOrder(treasureData.FirstValue) & "/" & Me.CountTreasuresOfBonus(treasureData.SecondValue) & ")"
@@ -1893,7 +1893,7 @@ Public Class PartyState
     ''' </summary>
     Private Function CountTreasuresOfBonus(ByVal bonus As LabelTables.PolicyBonus) As Integer
         Dim count As Integer = 0
-        For Each treasure As NamedPairRecord In [Shared].Events.GetTreasureList()
+        For Each treasure As NamedPairRecord In [Shared].Events.GetEffects()
             Dim treasureBonus As LabelTables.PolicyBonus = CType(treasure.SecondValue, LabelTables.PolicyBonus)
             If bonus = treasureBonus Then
                 count += 1
@@ -1903,8 +1903,8 @@ Public Class PartyState
     End Function
     Private Function CountTreasureOrder(ByVal treasureId As Integer) As Integer
         Dim count As Integer = 0
-        Dim target As NamedPairRecord = [Shared].Events.GetTreasure(treasureId)
-        For Each treasure As NamedPairRecord In [Shared].Events.GetTreasureList()
+        Dim target As NamedPairRecord = [Shared].Events.FindEffect(treasureId)
+        For Each treasure As NamedPairRecord In [Shared].Events.GetEffects()
             Dim treasureBonus As LabelTables.PolicyBonus = CType(treasure.SecondValue, LabelTables.PolicyBonus)
             If target.SecondValue = treasureBonus Then
                 count += 1
@@ -1919,7 +1919,7 @@ Public Class PartyState
     Public Function HasAllTreasuresCollected() As Boolean
         ' Also returns True for an empty treasure list.
         Dim allCollected As Boolean = True
-        Dim treasureList As Collection = [Shared].Events.GetTreasureList()
+        Dim treasureList As Collection = [Shared].Events.GetEffects()
         For Each treasureData As NamedPairRecord In treasureList
             Dim found As Boolean = False
             For Each treasure As TurnState In Me.treasures
@@ -1966,7 +1966,7 @@ Public Class PartyState
     Public Function GetCatalogName(ByVal monsterId As Integer) As String
         Dim name As String = ""
         Try
-            name = [Shared].Events.GetMonster(monsterId).Label
+            name = [Shared].Events.FindEnemy(monsterId).Label
         Catch ex As Exception
         End Try
         Return name
@@ -1975,7 +1975,7 @@ Public Class PartyState
         Dim rows As New ArrayList
         For Each entry As TwoCounterSet In catalogEntries
             Dim row As New FieldRow(30, False)
-            Dim monster As SaveRecord = [Shared].Events.GetMonster(entry.Counter1)
+            Dim monster As SaveRecord = [Shared].Events.FindEnemy(entry.Counter1)
             row.AppendText = monster.Label
             row.AppendText = [Shared].Catalog.GetMonsterFamilyLabel(monster.Slot12)
             row.AppendText = CStr(entry.Counter2)
@@ -2052,7 +2052,7 @@ Public Class PartyState
     'ユニットスキルを全て獲得しているか
     Public Function HasAllRequiredSkills() As Boolean
         Dim hasAll As Boolean = True
-        For Each skill As LabeledPairRecord In [Shared].Events.GetSkillList()
+        For Each skill As LabeledPairRecord In [Shared].Events.GetChapters()
             If Me.HasSkill(skill.FirstValue) = False Then
                 hasAll = False
                 Exit For
@@ -2062,7 +2062,7 @@ Public Class PartyState
     End Function
 
     Public Function BuildSkillListMenu() As ArrayList
-        Dim skillList As Collection = [Shared].Events.GetSkillList()
+        Dim skillList As Collection = [Shared].Events.GetChapters()
         Dim rows As New ArrayList
         For Each skill As LabeledPairRecord In skillList
             If Me.HasSkill(skill.FirstValue) Then
@@ -2225,7 +2225,7 @@ Public Class PartyState
         For counter As Integer = 0 To 5
             Dim skill As LabelTables.Skill = CType(unit(counter), LabelTables.Skill)
             Select Case trait
-                Case LabelTables.Trait.Attack
+                Case LabelTables.Trait.AttackBoost
                     If skill = LabelTables.Skill.AttackBoost Then
                         bonus += 25
                     ElseIf skill = LabelTables.Skill.AttackBoostPlus Then
@@ -2233,13 +2233,13 @@ Public Class PartyState
                     ElseIf skill = LabelTables.Skill.AttackBoostPlusPlus Then
                         bonus += 100
                     End If
-                Case LabelTables.Trait.FoodUpkeep
+                Case LabelTables.Trait.FoodConsumptionDown
                     If skill = LabelTables.Skill.FoodStorage Then
                         bonus += 1
                     ElseIf skill = LabelTables.Skill.FoodPreservation Then
                         bonus += 2
                     End If
-                Case LabelTables.Trait.Defense
+                Case LabelTables.Trait.DefenseBoost
                     If skill = LabelTables.Skill.DefenseBoost Then
                         bonus += 25
                     ElseIf skill = LabelTables.Skill.DefenseBoostPlus Then
@@ -2247,13 +2247,13 @@ Public Class PartyState
                     ElseIf skill = LabelTables.Skill.DefenseBoostPlusPlus Then
                         bonus += 100
                     End If
-                Case LabelTables.Trait.FormationExp
+                Case LabelTables.Trait.ExpUp
                     If skill = LabelTables.Skill.Perception Then
                         bonus += 2
                     ElseIf skill = LabelTables.Skill.Embodiment Then
                         bonus += 5
                     End If
-                Case LabelTables.Trait.FoodFind
+                Case LabelTables.Trait.FoodUp
                     If skill = LabelTables.Skill.Gathering Then
                         bonus += 1
                     ElseIf skill = LabelTables.Skill.GatheringArt Then
@@ -2265,7 +2265,7 @@ Public Class PartyState
                     ElseIf skill = LabelTables.Skill.DangerSense Then
                         bonus += 5
                     End If
-                Case LabelTables.Trait.AmbushRate
+                Case LabelTables.Trait.AmbushUp
                     If skill = LabelTables.Skill.Ambush Then
                         bonus += 2
                     ElseIf skill = LabelTables.Skill.Onslaught Then
@@ -2279,43 +2279,43 @@ Public Class PartyState
                     ElseIf skill = LabelTables.Skill.LuckPlusPlus Then
                         bonus += 3
                     End If
-                Case LabelTables.Trait.DungeonExplore
+                Case LabelTables.Trait.LabyrinthExploreUp
                     If skill = LabelTables.Skill.LabyrinthLore Then
                         bonus += 1
                     ElseIf skill = LabelTables.Skill.LabyrinthThinking Then
                         bonus += 2
                     End If
-                Case LabelTables.Trait.MoveCost
+                Case LabelTables.Trait.MoveCostDown
                     If skill = LabelTables.Skill.Dash Then
                         bonus += 1
                     ElseIf skill = LabelTables.Skill.Sprint Then
                         bonus += 2
                     End If
-                Case LabelTables.Trait.RestRecovery
+                Case LabelTables.Trait.RecoveryUp
                     If skill = LabelTables.Skill.Endurance Then
                         bonus += 2
                     ElseIf skill = LabelTables.Skill.Survival Then
                         bonus += 5
                     End If
-                Case LabelTables.Trait.ResourceGain
+                Case LabelTables.Trait.ResourceUp
                     If skill = LabelTables.Skill.Mining Then
                         bonus += 2
                     ElseIf skill = LabelTables.Skill.MiningArt Then
                         bonus += 5
                     End If
-                Case LabelTables.Trait.Stealth
+                Case LabelTables.Trait.EncounterDown
                     If skill = LabelTables.Skill.Concealment Then
                         bonus += 2
                     ElseIf skill = LabelTables.Skill.PresenceCut Then
                         bonus += 5
                     End If
-                Case LabelTables.Trait.TileExplore
+                Case LabelTables.Trait.TileExploreUp
                     If skill = LabelTables.Skill.Geology Then
                         bonus += 1
                     ElseIf skill = LabelTables.Skill.HawkEye Then
                         bonus += 2
                     End If
-                Case LabelTables.Trait.TrapTrigger
+                Case LabelTables.Trait.TrapFind
                     If skill = LabelTables.Skill.TrapFind Then
                         bonus += 4
                     ElseIf skill = LabelTables.Skill.TrapSeeThrough Then
@@ -2327,19 +2327,19 @@ Public Class PartyState
                     ElseIf skill = LabelTables.Skill.TrapGodEvade Then
                         bonus += 8
                     End If
-                Case LabelTables.Trait.HorseFind
+                Case LabelTables.Trait.HorseFound
                     If skill = LabelTables.Skill.Jockey Then
                         bonus += 3
                     ElseIf skill = LabelTables.Skill.GreatJockey Then
                         bonus += 10
                     End If
-                Case LabelTables.Trait.ForestExplore
+                Case LabelTables.Trait.ForestSpecialist
                     If skill = LabelTables.Skill.ForestDweller Then
                         bonus += 1
                     ElseIf skill = LabelTables.Skill.Ranger Then
                         bonus += 3
                     End If
-                Case LabelTables.Trait.EncounterReduction
+                Case LabelTables.Trait.EncounterRateDown
                     If skill = LabelTables.Skill.Threaten Then
                         bonus += 2
                     ElseIf skill = LabelTables.Skill.Intimidate Then
@@ -2347,31 +2347,31 @@ Public Class PartyState
                     ElseIf skill = LabelTables.Skill.Awe Then
                         bonus += 3
                     End If
-                Case LabelTables.Trait.FoodDrop
+                Case LabelTables.Trait.FoodGain
                     If skill = LabelTables.Skill.Dismantle Then
                         bonus += 2
                     ElseIf skill = LabelTables.Skill.DismantleMaster Then
                         bonus += 5
                     End If
-                Case LabelTables.Trait.ResourceDrop
+                Case LabelTables.Trait.Scavenge
                     If skill = LabelTables.Skill.Skinning Then
                         bonus += 2
                     ElseIf skill = LabelTables.Skill.SkinningMaster Then
                         bonus += 5
                     End If
-                Case LabelTables.Trait.Critical
+                Case LabelTables.Trait.Lethal
                     If skill = LabelTables.Skill.CriticalStrike Then
                         bonus += 10
                     ElseIf skill = LabelTables.Skill.AssassinArt Then
                         bonus += 30
                     End If
-                Case LabelTables.Trait.Accuracy
+                Case LabelTables.Trait.HitUp
                     If skill = LabelTables.Skill.Focus Then
                         bonus += 20
                     ElseIf skill = LabelTables.Skill.MentalUnity Then
                         bonus += 40
                     End If
-                Case LabelTables.Trait.ResourceCapacity
+                Case LabelTables.Trait.Strength
                     If skill = LabelTables.Skill.StrongMan Then
                         bonus += 50
                     ElseIf skill = LabelTables.Skill.GreatStrength Then
@@ -2415,7 +2415,7 @@ Public Class PartyState
     Public Function AddExtraStat(ByVal personId As Integer, ByVal category As LabelTables.SkillCategory) As Integer
         Dim gained As Integer = 0
         Dim exists As Boolean = False
-        Dim person As NamedScoreRecord = [Shared].Events.GetPerson(personId)
+        Dim person As NamedScoreRecord = [Shared].Events.FindWeapon(personId)
         Dim previousCount As Integer = 0
         For Each stat As QuintState In Me.extraStats
             If stat.SlotTwo = personId AndAlso stat.SlotThree = category Then
@@ -2451,7 +2451,7 @@ Public Class PartyState
         ' The seed is built only from the player's two seeds, the person, the category and how
         ' many rolls this pair had before. Each successive roll for one pair therefore uses a
         ' different seed.
-        Dim seed As Integer = [Shared].Player.RandomSeedA + personId + [Shared].Player.RandomSeedB + category + previousCount
+        Dim seed As Integer = [Shared].Player.Workers + personId + [Shared].Player.TurnCount + category + previousCount
         gained = Me.RollExtraStat(personId, category, seed, previousCount)
         ' This runs after the record exists in both paths, so the gain goes to the new record
         ' and the updated record alike.
@@ -2474,7 +2474,7 @@ Public Class PartyState
         Dim result As Integer = 0
         'リール
         Dim roll As Integer = MiscTools.NextSeededRandom(1, 100, seed)
-        Dim person As NamedScoreRecord = [Shared].Events.GetPerson(personId)
+        Dim person As NamedScoreRecord = [Shared].Events.FindWeapon(personId)
         Dim rank1Rates As Integer() = {10, 15, 20, 25}
         Dim rank2Rates As Integer() = {20, 20, 25, 30}
         Dim rank3Rates As Integer() = {30, 25, 20, 15}
@@ -2554,16 +2554,16 @@ Public Class PartyState
     ''' otherwise.
     ''' </summary>
     Public Sub ExportTreasureListToClipboard()
-        Dim siteList As Collection = [Shared].Events.GetSiteList()
+        Dim siteList As Collection = [Shared].Events.GetTerrains()
         Dim report As String = ""
         For counter As Integer = 1 To 30
-            Dim area As CharacterRecord = [Shared].Events.GetArea(counter)
-            report &= "ID = " & counter & " " & [Shared].Kingdom.GetAreaName(counter) & " Limit " & area.IsAlive & vbCrLf & vbCrLf
+            Dim area As CharacterRecord = [Shared].Events.FindUnit(counter)
+            report &= "ID = " & counter & " " & [Shared].Kingdom.GetRegionLabel(counter) & " Limit " & area.IsAlive & vbCrLf & vbCrLf
             For Each site As SextetNamedRecord In siteList
                 If site.Value3 = counter Then
-                    Dim treasure As NamedPairRecord = [Shared].Events.GetTreasure(site.Value4)
+                    Dim treasure As NamedPairRecord = [Shared].Events.FindEffect(site.Value4)
                     If treasure.SecondValue > 0 Then
-                        Dim combo As NamedTripleRecord = [Shared].Events.GetCombo(treasure.SecondValue)
+                        Dim combo As NamedTripleRecord = [Shared].Events.FindBonus(treasure.SecondValue)
                         report &= site.Label & "(" & site.Value1 & ") 財宝 " & treasure.Label & "(" & treasure.FirstValue & ") Combo " & combo.Label & "(" & combo.FirstValue & ") " & [Shared].Catalog.GetPolicyBonusLabel(combo.SecondValue) & "+" & combo.ThirdValue & vbCrLf
                     Else
                         report &= site.Label & "(" & site.Value1 & ") 財宝 " & treasure.Label & "(" & treasure.FirstValue & ") Combo なし" & vbCrLf
@@ -2573,14 +2573,14 @@ Public Class PartyState
             report &= vbCrLf
         Next
         report &= vbCrLf
-        Dim comboList As Collection = [Shared].Events.GetComboList()
+        Dim comboList As Collection = [Shared].Events.GetBonuses()
         For Each combo As NamedTripleRecord In comboList
             Dim isFindable As Boolean = True
 
             For Each site As SextetNamedRecord In siteList
                 ' A combo is reported findable only when none of its sites lies in an area
                 ' whose IsAlive is True.
-                If [Shared].Events.GetTreasure(site.Value4).SecondValue = combo.FirstValue AndAlso [Shared].Events.GetArea(site.Value3).IsAlive = True Then
+                If [Shared].Events.FindEffect(site.Value4).SecondValue = combo.FirstValue AndAlso [Shared].Events.FindUnit(site.Value3).IsAlive = True Then
                     isFindable = False
                     Exit For
                 End If
@@ -2598,7 +2598,7 @@ Public Class PartyState
 
     Public Sub ExportUnitStatsToClipboard()
         Dim report As String = ""
-        Dim personList As Collection = [Shared].Events.GetPersonList()
+        Dim personList As Collection = [Shared].Events.GetArmors()
 
         For count As Integer = 1 To 5
             For Each person As NamedScoreRecord In personList
@@ -2630,7 +2630,7 @@ Public Class PartyState
     End Sub
 
     Public Sub ExportPersonStatsToClipboard()
-        Dim personList As Collection = [Shared].Events.GetPersonList()
+        Dim personList As Collection = [Shared].Events.GetArmors()
         Dim report As String = ""
         For Each person As NamedScoreRecord In personList
             Dim minStats([Shared].Catalog.GetSetting48()) As Integer

@@ -75,14 +75,14 @@ Public Class ProductPanel
                 ' drawn next sits on the bottom edge of the panel, with the icon inset 3 pixels
                 ' inside it.
                 Dim rs As ItemRecord
-                rs = [Shared].Events.GetItem(.Counter2)
+                rs = [Shared].Events.FindFaction(.Counter2)
 
                 '↓Bitmap
-                Canvas.DrawImage(CType([Shared].Images.GetImage("枠特産品"), Image), _left, _top + _height - 56, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+                Canvas.DrawImage(CType([Shared].Images.Get("枠特産品"), Image), _left, _top + _height - 56, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
                 '↓Bitmap
-                Canvas.DrawImage(CType([Shared].Images.GetImage([Shared].Stats.GetImageKey(.Counter2)), Image), _left + 3, _top + _height - 56 + 3, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+                Canvas.DrawImage(CType([Shared].Images.Get([Shared].Stats.FormatCode(.Counter2)), Image), _left + 3, _top + _height - 56 + 3, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
 
-                Call MiscTools.DrawTextWithOutline(Canvas, [Shared].Stats.GetName(.Counter2) & "(" & rs.Value3 & "個)を" & .Counter5 & "セット", UiFonts.UiFont14, 0, Left + 56, Top, 300, 30, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Call MiscTools.DrawTextWithOutline(Canvas, [Shared].Stats.GetItemName(.Counter2) & "(" & rs.Value3 & "個)を" & .Counter5 & "セット", UiFonts.UiFont14, 0, Left + 56, Top, 300, 30, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
 
                 Dim strText As String = ""
                 ' Any positive Counter3 shows the in-production label; zero or less shows the
@@ -102,8 +102,8 @@ Public Class ProductPanel
 
                 ' Total material cost followed by its breakdown; a unit cost of 12 for 3 sets
                 ' shows "36(12*3)".
-                Call MiscTools.DrawTextWithOutline(Canvas, "原料費 " & ([Shared].Stats.GetMaterialCost(.Counter2, False) * .Counter5) & "(" & [Shared].Stats.GetMaterialCost(.Counter2, False) & "*" & .Counter5 & ")", UiFonts.UiFont12, 0, Left + 56, Top + 20, SubDlgWidth, 30, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
-                Call MiscTools.DrawTextWithOutline(Canvas, "売却数 " & [Shared].Stats.GetSoldCount(.Counter2), UiFonts.UiFont12, 0, Left + 56, Top + 40, SubDlgWidth, 30, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Call MiscTools.DrawTextWithOutline(Canvas, "原料費 " & ([Shared].Stats.GetProductionCost(.Counter2, False) * .Counter5) & "(" & [Shared].Stats.GetProductionCost(.Counter2, False) & "*" & .Counter5 & ")", UiFonts.UiFont12, 0, Left + 56, Top + 20, SubDlgWidth, 30, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                Call MiscTools.DrawTextWithOutline(Canvas, "売却数 " & [Shared].Stats.GetCount(.Counter2), UiFonts.UiFont12, 0, Left + 56, Top + 40, SubDlgWidth, 30, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                 Call MiscTools.DrawTextWithOutline(Canvas, "価格 " & rs.Value4, UiFonts.UiFont12, 0, Left + 56, Top + 60, SubDlgWidth, 30, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
             End If
         End With

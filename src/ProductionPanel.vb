@@ -23,25 +23,25 @@ End Sub
 #Region "画像表示"
 Private Sub DrawPreview(Optional naiyou As Integer = 0)
     Dim g As Graphics = CreateOverlayGraphics(True, 50)
-    Dim x As Integer = OriginX + [Shared].Texts.GetListWidth(_listTitle) + 50
+    Dim x As Integer = OriginX + [Shared].Texts.TotalWidth(_listTitle) + 50
     If naiyou > 0 Then
         ''生産物ボックス
-        g.DrawImage(CType([Shared].Images.GetImage("枠特産品"), Image), x, OriginY, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+        g.DrawImage(CType([Shared].Images.Get("枠特産品"), Image), x, OriginY, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
         ''生産物
-        g.DrawImage(CType([Shared].Images.GetImage([Shared].Stats.GetProductImageName(naiyou)), Image), x + 3, OriginY + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+        g.DrawImage(CType([Shared].Images.Get([Shared].Stats.FormatCode(naiyou)), Image), x + 3, OriginY + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
     End If
     g.Dispose()
     Refresh()
 End Sub
 Public Sub SetTile(ByVal argya As Integer, ByVal argch As Integer)
     you = argya : chi = argch : naiyou = 0
-    seikanbutu = [Shared].Kingdom.GetTileStatus(argya, argch)
+    seikanbutu = [Shared].Kingdom.FindPlot(argya, argch)
 
     ResetList()
 
     DrawPreview()
 
-    Dim hanten As ArrayList = [Shared].Kingdom.GetImprovementList(you, chi)
+    Dim hanten As ArrayList = [Shared].Kingdom.GetPlotDetails(you, chi)
     If hanten.Count > 0 Then
         ShowList(hanten, [Shared].Texts.GetColumnLayout(_listTitle))
     Else
@@ -74,8 +74,8 @@ Private Sub shubetsu_SelectedRadio(ByVal _ID As Integer, ByVal yobi As Integer) 
     End If
 End Sub
 Private Sub shuryo_DoClick() Handles Me.OkClicked
-    [Shared].Kingdom.ChangeProduct(you, chi, naiyou)
-    [Shared].Kingdom.RefreshTiles()
+    [Shared].Kingdom.AssignWorker(you, chi, naiyou)
+    [Shared].Kingdom.RecalculateIncome()
     Dismiss()
 End Sub
 #End Region

@@ -24,18 +24,18 @@ Public Class ProductionPanel2
 
                 Dim poxpX As Integer = 450
                 Dim poxpY As Integer = 500
-                g.DrawImage([Shared].Images.qo("枠船アイテム"), poxpX, poxpY, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+                g.DrawImage([Shared].Images.Get("枠船アイテム"), poxpX, poxpY, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
                 ' The icon key is "t" plus the id padded to three digits: id 7 gives "t007".
-                g.DrawImage([Shared].Images.qo("t" & value.ToString("000")), poxpX + 3, poxpY + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                g.DrawImage([Shared].Images.Get("t" & value.ToString("000")), poxpX + 3, poxpY + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
 
                 ' 原料
                 Dim sp1, cp1 As Integer
                 ' Up to five ingredient rows, 20 px apart. Ingredient 3 is drawn at y 540. Only
                 ' indexes for which exz returns True are drawn.
                 For i1 As Integer = 1 To 5
-                    If [Shared].Stats.exz(value, i1, sp1, cp1) Then
+                    If [Shared].Stats.TryGetIngredient(value, i1, sp1, cp1) Then
 
-                        Dim sp2 As String = "原料" & i1 & " " & [Shared].Stats.exw(sp1) & " " & cp1 & "個 売却数" & [Shared].Stats.eyn(sp1)
+                        Dim sp2 As String = "原料" & i1 & " " & [Shared].Stats.GetItemName(sp1) & " " & cp1 & "個 売却数" & [Shared].Stats.GetCount(sp1)
 
                         MiscTools.DrawTextWithOutline(g, sp2, UiFonts.UiFont12, 0, poxpX + 56, poxpY + ((i1 - 1) * 20), 400, 20, Color.White, Color.Black, StringAlignment.Near, StringAlignment.Center)
                     End If
@@ -94,9 +94,9 @@ Public Class ProductionPanel2
             End If
         End If
 
-        Dim lst2 As ArrayList = [Shared].Stats.eww(typ1, lst1, zan, tus, key3)
+        Dim lst2 As ArrayList = [Shared].Stats.BuildItemList(typ1, lst1, zan, tus, key3)
         If lst2.Count > 0 Then
-            ShowList(lst2, [Shared].Texts.abq(_listTitle))
+            ShowList(lst2, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "選択できる商品がありません", -10000, "", "", OriginX, OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
         End If
@@ -167,7 +167,7 @@ Public Class ProductionPanel2
 
         ' This local id1 hides the field. Scrolling only previews the row and leaves the id that
         ' OK submits unchanged.
-        Dim id1 As Integer = CInt(List.aio(obj, "ID"))
+        Dim id1 As Integer = CInt(List.GetCellByHeader(obj, "ID"))
         SliderInit(id1)
     End Sub
     Private Sub selectM1(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.CellHovered
@@ -178,7 +178,7 @@ Public Class ProductionPanel2
         If List(obj) = True Then
 
             ' 選択
-            id1 = CInt(List.aio(obj, "ID"))
+            id1 = CInt(List.GetCellByHeader(obj, "ID"))
             OkButton.Enabled = True
 
         End If

@@ -53,8 +53,8 @@ Public Class RegulationPanel
                         MiscTools.DrawTextWithOutline(g, "条例" & (i + 1), UiFonts.UiFont14, 0, .Left + 0, .Top, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         If fValue(i) > 0 Then
                             MiscTools.DrawTextWithOutline(g, [Shared].Catalog.GetCityPolicyLabel(CType(fValue(i), LabelTables.CityPolicy)), UiFonts.UiFont12, 0, .Left + 60, .Top, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                            MiscTools.DrawTextWithOutline(g, "費用 " & [Shared].Player.RuleGetValue(CType(fValue(i), LabelTables.CityPolicy)), UiFonts.UiFont12, 0, .Left + 200, .Top, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
-                            MiscTools.DrawTextWithOutline(g, [Shared].Player.RuleGetText(CType(fValue(i), LabelTables.CityPolicy)), UiFonts.UiFont12, 0, .Left + 60, .Top + 20, 540, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                            MiscTools.DrawTextWithOutline(g, "費用 " & [Shared].Player.GetDecreeCost(CType(fValue(i), LabelTables.CityPolicy)), UiFonts.UiFont12, 0, .Left + 200, .Top, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                            MiscTools.DrawTextWithOutline(g, [Shared].Player.GetDecreeDescription(CType(fValue(i), LabelTables.CityPolicy)), UiFonts.UiFont12, 0, .Left + 60, .Top + 20, 540, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         Else
                             MiscTools.DrawTextWithOutline(g, "未制定", UiFonts.UiFont12, 0, .Left + 60, .Top, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         End If
@@ -81,11 +81,11 @@ Public Class RegulationPanel
 
     Public Sub LoadValues()
         fNumberCurr = 0
-        fNumberMax = [Shared].Player.RuleListNumber
+        fNumberMax = [Shared].Player.GetOrdinanceCapacity()
         ShowOverlay()
         For i As Integer = 0 To fValue.Count - 1
             ' RuleGet is 1-based. All twelve slots are read, even beyond fNumberMax.
-            fValue(i) = [Shared].Player.RuleGet(i + 1)
+            fValue(i) = [Shared].Player.GetDecreeLevel(i + 1)
             fValuePrev(i) = fValue(i)
         Next
         FcDraw(0)
@@ -153,7 +153,7 @@ Public Class RegulationPanel
                 ' The slot is fixed before the dialog so the repeal hits the clicked slot whatever
                 ' the hover becomes.
                 Dim iTarget As Integer = fNumberCurr
-                If _ClickDialog(_choices, True, "はい") = DialogResult.OK Then
+                If ShowMessage(_choices, True, "はい") = DialogResult.OK Then
                     ' The repeal is only local. It takes effect when OK is pressed.
                     fValue(iTarget - 1) = 0
                     FcDraw()
@@ -174,18 +174,18 @@ Public Class RegulationPanel
     Private Sub FcBtnMain() Handles MyBase.OkClicked
         ' Without a ticket, nothing is paid or written. With one, payment is taken once, before
         ' any slot is stored.
-        If [Shared].Player.HasTicket() Then
-            [Shared].Player.RuleListPayment()
+        If [Shared].Player.HasSpareOrders() Then
+            [Shared].Player.ClearDecrees()
             For i As Integer = 0 To fNumberMax - 1
-                [Shared].Player.RuleSet(i + 1, fValue(i))
+                [Shared].Player.AddDecree(i + 1, fValue(i))
             Next
             ' Saved only after every slot has been written.
-            [Shared].Player.AutoSaveEvent(1)
+            [Shared].Player.AddTourists(1)
             Dismiss()
         Else
             _choices.Clear()
             GraphicsHelpers.AddTextBlock(_choices, "命令書がありません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-            _ClickDialog(_choices, False, "はい")
+            ShowMessage(_choices, False, "はい")
         End If
     End Sub
 End Class

@@ -13,7 +13,7 @@ Public Class ReserveListPanel
             .Visible = False
             .Enabled = False
         End With
-        List.hvk = True
+        List.UseCheckBoxes = True
         GraphicsHelpers.AddTextBlock(_messages, "商品確保", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "fix")
         GraphicsHelpers.AddTextBlock(_messages, "確保すると商品売却のおまかせの候補から外します", -10000, "", "", 20, 550, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
         For i = 0 To fMenuLabels.Count - 1
@@ -37,17 +37,17 @@ Public Class ReserveListPanel
                 fSecureTrade.SetMode(ReserveListPanel2.ReserveMode.Building)
             Case 2 '選択したリストを削除する
                 If List.Visible Then
-                    For i = 0 To List.hwb
+                    For i = 0 To List.LastRowIndex
                         If List(i) Then
-                            Dim id As Integer = CInt(List.aio(i, "ID"))
-                            Call [Shared].Stats.exl(id)
+                            Dim id As Integer = CInt(List.GetCellByHeader(i, "ID"))
+                            Call [Shared].Stats.RemoveReminder(id)
                         End If
                     Next
                     ReloadList()
                 End If
             Case 3 '全てのリストを削除する
-                If ebs("すべて削除していいですか?", True, "はい", False) = DialogResult.OK Then
-                    Call [Shared].Stats.exm()
+                If ShowMessage("すべて削除していいですか?", True, "はい", False) = DialogResult.OK Then
+                    Call [Shared].Stats.ClearReminders()
                     ReloadList()
                 End If
         End Select
@@ -59,9 +59,9 @@ Public Class ReserveListPanel
     Public Sub ReloadList()
         Call ResetList()
         Call DrawInfo()
-        Dim items As ArrayList = [Shared].Stats.exk()
+        Dim items As ArrayList = [Shared].Stats.GetReminderReport()
         If items.Count > 0 Then
-            Call ShowList(items, [Shared].Texts.abq(_listTitle))
+            Call ShowList(items, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "確保する商品がありません", -10000, "", "", OriginX, OriginY, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "")
         End If

@@ -45,7 +45,7 @@ Public Class ReserveListPanel2
 
             _listTitle = "商品確保登録リスト"
             _clickAdvances = False
-            lst1 = [Shared].Stats.exj()
+            lst1 = [Shared].Stats.GetStockReport()
 
             ' The quantity restarts at 1 on every Registry open. The label is read back from the
             ' slider so both show the same number.
@@ -62,7 +62,7 @@ Public Class ReserveListPanel2
 
         ' An empty list shows a message instead of rows, so no row can be hovered to enable OK.
         If lst1.Count > 0 Then
-            ShowList(lst1, [Shared].Texts.abq(_listTitle))
+            ShowList(lst1, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "確保できる商品がありません", -10000, "", "", OriginX, OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
         End If
@@ -126,9 +126,9 @@ Public Class ReserveListPanel2
 
         Select Case typ1
             Case ReserveListPanel2.ReserveMode.Registry
-                [Shared].Stats.exh(id1, cSlider(False), 0)
+                [Shared].Stats.AddReminder(id1, cSlider(False), 0)
             Case ReserveListPanel2.ReserveMode.Building
-                [Shared].Stats.exn(id1)
+                [Shared].Stats.AddReminders(id1)
         End Select
 
         Dismiss()
@@ -143,7 +143,7 @@ Public Class ReserveListPanel2
         If List(obj) = True Then
 
             ' 選択
-            id1 = CInt(List.aio(obj, "ID"))
+            id1 = CInt(List.GetCellByHeader(obj, "ID"))
             OkButton.Enabled = True
 
             ' 登録の時だけカーソルをスライダーに合わせる

@@ -33,7 +33,7 @@ Public Class SaveLoadScreen
     Private Sub InitSaveFile(ByVal IDstr As String)
         Dim dpath As String = Application.StartupPath & "\Save\ieokp_" & IDstr & ".sav"
 
-        Dim data() As Byte = [Shared].Options.ReadAll(dpath)
+        Dim data() As Byte = [Shared].Options.ReadAllBytes(dpath)
         Dim olddata(data.Length - lHeadberti - 1) As Byte
 
         ' The first 480 bytes are the plain header, and the scrambled state starts right after it.
@@ -47,25 +47,25 @@ Public Class SaveLoadScreen
         ' Seven comma-separated sections are required. Any other count skips the load without an
         ' error, so no SaveState output may contain a comma.
         If UBound(str) = 6 Then
-            [Shared].Player.LoadState(str(0))
-            [Shared].Stats.LoadState(str(1))
-            [Shared].Kingdom.LoadState(str(2))
+            [Shared].Player.DeserializeState(str(0))
+            [Shared].Stats.Deserialize(str(1))
+            [Shared].Kingdom.Deserialize(str(2))
             [Shared].Population.LoadState(str(3))
             [Shared].Turns.LoadState(str(4))
             [Shared].Satisfaction.LoadState(str(5))
-            [Shared].Military.LoadState(str(6))
+            [Shared].Military.Deserialize(str(6))
             ' Followers are reset and everything refreshed only after all seven states are in
             ' place.
-            [Shared].Player.ResetFollowers()
-            [Shared].Player.RefreshAll()
+            [Shared].Player.StartTurnClock()
+            [Shared].Player.ResetAchievements()
         End If
     End Sub
 
     Private Sub SaveData(ByVal IDstr As String)
         Dim dpath As String = Application.StartupPath & "\Save\ieokp_" & IDstr & ".sav"
 
-        Dim data() As Byte = System.Text.Encoding.Unicode.GetBytes([Shared].Player.GetHeader())
-        Dim strDATA As String = [Shared].Player.SaveState() & "," & [Shared].Stats.SaveState() & "," & [Shared].Kingdom.SaveState() & "," & [Shared].Population.SaveState() & "," & [Shared].Turns.SaveState() & "," & [Shared].Satisfaction.SaveState() & "," & [Shared].Military.SaveState()
+        Dim data() As Byte = System.Text.Encoding.Unicode.GetBytes([Shared].Player.BuildSaveSummary())
+        Dim strDATA As String = [Shared].Player.SerializeState() & "," & [Shared].Stats.Serialize() & "," & [Shared].Kingdom.Serialize() & "," & [Shared].Population.SaveState() & "," & [Shared].Turns.SaveState() & "," & [Shared].Satisfaction.SaveState() & "," & [Shared].Military.Serialize()
         Dim olddata() As Byte = System.Text.Encoding.Unicode.GetBytes(strDATA)
         Dim newdata() As Byte = MiscTools.ScrambleBytes(olddata, "僕は王国行政官プラス")
         ' The size is 480 plus newdata.Length bytes. For 100 scrambled bytes, UBound is 99 and the
@@ -76,7 +76,7 @@ Public Class SaveLoadScreen
         '暗号データ転送
         MiscTools.MoveMemory(DataORedit(lHeadberti), newdata(0), UBound(newdata) + 1)
         '既存のファイルを消す
-        [Shared].Options.Delete(dpath)
+        [Shared].Options.DeleteFile(dpath)
         '保存実行
         [Shared].Options.WriteAll(dpath, DataORedit)
     End Sub
@@ -91,8 +91,8 @@ Public Class SaveLoadScreen
             .SetText(1, IDstr)
             Dim data() As Byte
 
-            If [Shared].Options.Exists(dpath) Then
-                data = [Shared].Options.ReadHead(dpath, lHeadberti)
+            If [Shared].Options.FileExists(dpath) Then
+                data = [Shared].Options.ReadBytesRange(dpath, lHeadberti)
                 ' The header is UTF-16 text split on backslashes. Its last field carries the zero
                 ' padding from the 480-byte region.
                 Dim spl() As String = System.Text.Encoding.Unicode.GetString(data, 0, data.Length).Split("\"c)
@@ -104,7 +104,7 @@ Public Class SaveLoadScreen
                 End If
 
                 If (UBound(spl) = 12) OrElse (UBound(spl) = 13 AndAlso he13 = "ieokptrial") Then
-                    .SetText(2, [Shared].Player.GetGameTitle(spl(0)))
+                    .SetText(2, [Shared].Player.FormatTurnDate(spl(0)))
                     .SetText(3, spl(1))
                     .SetText(4, spl(2))
                     .SetText(5, spl(3))
@@ -147,7 +147,7 @@ Public Class SaveLoadScreen
 
         With cList
             .AllowSort = False
-            .SetRows([Shared].Texts.GetList("ゲームデータ"), Datasu, True)
+            .CreateCList([Shared].Texts.GetColumnLayout("ゲームデータ"), Datasu, True)
         End With
 
     End Sub
@@ -194,7 +194,7 @@ Public Class SaveLoadScreen
         bit.SetResolution(96.012F, 96.012F)
 
         Using Gr As Graphics = System.Drawing.Graphics.FromImage(bit)
-            Gr.DrawImage([Shared].Images.GetImage("行政官部屋"), 0, 0, New Rectangle(0, 0, bit.Width, bit.Height), GraphicsUnit.Pixel)
+            Gr.DrawImage([Shared].Images.Get("行政官部屋"), 0, 0, New Rectangle(0, 0, bit.Width, bit.Height), GraphicsUnit.Pixel)
         End Using
 
         'Disp全体を作る
@@ -330,7 +330,7 @@ Public Class SaveLoadScreen
     Private Sub Disp_ChoiceStart()
         ' This runs only when the "movecursol" option exists and is true. It centres the cursor on
         ' the command label.
-        If [Shared].Config.ContainsKey("movecursol") AndAlso CBool([Shared].Config("movecursol")) Then
+        If [Shared].Config.HasKey("movecursol") AndAlso CBool([Shared].Config("movecursol")) Then
             Dim ces As Point = cCmd.ClientRectangle.Location
             Dim cea As Point = cCmd.PointToScreen(ces)
             cea.X += cCmd.Width \ 2
@@ -394,7 +394,7 @@ Public Class SaveLoadScreen
 
         fDialog = New InputDialog([Shared].MainForm)
         Dim mvcursol As Boolean = False
-        If [Shared].Config.ContainsKey("movecursol") Then
+        If [Shared].Config.HasKey("movecursol") Then
             mvcursol = CBool([Shared].Config("movecursol"))
         End If
 

@@ -51,7 +51,7 @@ Public Class ScenarioScreen
 
     Private Sub Back(ByRef dc As Graphics, ByVal BackName As String)
         If Not (GetImageFlg) Then
-            dc.DrawImage([Shared].Images.GetImage(BackName), 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
+            dc.DrawImage([Shared].Images.Get(BackName), 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
         Else
             dc.DrawImage(GetImageBm, 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
         End If
@@ -66,7 +66,7 @@ Public Class ScenarioScreen
         ' Ids of zero or less draw no portrait, and the speaker name overlays the bottom 30 pixels
         ' of the portrait box.
         If Faceid > 0 Then
-            dc.DrawImage([Shared].Images.GetImage([Shared].Missions.GetFaceImageName(Faceid)), _
+            dc.DrawImage([Shared].Images.Get([Shared].Missions.GetFaceImageName(Faceid)), _
                         DistitilePos.Left + DistitileFacepicPos.Left, DistitilePos.Top + DistitileFacepicPos.Top, _
                         New Rectangle(0, 0, DistitileFacepicPos.Width, DistitileFacepicPos.Height), GraphicsUnit.Pixel)
 
@@ -108,7 +108,7 @@ Public Class ScenarioScreen
 
         NowSceneID = SceneID
         Using g = Graphics.FromImage(Disp.Image)
-            g.DrawImage([Shared].Images.GetImage([Shared].Missions.GetBackgroundName(SceneID)), 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
+            g.DrawImage([Shared].Images.Get([Shared].Missions.GetBackgroundName(SceneID)), 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
         End Using
 
         With Disp

@@ -46,7 +46,7 @@ Module ScreenPainter
             For Each M As ExtendedRecord In 部隊達
                 If M.Pan = Index Then
                     If M.Offset > 0 AndAlso M.Muted = False Then
-                        Dim unit As SaveRecord = [Shared].Events.GetUnitRecord(M.Depth)
+                        Dim unit As SaveRecord = [Shared].Events.FindEnemy(M.Depth)
 
                         Dim sx As Integer = 0
                         Dim sy As Integer = 0
@@ -55,7 +55,7 @@ Module ScreenPainter
                         Dim filename As String = "m" & unit.Slot0.ToString("000")
                         ' Only the top-left size*100 square of "m" plus the three-digit Slot0
                         ' (e.g. "m007") is drawn.
-                        g.DrawImage([Shared].Images.GetImage(filename), sx, sy, New Rectangle(0, 0, unit.Slot8 * 100, unit.Slot8 * 100), GraphicsUnit.Pixel)
+                        g.DrawImage([Shared].Images.Get(filename), sx, sy, New Rectangle(0, 0, unit.Slot8 * 100, unit.Slot8 * 100), GraphicsUnit.Pixel)
                     End If
                     Exit For
                 End If
@@ -76,7 +76,7 @@ Module ScreenPainter
             ' This puts the text 20 px above the bottom edge of the unit's square sprite
             ' (size*100).
             sy += unit.Rate * 100 - 20
-            MiscTools.DrawStringSmooth(g, [Shared].Military.GetUnitName(unit.Depth) & "の攻撃", UiFonts.UiFont12, New Rectangle(sx, sy, 300, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+            MiscTools.DrawStringSmooth(g, [Shared].Military.GetCatalogName(unit.Depth) & "の攻撃", UiFonts.UiFont12, New Rectangle(sx, sy, 300, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
             unit = Nothing
         End If
 
@@ -85,7 +85,7 @@ Module ScreenPainter
         '
         For Each Mono As ExtendedRecord In 部隊達
             If Mono.Title <> "" Then
-                Dim unit As SaveRecord = [Shared].Events.GetUnitRecord(Mono.Depth)
+                Dim unit As SaveRecord = [Shared].Events.FindEnemy(Mono.Depth)
                 Dim sx As Integer = 0
                 Dim sy As Integer = 0
                 ComputeUnitPosition(Mono.Bass, Mono.Mid, sx, sy, unit.Slot8)
@@ -107,7 +107,7 @@ Module ScreenPainter
         ' When no timeline record matches, this returns False and leaves posX and posY unchanged.
         ' The callers in this module ignore the result.
         Dim is_上手く取得できた = False
-        Dim timeline As Collection = [Shared].Events.GetQuintRecords()
+        Dim timeline As Collection = [Shared].Events.GetSpells()
         '
         ' 現在の配置を取得(from A)
         '
@@ -135,7 +135,7 @@ Module ScreenPainter
     Public Sub DrawSoldierSlots(ByRef g As Graphics, ByRef 部隊コレクション As Collection, ByRef x As SettingsRecord, Optional 行軍部隊ID As Integer = 0, Optional キャラID As Integer = 0, Optional 行動 As DrawKind = DrawKind.Plain, Optional 部隊ID As Integer = 0, Optional 行動位置 As LabelTables.TrapKind = 0, Optional 行動番号 As Integer = 0, Optional msgw As ControlState = Nothing)
 
 
-        Dim timeline As Collection = [Shared].Events.GetQuintRecords() 'A:時構造
+        Dim timeline As Collection = [Shared].Events.GetSpells() 'A:時構造
 
         '
         ' 部隊
@@ -175,7 +175,7 @@ Module ScreenPainter
                                     ' Under a snare the acting soldier always uses frame "0". The
                                     ' "sw" icon is drawn only at step 0; once 行動番号 is above 0 the
                                     ' select is left before the icon.
-                                    If 行動位置 = LabelTables.TrapKind.Snare Then
+                                    If 行動位置 = LabelTables.TrapKind.BearTrap Then
                                         filename &= "0"
                                         If 行動番号 > 0 Then
                                             need_描写 = False
@@ -185,7 +185,7 @@ Module ScreenPainter
                                         Exit Select
                                     End If
                                     Dim num As Integer = CInt(行動位置)
-                                    g.DrawImage([Shared].Images.GetImage("sw" & num.ToString("00")), posX + 50, posY + 100, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                                    g.DrawImage([Shared].Images.Get("sw" & num.ToString("00")), posX + 50, posY + 100, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
 
                                     If 行動位置 = LabelTables.TrapKind.RollingStone Then
                                         If 行動番号 = 0 Then
@@ -195,7 +195,7 @@ Module ScreenPainter
                                             filename &= "0"
                                             行動番号 = 0
                                         End If
-                                    ElseIf 行動位置 = LabelTables.TrapKind.Snare Then
+                                    ElseIf 行動位置 = LabelTables.TrapKind.BearTrap Then
                                         Exit Select
                                     Else
                                         filename &= "0"
@@ -212,10 +212,10 @@ Module ScreenPainter
                         filename &= "4"
                     End If
 
-                    g.DrawImage([Shared].Images.GetImage(filename), posX, posY, New Rectangle(0, 0, 150, 150), GraphicsUnit.Pixel)
+                    g.DrawImage([Shared].Images.Get(filename), posX, posY, New Rectangle(0, 0, 150, 150), GraphicsUnit.Pixel)
 
                     If 行動 = DrawKind.Rider AndAlso M.Checksum = 部隊ID Then
-                        g.DrawImage([Shared].Images.GetImage("袋"), posX + 60, posY + 100, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                        g.DrawImage([Shared].Images.Get("袋"), posX + 60, posY + 100, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                     End If
 
                     Exit For
@@ -256,14 +256,14 @@ Module ScreenPainter
             Dim filename As String = "horse" & CInt(行動位置) & "_large"
             Dim xx As Integer = 440
             Dim yy As Integer = 390
-            g.DrawImage([Shared].Images.GetImage(filename), xx, yy, New Rectangle(0, 0, 200, 200), GraphicsUnit.Pixel)
+            g.DrawImage([Shared].Images.Get(filename), xx, yy, New Rectangle(0, 0, 200, 200), GraphicsUnit.Pixel)
         End If
 
 
         If 行動 = DrawKind.Treasure Then
             Dim xx As Integer = 480
             Dim yy As Integer = 390
-            g.DrawImage([Shared].Images.GetImage("takarabako"), xx, yy, New Rectangle(0, 0, 125, 125), GraphicsUnit.Pixel)
+            g.DrawImage([Shared].Images.Get("takarabako"), xx, yy, New Rectangle(0, 0, 125, 125), GraphicsUnit.Pixel)
         End If
 
         '
@@ -296,7 +296,7 @@ Module ScreenPainter
                             Dim cut_x As Integer = 0
                             Dim cut_y As Integer = 0
                             Select Case 行動位置
-                                Case LabelTables.TrapKind.Flood
+                                Case LabelTables.TrapKind.BigLandmine
                                     size_x = 800
                                     size_y = 630
                                     filename &= "_" & CInt(行動番号 - 1)
@@ -305,14 +305,14 @@ Module ScreenPainter
                                     ' step 1.
                                     posX -= (size_x - 150) \ 2
                                     posY = 0
-                                Case LabelTables.TrapKind.Pitfall
+                                Case LabelTables.TrapKind.BigRockfall
                                     size_x = 300
                                     size_y = 200
                                     posX += (150 - size_x) \ 2
                                     ' The effect falls in fifths from the top of the screen: with
                                     ' posY 550, step 1 draws at 0 and step 6 reaches 550.
                                     posY = ((posY + 0) \ 5) * (行動番号 - 1)
-                                Case LabelTables.TrapKind.Arrow, LabelTables.TrapKind.FireArrow, LabelTables.TrapKind.PoisonArrow
+                                Case LabelTables.TrapKind.WoodArrow, LabelTables.TrapKind.IronArrow, LabelTables.TrapKind.PoisonArrow
                                     posY += 70
                                     size_y = 20
                                     If 行動番号 < 6 Then
@@ -329,7 +329,7 @@ Module ScreenPainter
                                         size_x = 25
                                         posX += 55
                                     End If
-                                Case LabelTables.TrapKind.Lightning
+                                Case LabelTables.TrapKind.AlarmSwitch
                                     size_x = 240
                                     size_y = 240
                                     ' Frames sit side by side in one strip, 240 px each, so step n
@@ -337,9 +337,9 @@ Module ScreenPainter
                                     cut_x = size_x * (行動番号 - 1)
                                     posX -= (size_x - 150) \ 2
                                     posY -= 30
-                                Case LabelTables.TrapKind.Sleep
+                                Case LabelTables.TrapKind.SleepGas
                                     filename = ""
-                                Case LabelTables.TrapKind.Explosion
+                                Case LabelTables.TrapKind.Landmine
                                     size_x = 192
                                     size_y = 192
                                     ' Frames form a grid five wide: step 7 reads column 1, row 1,
@@ -349,20 +349,20 @@ Module ScreenPainter
                                     posX -= (size_x - 150) \ 2
                                 Case LabelTables.TrapKind.RollingStone
                                     filename = ""
-                                Case LabelTables.TrapKind.Flame, LabelTables.TrapKind.Whirlwind
+                                Case LabelTables.TrapKind.Curse, LabelTables.TrapKind.Summon
                                     size_x = 240
                                     size_y = 240
                                     cut_x = size_x * (行動番号 - 1)
                                     posX -= (size_x - 150) \ 2
                                     posY -= 60
-                                Case LabelTables.TrapKind.FallingSpike
+                                Case LabelTables.TrapKind.Rockfall
                                     size_x = 50
                                     size_y = 50
                                     posX += (150 - size_x) \ 2
                                     posY = ((posY + 100) \ 5) * (行動番号 - 1)
                                 Case LabelTables.TrapKind.Confusion
                                     filename = ""
-                                Case LabelTables.TrapKind.Snare
+                                Case LabelTables.TrapKind.BearTrap
                                     size_x = 100
                                     size_y = 100
                                     posX += 25
@@ -374,7 +374,7 @@ Module ScreenPainter
                             If filename = "" Then
                                 Exit For
                             End If
-                            g.DrawImage([Shared].Images.GetImage(filename), posX, posY, New Rectangle(cut_x, cut_y, size_x, size_y), GraphicsUnit.Pixel)
+                            g.DrawImage([Shared].Images.Get(filename), posX, posY, New Rectangle(cut_x, cut_y, size_x, size_y), GraphicsUnit.Pixel)
                             Exit For
                         End If
                     Next
@@ -476,7 +476,7 @@ Module ScreenPainter
     ''' <param name="g">描写対象</param>
     ''' <param name="品物リストID">配列データのID</param>
     Public Sub DrawInventoryItems(ByRef g As Graphics, 品物リストID As Integer, x As Integer, y As Integer)
-        Dim 品物_コレクション As Collection = [Shared].Stats.GetTradeItems(品物リストID)
+        Dim 品物_コレクション As Collection = [Shared].Stats.GetIngredients(品物リストID)
         Dim cn As Integer = 0
         Dim sp As Integer = 400 '間隔
         Dim cr As Integer = 5

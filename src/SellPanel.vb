@@ -44,11 +44,11 @@ Public Class SellPanel
         ' 再描画
         SliderInit(0)
 
-        Dim lst2 As ArrayList = [Shared].Stats.ezq(lst1, key3, otoku3)
+        Dim lst2 As ArrayList = [Shared].Stats.GetStockOffers(lst1, key3, otoku3)
 
         If lst2.Count > 0 Then
 
-            ShowList(lst2, [Shared].Texts.abq(_listTitle))
+            ShowList(lst2, [Shared].Texts.GetColumnLayout(_listTitle))
             ' lmt2 is only updated when the list has rows.
             lmt2 = zan
             ' The remaining weight line is shown only when it is positive.
@@ -194,10 +194,10 @@ Public Class SellPanel
         If List(obj) = True Then
 
             ' 選択
-            id1 = CInt(List.aio(obj, "ID"))
+            id1 = CInt(List.GetCellByHeader(obj, "ID"))
             OkButton.Enabled = True
             ' スライダーのオートマッピング
-            If [Shared].Config.sw("movecursol") AndAlso CBool([Shared].Config("movecursol")) Then
+            If [Shared].Config.HasKey("movecursol") AndAlso CBool([Shared].Config("movecursol")) Then
 
                 Dim cloc As Point = lMax.ClientRectangle.Location
                 Dim tloc As Point = lMax.PointToScreen(cloc)
@@ -230,11 +230,11 @@ Public Class SellPanel
 
         ' With no selected item the button does nothing.
         If id1 > 0 Then
-            Dim num2 As Integer = [Shared].Stats.exv(id1)
+            Dim num2 As Integer = [Shared].Stats.GetStock(id1)
             If num2 < num Then
                 num = num2
             End If
-            Dim ic1 As ItemRecord = [Shared].Events.btx(id1)
+            Dim ic1 As ItemRecord = [Shared].Events.FindFaction(id1)
             If ic1.Value17 * num > lmt2 Then
                 ' Integer division rounds down, so quantity times Value17 stays within lmt2.
                 num = lmt2 \ ic1.Value17
@@ -243,7 +243,7 @@ Public Class SellPanel
             sStorage(False) = num
 
             'カーソルを自動的に合わせる
-            If [Shared].Config.sw("movecursol") AndAlso CBool([Shared].Config("movecursol")) Then
+            If [Shared].Config.HasKey("movecursol") AndAlso CBool([Shared].Config("movecursol")) Then
 
                 Dim cloc As Point = OkButton.ClientRectangle.Location
                 Dim tloc As Point = OkButton.PointToScreen(cloc)

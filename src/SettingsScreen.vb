@@ -382,7 +382,7 @@ Public Class SettingsScreen
 	''' Plays a sample effect so the player can hear the current SE volume.
 	''' </summary>
 	Private Sub 効果音再生() Handles cPlay.Click
-		[Shared].Sounds.sf("お金")
+		[Shared].Sounds.PlayTrack("お金")
 	End Sub
 
 	Private Sub 自動セーブオフ(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cASOff.MouseClick

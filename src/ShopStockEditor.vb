@@ -21,7 +21,7 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
     '注文のフォームに表示を書く
     Private Sub writeForm(Optional index As Integer = 0)
         Using grp As Graphics = CreateOverlayGraphics(True, 50)
-            Dim formL As Integer = [Shared].Stats.getProAmount(dSellRace, dSellMax)
+            Dim formL As Integer = [Shared].Stats.GetBonusValue(dSellRace, dSellMax)
             Dim shoppingNum As Integer = 0
             Dim messX As Integer = 250
             Dim messY As Integer = cPanel.Top + 320 + 20
@@ -32,18 +32,18 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
             For Each v As StatsRecord In gSellList
                 ' Stat2 of zero or less marks an empty slot; it is skipped before the item lookup.
                 If v.Stat2 <= 0 Then Continue For
-                Dim dat As ItemRecord = [Shared].Events.pRefarecne(v.Stat2)
+                Dim dat As ItemRecord = [Shared].Events.FindFaction(v.Stat2)
                 Select Case dSellRace
                     Case LabelTables.BuildingType.dedigoods
                         If v.Stat2 <= 0 Then Continue For
                         shoppingNum += 1
-                        shoppingCost += [Shared].Stats.getProCost(v.Stat2, True)
+                        shoppingCost += [Shared].Stats.GetProductionCost(v.Stat2, True)
                     Case LabelTables.BuildingType.realEstate
                         shoppingNum += dat.Value18
-                        shoppingCost += [Shared].Stats.getMaterialCost(v.Stat2)
+                        shoppingCost += [Shared].Stats.GetProductionCost(v.Stat2)
                     Case LabelTables.BuildingType.goods
                         shoppingNum += dat.Value17 * v.Stat3
-                        shoppingCost += [Shared].Stats.getProCost(v.Stat2, True) * v.Stat3
+                        shoppingCost += [Shared].Stats.GetProductionCost(v.Stat2, True) * v.Stat3
                 End Select
             Next
             text = "コスト　" & CStr(shoppingNum) & "/" & CStr(formL)
@@ -79,7 +79,7 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
         ' a slot.
         gChanged = False
         '取扱の種族
-        Dim goA As SaveData = [Shared].Events.getGoodsData(gOrderInfo.Slot3)
+        Dim goA As SaveData = [Shared].Events.FindResearch(gOrderInfo.Slot3)
         dSellRace = CType(goA.Gold, LabelTables.BuildingType)
         '売却数
         dSellMax = gOrderInfo.Slot5
@@ -99,13 +99,13 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
         gSellList.Clear()
         ' Edits go to the copies in gSellList only; the shop's records are written back just in
         ' lbOK_Click, so closing any other way discards every change.
-        Dim pMax As Integer = [Shared].Stats.getProductNum(gOrderInfo.Slot1, gOrderInfo.Slot2)
+        Dim pMax As Integer = [Shared].Stats.CountProducts(gOrderInfo.Slot1, gOrderInfo.Slot2)
         ' pL holds slot numbers 1 to pMax; with pMax = 0 both arrays are empty, the loop never
         ' runs and writeForm is skipped.
         Dim pL(pMax - 1) As Integer
         Dim pL2(pL.Count - 1) As Integer
         For i = 1 To pMax
-            Dim status As StatsRecord = [Shared].Stats.getProductStatus(gOrderInfo.Slot1, gOrderInfo.Slot2, i)
+            Dim status As StatsRecord = [Shared].Stats.FindProduct(gOrderInfo.Slot1, gOrderInfo.Slot2, i)
             Dim svp As New StatsRecord("体験版　僕は王国行政官プラス")
             svp.Stat6 = status.Stat6
             svp.Stat2 = status.Stat2
@@ -176,13 +176,13 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
     'カーソル位置
     Private Sub cPanel_cursol(index As Integer, mdf As Boolean) Handles cPanel.LeftClicked
         gSelectedId = index
-        Dim formL As Integer = [Shared].Stats.getProAmount(dSellRace, dSellMax)
+        Dim formL As Integer = [Shared].Stats.GetBonusValue(dSellRace, dSellMax)
         Dim shoppingNum As Integer = 0
         For Each v As StatsRecord In gSellList
             ' The clicked slot is left out of the total, so its current goods can be replaced:
             ' with a limit of 10 and other slots using 7, the list offers room for 3.
             If v.Stat2 > 0 AndAlso v.Stat6 <> index Then
-                Dim dat As ItemRecord = [Shared].Events.pRefarecne(v.Stat2)
+                Dim dat As ItemRecord = [Shared].Events.FindFaction(v.Stat2)
                 Select Case dSellRace
                     Case LabelTables.BuildingType.dedigoods
                         If v.Stat2 <= 0 Then Continue For
@@ -208,7 +208,7 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
                 ' nothing.
                 If v.Stat2 <= 0 Then Exit For
 
-                GraphicsHelpers.AddTextBlock(_choices, [Shared].Stats.getproductName(v.Stat2) & "を削除しますか?", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
+                GraphicsHelpers.AddTextBlock(_choices, [Shared].Stats.GetItemName(v.Stat2) & "を削除しますか?", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 
                 Exit For
             End If
@@ -236,7 +236,7 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
         For Each v As StatsRecord In gSellList
             ' Slots are matched by Stat6, the slot number that LoadShop copied into each working
             ' record.
-            Dim d As StatsRecord = [Shared].Stats.getProductStatus(gOrderInfo.Slot1, gOrderInfo.Slot2, v.Stat6)
+            Dim d As StatsRecord = [Shared].Stats.FindProduct(gOrderInfo.Slot1, gOrderInfo.Slot2, v.Stat6)
             Dim flg As Boolean = False
             ' flg is true when the same goods stay in the slot; only a newly set goods id has
             ' Stat7 reset to 0.
@@ -250,7 +250,7 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
         Next
         ' One order document is charged on every confirm, as the notice drawn in New tells the
         ' player.
-        [Shared].Player.addCost(1)
+        [Shared].Player.AddTourists(1)
         Dismiss()
     End Sub
 

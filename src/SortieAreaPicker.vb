@@ -25,10 +25,10 @@ Public Class SortieAreaPicker
         '選択欄再描画
         subRefSentakSelect(0)
 
-        Dim altdListTown As ArrayList = [Shared].Kingdom.getList_distance()
+        Dim altdListTown As ArrayList = [Shared].Kingdom.BuildWorkOrders()
 
         If altdListTown.Count > 0 Then
-            ShowList(altdListTown, [Shared].Texts.getTagData(_listTitle))
+            ShowList(altdListTown, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "出陣できるエリアがありません", -10000, "", "", OriginX, OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
         End If
@@ -68,7 +68,7 @@ Public Class SortieAreaPicker
         id_Area = 0
         OkButton.Enabled = False
         If Me.List(id) = True Then
-            id_Area = CInt(Me.List.getTag(id, "ID"))
+            id_Area = CInt(Me.List.GetCellByHeader(id, "ID"))
 
             OkButton.Enabled = True
         End If

@@ -60,7 +60,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
                     If id <= 0 Then Exit Select
                     lby = 460
 
-                    Dim tctg As SaveData = [Shared].Events.GetBuildingData(id)
+                    Dim tctg As SaveData = [Shared].Events.FindResearch(id)
                     g.DrawImage(CType([Shared].Images.Get("地区ブロック"), Image), lbx, lby, New Rectangle(0, 0, 160, 240), GraphicsUnit.Pixel)
                     'タイルパターン
                     g.DrawImage(CType([Shared].Images.Get(tctg.Gold & "_" & tctg.Flags), Image), lbx, lby, New Rectangle(0, 0, 160, 240), GraphicsUnit.Pixel)
@@ -71,9 +71,9 @@ Public Class StatisticsPanel : Inherits ListPanelBase
                     If id <= 0 Then Exit Select
                     ' Places the picture just right of the list: the list's left edge plus the
                     ' configured column width plus a 40-pixel gap.
-                    lbx = List.Left + [Shared].Texts.GetListWidth("情報モンスター") + 40
+                    lbx = List.Left + [Shared].Texts.TotalWidth("情報モンスター") + 40
                     lby = 60
-                    Dim m As SaveRecord = [Shared].Events.GetMonsterData(id)
+                    Dim m As SaveRecord = [Shared].Events.FindEnemy(id)
                     ' The source square grows with Slot8; for example, Slot8=2 takes a 200x200
                     ' region starting at the image's corner.
                     g.DrawImage(CType([Shared].Images.Get("m" & m.Slot0.ToString("000")), Image), lbx, lby, New Rectangle(0, 0, m.Slot8 * 100, m.Slot8 * 100), GraphicsUnit.Pixel)
@@ -82,14 +82,14 @@ Public Class StatisticsPanel : Inherits ListPanelBase
                     ' The 56x56 frame is drawn first; the 50x50 icon goes on top, inset by 3
                     ' pixels (3+50+3=56).
                     g.DrawImage(CType([Shared].Images.Get("枠空欄"), Image), lbx, lby, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                    With [Shared].Events.GetTreasureData(id)
+                    With [Shared].Events.FindEffect(id)
                         g.DrawImage(CType([Shared].Images.Get("ti" & (.FirstValue).ToString("000")), Image), lbx + 3, lby + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                     End With
                 Case "商品", "レシピ", "生産物", "改善生産"
                     If id <= 0 Then Exit Select
                     '商品枠
                     g.DrawImage(CType([Shared].Images.Get("枠特産品"), Image), lbx, lby, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                    With [Shared].Events.GetItemData(id)
+                    With [Shared].Events.FindFaction(id)
 
 
                         ' The image key is "t" plus the id padded to three digits, for example id
@@ -98,17 +98,17 @@ Public Class StatisticsPanel : Inherits ListPanelBase
                         If tabNames(tab) = "レシピ" Then
                             MiscTools.DrawTextWithOutline(g, "値段" & .Value4, UiFonts.UiFont14, 0, lbx + 60, lby, 150, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                             MiscTools.DrawTextWithOutline(g, "生産コスト " & .Value18, UiFonts.UiFont14, 0, lbx + 60, lby + 20, 150, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
-                            MiscTools.DrawTextWithOutline(g, "売却数 " & [Shared].Stats.GetSoldCount(id), UiFonts.UiFont14, 0, lbx + 60, lby + 40, 150, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                            MiscTools.DrawTextWithOutline(g, "売却数 " & [Shared].Stats.GetCount(id), UiFonts.UiFont14, 0, lbx + 60, lby + 40, 150, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                         ElseIf tabNames(tab) = "商品" Then
                             ' Only weapon goods and horse goods get an extra stats line; other
                             ' categories show just the icon.
                             Select Case CType(.Value19, LabelTables.GoodsCategory)
                                 Case LabelTables.GoodsCategory.武具
-                                    Dim というか As QuadStatRecord = [Shared].Events.GetWeaponStats(.Id)
+                                    Dim というか As QuadStatRecord = [Shared].Events.FindEquipment(.Id)
                                     Dim str As String = "威力" & というか.Value2 & " 距離" & というか.Value3 & " 弾" & というか.Value4
                                     MiscTools.DrawTextWithOutline(g, str, UiFonts.UiFont14, 0, lbx + 60, lby, 250, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                                 Case LabelTables.GoodsCategory.馬
-                                    Dim str As String = "席" & [Shared].Stats.GetSeatCount(.Id)
+                                    Dim str As String = "席" & [Shared].Stats.GetSeatsForType(.Id)
                                     MiscTools.DrawTextWithOutline(g, str, UiFonts.UiFont14, 0, lbx + 60, lby, 250, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                             End Select
                         End If
@@ -123,7 +123,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
                 Case "陣形"
                     If 0 < id Then
-                        MiscTools.DrawTextWithOutline(g, [Shared].Military.GetFormationDescription(id), UiFonts.UiFont14, 0, lbx + 0, lby + 0, 450, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+                        MiscTools.DrawTextWithOutline(g, [Shared].Military.GetLineRankText(id), UiFonts.UiFont14, 0, lbx + 0, lby + 0, 450, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                     End If
 
             End Select
@@ -142,18 +142,18 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         ' Holds one value per stat label; only indices 0-10 are set, matching the 11 labels.
         Dim Valu(statLabels.Count - 1) As String
 
-        Valu(0) = [Shared].Stats.GetRecipeCount()
-        Valu(1) = [Shared].Kingdom.GetExploredTileCount()
-        Valu(2) = [Shared].Kingdom.GetExploredAreaCount()
-        Valu(3) = [Shared].Military.GetClearedDungeonCount()
+        Valu(0) = [Shared].Stats.CountAvailable()
+        Valu(1) = [Shared].Kingdom.CountFullyBuilt()
+        Valu(2) = [Shared].Kingdom.CountUnvisitedRegions()
+        Valu(3) = [Shared].Military.CountInjuredMembers()
 
         Valu(4) = [Shared].Player.KingdomPoints
-        Valu(5) = [Shared].Player.ResourcesGained
-        Valu(6) = [Shared].Player.HorsesGained
-        Valu(7) = [Shared].Player.HorseBreedings
+        Valu(5) = [Shared].Player.Artisans
+        Valu(6) = [Shared].Player.Farmers
+        Valu(7) = [Shared].Player.Merchants
 
 
-        Valu(8) = [Shared].Kingdom.GetImprovementCount()
+        Valu(8) = [Shared].Kingdom.CountWorkedPlots()
         Valu(9) = [Shared].Population.GetBuildingCount()
         Valu(10) = [Shared].Population.GetTotalBuildingLevel()
 
@@ -205,7 +205,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
         ' This scope is read at index 1, while the best, season and total scopes below are read at
         ' index 0.
-        With CType([Shared].Player.GetRevenueRecord(LabelTables.RecordScope.ターン, 1), CounterArray)
+        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.ターン, 1), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                 tvalu = .Item(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -220,7 +220,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         ' Each Xlast step moves one 140-pixel column to the right: x = 320, 460, 600, 740, 880.
         MiscTools.DrawStringSmooth(g, "ターンベスト", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
 
-        Dim TB As CounterArray = CType([Shared].Player.GetRevenueRecord(LabelTables.RecordScope.ターンベスト, 0), CounterArray)
+        Dim TB As CounterArray = CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.ターンベスト, 0), CounterArray)
         For row As Integer = 0 To [Shared].Catalog.GetSetting66()
             tvalu = TB.Item(RS(row))
             MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -231,7 +231,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         ''季節
         Xlast += 1
         MiscTools.DrawStringSmooth(g, "季節の売上", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-        With CType([Shared].Player.GetRevenueRecord(LabelTables.RecordScope.季節, 0), CounterArray)
+        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.季節, 0), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                 tvalu = .Item(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -242,7 +242,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         ''季節最高
         Xlast += 1
         MiscTools.DrawStringSmooth(g, "季節ベスト", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-        With CType([Shared].Player.GetRevenueRecord(LabelTables.RecordScope.季節枠最高, 0), CounterArray)
+        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.季節枠最高, 0), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                 tvalu = .Item(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -254,7 +254,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
         Xlast += 1
         MiscTools.DrawStringSmooth(g, "総合計", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-        With CType([Shared].Player.GetRevenueRecord(LabelTables.RecordScope.総合計, 0), CounterArray)
+        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.総合計, 0), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                 tvalu = .Item(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -282,12 +282,12 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         keika(5) = [Shared].Military(2)
         keika(6) = [Shared].Military(17)
         keika(7) = [Shared].Military(3)
-        keika(8) = [Shared].Military.GetMonsterKillCount()
+        keika(8) = [Shared].Military.SumCatalogCounts()
         keika(9) = [Shared].Military(15)
         keika(10) = [Shared].Military(16)
 
         keika2(0) = [Shared].Military(12)
-        keika2(1) = [Shared].Military.GetDungeonExploreCount()
+        keika2(1) = [Shared].Military.SumMemberCount()
         keika2(2) = [Shared].Military(4)
         keika2(3) = [Shared].Military(5)
         keika2(4) = [Shared].Military(7)
@@ -296,8 +296,8 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
         keika2(7) = [Shared].Military(11)
         keika2(8) = [Shared].Military(9)
-        keika2(9) = [Shared].Military.GetTreasureFoundCount()
-        keika2(10) = [Shared].Military.GetTotalDungeonClearCount()
+        keika2(9) = [Shared].Military.CountCollectedTreasures()
+        keika2(10) = [Shared].Military.SumInjuredMembers()
 
         Dim temploc2 As Integer = 20
         ' 180 + 140 + 140 + 20 = 480, which is 20 pixels right of the totals block that ends at
@@ -372,7 +372,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
             ' Headers sit 20 pixels above the first row, at y=10.
             MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * (ixnow - 1), Ynow - 20, TitleL, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
 
-            With CType([Shared].Player.GetRevenueRecord(期間, ixnow), CounterArray)
+            With CType([Shared].Player.FindStatRecord(期間, ixnow), CounterArray)
                 For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                     tvalu = .Item(RS(row))
                     MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * (ixnow - 1), Ynow + row * (Lso + TitleLs), TitleL, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -398,7 +398,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
             tvalu = CStr(ixnow) & Tri(経過年)
             MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * (ctr), ynext, TitleL, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
 
-            With CType([Shared].Player.GetRevenueRecord(期間, ixnow), CounterArray)
+            With CType([Shared].Player.FindStatRecord(期間, ixnow), CounterArray)
                 For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                     tvalu = .Item(RS(row))
                     MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * (ctr), 20 + ynext + row * (Lso + TitleLs), TitleL, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -430,19 +430,19 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
         Select Case tabNames(Tabnumber)
             Case "都市"
-                Textlist = [Shared].Player.GetCityList()
+                Textlist = [Shared].Player.GetAllRegionRows()
             Case "馬車馬"
                 Textlist = [Shared].Turns.BuildHorseMenu(HorseRanch.HorseFilter.AllAlive, 0, 0, 0, 0, 0, HorseRanch.ListOption.Default)
 
             Case "交易"
-                Textlist = [Shared].Stats.GetTradeList()
+                Textlist = [Shared].Stats.GetContractList()
             Case "商品"
-                Textlist = [Shared].Stats.GetGoodsList()
+                Textlist = [Shared].Stats.GetProductDetails()
 
             Case "陣形"
-                Textlist = [Shared].Military.GetFormationList(1, 0)
+                Textlist = [Shared].Military.BuildSkillMenu(1, 0)
             Case "財宝"
-                Textlist = [Shared].Military.GetTreasureList()
+                Textlist = [Shared].Military.BuildTreasureMenu()
 
             Case "建物"
                 Textlist = [Shared].Population.GetBuildingList()
@@ -450,38 +450,38 @@ Public Class StatisticsPanel : Inherits ListPanelBase
             Case "レシピ"
                 Textlist = [Shared].Stats.GetRecipeList()
             Case "迷宮"
-                Textlist = [Shared].Military.GetDungeonList()
+                Textlist = [Shared].Military.BuildMemberReport()
             Case "モンスター"
-                Textlist = [Shared].Military.GetMonsterList()
+                Textlist = [Shared].Military.BuildCatalogMenu()
 
             Case "建物売上"
                 Textlist = [Shared].Population.GetBuildingSalesList()
 
             Case "商品売上"
-                Textlist = [Shared].Stats.GetGoodsSalesList()
+                Textlist = [Shared].Stats.GetInventoryList()
 
 
             Case "生産物"
                 Textlist = [Shared].Stats.GetProductList()
             Case "改善生産"
-                Textlist = [Shared].Kingdom.GetImprovedProductionList()
+                Textlist = [Shared].Kingdom.GetOutputSummary()
             Case "維持費"
                 ' Building upkeep is appended first, then improvement upkeep, into the same new
                 ' list.
                 [Shared].Population.AddBuildingUpkeep(Textlist)
-                [Shared].Kingdom.AddImprovementUpkeep(Textlist)
+                [Shared].Kingdom.AddUpkeepRows(Textlist)
             Case "長期契約"
-                Textlist = [Shared].Stats.GetLongTermContractList()
+                Textlist = [Shared].Stats.GetTaskList()
 
             Case "シナリオ"
-                Textlist = [Shared].Player.GetScenarioList()
+                Textlist = [Shared].Player.GetAchievementRows()
 
         End Select
 
         If 設定名 = "" Then Exit Sub
         ' An empty list leaves the list control hidden.
         If 0 < Textlist.Count Then
-            MyClass.ShowList(Textlist, [Shared].Texts.GetListColumns(設定名))
+            MyClass.ShowList(Textlist, [Shared].Texts.GetColumnLayout(設定名))
         End If
 
     End Sub
@@ -563,7 +563,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
 
                 ' e is the row index; the ID cell must hold numeric text, or CInt throws.
-                Dim id As Integer = CInt(List.GetCellValue(e, "ID"))
+                Dim id As Integer = CInt(List.GetCellByHeader(e, "ID"))
                 DrawTab(selectedTab, id)
 
         End Select

@@ -19,11 +19,11 @@ Partial Public Class StatusScreen
         ' All three arrays must keep the same length and order, because every row reads the same
         ' index from each of them.
         Dim RecList(ActList.Count - 1) As Object
-        RecList(0) = [Shared].Player.Money
+        RecList(0) = [Shared].Player.Funds
         RecList(1) = [Shared].Player.KingdomPoints
-        RecList(2) = [Shared].Kingdom.CountExploredTiles()
-        RecList(3) = [Shared].Military.CountTreasures()
-        RecList(4) = [Shared].Kingdom.CountExploredAreas()
+        RecList(2) = [Shared].Kingdom.CountFullyBuilt()
+        RecList(3) = [Shared].Military.CountCollectedTreasures()
+        RecList(4) = [Shared].Kingdom.CountUnvisitedRegions()
         RecList(5) = [Shared].Population.CountDevelopedDistricts()
         RecList(6) = [Shared].Population.TotalBuildingLevel()
         RecList(7) = [Shared].Satisfaction.CountResidents()
@@ -31,7 +31,7 @@ Partial Public Class StatusScreen
         RecList(9) = [Shared].Satisfaction.GetSupportRate(LabelTables.Occupation.Merchant)
         RecList(10) = [Shared].Satisfaction.GetSupportRate(LabelTables.Occupation.Craftsman)
         RecList(11) = [Shared].Satisfaction.GetSupportRate(LabelTables.Occupation.Farmer)
-        RecList(12) = [Shared].Player.GetCityFame()
+        RecList(12) = [Shared].Player.GetTotalScore()
 
         ' Xp is the top edge of the first row and Yp the row height, so row i spans Xp + i * Yp to
         ' Xp + (i + 1) * Yp.
@@ -80,7 +80,7 @@ Partial Public Class StatusScreen
 
             ' Each rank name must resolve to an image, and only its 400x400 top-left region is
             ' drawn.
-            g.DrawImage([Shared].Images.GetImage(Rank), 50, 30, New Rectangle(0, 0, 400, 400), GraphicsUnit.Pixel)
+            g.DrawImage([Shared].Images.Get(Rank), 50, 30, New Rectangle(0, 0, 400, 400), GraphicsUnit.Pixel)
 
         End Using
 

@@ -7,11 +7,11 @@ Public Class StockAdjustPanel
         Using g As Graphics = CreateOverlayGraphics(True, 50)
             Dim price As Integer = 0
             Dim amount As Integer = 0
-            For i = 0 To List.hwb
-                Dim disposeCount As Integer = CInt(List.aio(i, "処分数"))
+            For i = 0 To List.LastRowIndex
+                Dim disposeCount As Integer = CInt(List.GetCellByHeader(i, "処分数"))
                 If disposeCount > 0 Then
                     amount += disposeCount
-                    price += disposeCount * CInt(List.aio(i, "値段"))
+                    price += disposeCount * CInt(List.GetCellByHeader(i, "値段"))
                 End If
             Next
             Dim message As String = "売却数 " & amount & " 売却金額 " & price & "エニス"
@@ -30,9 +30,9 @@ Public Class StockAdjustPanel
         Call ResetList()
         Using g As Graphics = CreateOverlayGraphics(True, 50)
         End Using
-        Dim items As ArrayList = [Shared].Stats.eyi()
+        Dim items As ArrayList = [Shared].Stats.GetStockList()
         If items.Count > 0 Then
-            Call ShowList(items, [Shared].Texts.abq(_listTitle))
+            Call ShowList(items, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "処分できる商品がありません", -10000, "", "", OriginX, OriginY, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "")
         End If
@@ -53,22 +53,22 @@ Public Class StockAdjustPanel
     End Sub
 
     Private Sub Me_OkClicked() Handles Me.OkClicked
-        If Not [Shared].Player.eth() Then
-            ebs("命令書が足りません", False, "はい", False)
+        If Not [Shared].Player.HasSpareOrders() Then
+            ShowMessage("命令書が足りません", False, "はい", False)
             Exit Sub
         End If
         Dim total As Integer = 0
         Dim amount As Integer = 0
-        For i = 0 To List.hwb
-            Dim disposeCount As Integer = CInt(List.aio(i, "処分数"))
+        For i = 0 To List.LastRowIndex
+            Dim disposeCount As Integer = CInt(List.GetCellByHeader(i, "処分数"))
             If disposeCount > 0 Then
-                total += [Shared].Stats.eyh(CInt(List.aio(i, "ID")), disposeCount)
+                total += [Shared].Stats.SellStock(CInt(List.GetCellByHeader(i, "ID")), disposeCount)
                 amount += disposeCount
             End If
         Next
-        ebs(amount & "個を処分しました(売却価格" & total & "エニス)", False, "はい", False)
-        Call [Shared].Player.epy(total)
-        Call [Shared].Player.eqm(1)
+        ShowMessage(amount & "個を処分しました(売却価格" & total & "エニス)", False, "はい", False)
+        Call [Shared].Player.AddFunds(total)
+        Call [Shared].Player.AddTourists(1)
         Call RaiseBack()
         Call Dismiss()
     End Sub
@@ -78,8 +78,8 @@ Public Class StockAdjustPanel
 
     Private Sub Me_CellHovered(ByVal index As Integer, ByVal value As Integer) Handles MyBase.CellHovered
         Dim amount As Integer = 0
-        Dim disposeCount As Integer = CInt(List.aio(index, "処分数"))
-        Dim stock As Integer = CInt(List.aio(index, "在庫"))
+        Dim disposeCount As Integer = CInt(List.GetCellByHeader(index, "処分数"))
+        Dim stock As Integer = CInt(List.GetCellByHeader(index, "在庫"))
 
         Select Case value
             Case 9, 10 '減らす
@@ -91,9 +91,9 @@ Public Class StockAdjustPanel
                 If disposeCount < amount Then amount = disposeCount
                 If amount > 0 Then
                     With List
-                        .aih()
-                        .ail(index, "在庫", "処分数", amount)
-                        .aii()
+                        .PauseUpdates()
+                        .AdjustCellsByHeader(index, "在庫", "処分数", amount)
+                        .ResumeUpdates()
                     End With
                     Call DrawTotals()
                 End If
@@ -106,9 +106,9 @@ Public Class StockAdjustPanel
                 If stock < amount Then amount = stock
                 If amount > 0 Then
                     With List
-                        .aih()
-                        .ail(index, "処分数", "在庫", amount)
-                        .aii()
+                        .PauseUpdates()
+                        .AdjustCellsByHeader(index, "処分数", "在庫", amount)
+                        .ResumeUpdates()
                     End With
                     Call DrawTotals()
                 End If

@@ -224,11 +224,11 @@ Module GraphicsHelpers
                     Select Case .MediaType.ToLower
                         Case "image"
                             ' An image that fails the qm check adds no width.
-                            If [Shared].Images.qm(.GetParameter(0)) Then
+                            If [Shared].Images.Contains(.GetParameter(0)) Then
                                 Dim img_w As Integer = 0
                                 Dim img_mode As Integer = .CountParameters()
                                 If img_mode = 1 Then
-                                    img_w = [Shared].Images.qo(.GetParameter(0)).Width
+                                    img_w = [Shared].Images.Get(.GetParameter(0)).Width
                                 Else
                                     img_w = .GetImageWidth()
                                 End If
@@ -290,7 +290,7 @@ Module GraphicsHelpers
                     If .MediaType <> "" Then
                         Select Case .MediaType.ToLower
                             Case "image"
-                                If [Shared].Images.qm(.GetParameter(0)) Then
+                                If [Shared].Images.Contains(.GetParameter(0)) Then
                                     Dim img_w As Integer = 0
 
                                     Dim img_mode As Integer = .CountParameters()
@@ -300,7 +300,7 @@ Module GraphicsHelpers
                                     ' draws nothing.
                                     Select Case img_mode
                                         Case 1
-                                            img_w = [Shared].Images.qo(.GetParameter(0)).Width
+                                            img_w = [Shared].Images.Get(.GetParameter(0)).Width
                                         Case 2
                                             img_w = CInt(.GetParameter(1))
                                         Case 3
@@ -358,13 +358,13 @@ Module GraphicsHelpers
                                     ' digits such as ffffff.
                                     TextRenderer.DrawText(target, .Subtype, textFont, New Point(bounds.Left + ox, cy), ColorTranslator.FromHtml("0x" + pw_img.Parameters), TextFormatFlags.NoPadding)
                                 Case "image"
-                                    If [Shared].Images.qm(pw_img.GetParameter(0)) Then
+                                    If [Shared].Images.Contains(pw_img.GetParameter(0)) Then
                                         Dim img_x As Integer = 0
                                         Dim img_y As Integer = 0
                                         Dim cut_x As Integer = 0
                                         Dim cut_y As Integer = 0
                                         Dim img_draw_into As Rectangle
-                                        Dim img_buf As Bitmap = [Shared].Images.qo(pw_img.GetParameter(0))
+                                        Dim img_buf As Bitmap = [Shared].Images.Get(pw_img.GetParameter(0))
                                         ' Cases 1 to 3 take the whole image as source and scale it
                                         ' into the target. Cases 2 and 4 draw a square of the
                                         ' given size, and 4 and 5 cut from the given offset.

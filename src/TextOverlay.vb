@@ -120,7 +120,7 @@ Public Class TextOverlay : Inherits PictureBox
             ' A background path wins over the parent capture. With neither, the previous image
             ' contents stay under the tint.
             If _backgroundPath <> "" Then
-                gr.DrawImage([Shared].Images.GetImage(_backgroundPath), 0, 0, New Rectangle(0, 0, Me.Width, Me.Height), GraphicsUnit.Pixel)
+                gr.DrawImage([Shared].Images.Get(_backgroundPath), 0, 0, New Rectangle(0, 0, Me.Width, Me.Height), GraphicsUnit.Pixel)
             ElseIf Me.Parent IsNot Nothing Then
                 ''自身の下にある表示画面を獲得して背景にする
                 bm = GraphicsHelpers.CaptureControlBitmap(CType(Me.Parent, PictureBox))

@@ -41,10 +41,10 @@ Public Class TitleMenu
 
         Dim filepath As String = Application.StartupPath & "\" & "title.yrt"
 
-        If [Shared].FileStore.qb(filepath) = True Then
+        If [Shared].Options.FileExists(filepath) = True Then
 
             '画像&タイトル情報をファイルから取得
-            Dim data As Byte() = [Shared].FileStore.qf(filepath)
+            Dim data As Byte() = [Shared].Options.ReadAllBytes(filepath)
             Dim bitmap_size As Byte() = MiscTools.ShiftBytesInRange(data, 0, data.Length - 1)
 
             Dim bmp As Bitmap = MiscTools.BitmapFromBytes(bitmap_size)
@@ -339,7 +339,7 @@ Public Class TitleMenu
     ''' Plays a fixed sound effect so the current SE volume can be heard.
     ''' </summary>
     Private Sub cPlay_Click() Handles cPlay.Click
-        [Shared].SoundPlayer.sf("お金")
+        [Shared].Sounds.PlayTrack("お金")
     End Sub
 
 #End Region

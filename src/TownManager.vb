@@ -115,10 +115,10 @@ Public Class TownManager
         End If
     End Sub
     Public Sub ApplyPrisonBonus(ByRef messages As Collection)
-        If [Shared].Player.inv = 1 Then
+        If [Shared].Player.TurnOfSeason = 1 Then
             Dim level As Integer
             level = GetMaxLevel(LabelTables.BuildingType.Prison)
-            [Shared].Player.eqq(level * 10)
+            [Shared].Player.AddKingdomPoints(level * 10)
             [Shared].AddTextEntry(messages, "prisonbonus", level * 10, "刑務所があるため" & level * 10 & "王国ポイントをもらいました", False, 0, "ffff00")
         End If
 
@@ -136,7 +136,7 @@ Public Class TownManager
                 If building.Slot9 > 0 Then level -= 1
 
                 Dim spec As SaveData
-                spec = [Shared].Events.bty(building.Slot3)
+                spec = [Shared].Events.FindResearch(building.Slot3)
 
                 total += GetUpkeepCost(spec.Gold, level)
             End If
@@ -154,7 +154,7 @@ Public Class TownManager
         For Each building In buildings
             If building.Slot3 > 0 Then
                 If building.Slot5 > 1 OrElse building.Slot9 = 0 Then
-                    If [Shared].Events.bty(building.Slot3).Gold = LabelTables.BuildingType.AlchemyCauldron Then
+                    If [Shared].Events.FindResearch(building.Slot3).Gold = LabelTables.BuildingType.AlchemyCauldron Then
                         Dim level As Integer = building.Slot5
                         If building.Slot9 > 0 Then level -= 1
                         total += LevelBonus(level)
@@ -190,7 +190,7 @@ Public Class TownManager
             If building.Slot9 > 0 Then level -= 1
 
             Dim spec As SaveData
-            spec = [Shared].Events.bty(building.Slot3)
+            spec = [Shared].Events.FindResearch(building.Slot3)
 
             Dim levelSpec As SaveData
             levelSpec = FindBuildingSpec(spec.Gold, level)
@@ -210,7 +210,7 @@ Public Class TownManager
     Public Function GetUpkeepCost(ByVal typeValue As LabelTables.BuildingType, ByVal level As Integer) As Integer
         Dim cost As Integer = 0
 
-        Dim specs As Collection = [Shared].Events.bsr()
+        Dim specs As Collection = [Shared].Events.GetDialogs()
         Dim spec As SaveData
         For Each spec In specs
             If spec.Gold = typeValue Then
@@ -232,7 +232,7 @@ Public Class TownManager
                 If building.Slot9 > 0 Then level -= 1
 
                 Dim spec As SaveData
-                spec = [Shared].Events.bty(building.Slot3)
+                spec = [Shared].Events.FindResearch(building.Slot3)
                 If GetUpkeepCost(spec.Gold, level) > 0 Then
                     Dim row As New FieldRow(20, False)
                     With row
@@ -250,7 +250,7 @@ Public Class TownManager
     End Sub
 
     Public Sub RecalculateTownStats()
-        Dim districts As Collection = [Shared].Events.bsg()
+        Dim districts As Collection = [Shared].Events.GetItems()
 
         Dim districtScores() As Integer = New Integer(districts.Count) {}
 
@@ -286,11 +286,11 @@ Public Class TownManager
 
         Dim reduction As Integer
         reduction = 0
-        If [Shared].Player.eua(LabelTables.CityPolicy.StreetLighting) = True Then reduction += 2
-        If [Shared].Player.eua(LabelTables.CityPolicy.NeighborhoodWatch) = True Then reduction += 4
-        If [Shared].Player.eua(LabelTables.CityPolicy.NightCurfew) = True Then reduction += 3
-        If [Shared].Player.eua(LabelTables.CityPolicy.WeaponBan) = True Then reduction += 5
-        If [Shared].Player.eua(LabelTables.CityPolicy.MartialLaw) = True Then reduction += 8
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.StreetLighting) = True Then reduction += 2
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.NeighborhoodWatch) = True Then reduction += 4
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.NightCurfew) = True Then reduction += 3
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.WeaponBan) = True Then reduction += 5
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.MartialLaw) = True Then reduction += 8
 
         Dim index As Integer
         For index = 1 To districtScores.Count - 1
@@ -300,7 +300,7 @@ Public Class TownManager
         Dim building As SkillBlock
         For Each building In buildings
             If building.Slot3 > 0 Then
-                Dim typeValue As LabelTables.BuildingType = [Shared].Events.bty(building.Slot3).Gold
+                Dim typeValue As LabelTables.BuildingType = [Shared].Events.FindResearch(building.Slot3).Gold
                 Dim level As Integer = building.Slot5
                 If building.Slot9 > 0 Then level -= 1
                 Select Case typeValue
@@ -340,7 +340,7 @@ Public Class TownManager
             plot = FindPlotLogged(GetTechBlock(building.Slot1), building.Slot2)
             If building.Slot3 > 0 Then
                 Dim spec As SaveData
-                spec = [Shared].Events.bty(building.Slot3)
+                spec = [Shared].Events.FindResearch(building.Slot3)
                 building.Slot11 = districtScores(building.Slot1) + plot.Charm + spec.Extra
             Else
                 building.Slot11 = districtScores(building.Slot1) + plot.Charm
@@ -357,7 +357,7 @@ Public Class TownManager
         Dim result As SaveStatus
         result = New SaveStatus
 
-        Dim plots As Collection = [Shared].Events.bsu()
+        Dim plots As Collection = [Shared].Events.GetCharacters()
 
         Dim plot As SaveStatus
         For Each plot In plots
@@ -378,7 +378,7 @@ Public Class TownManager
     End Function
     Public Sub LoadTechs()
 
-        Dim records As Collection = [Shared].Events.bti()
+        Dim records As Collection = [Shared].Events.GetTrophies()
 
         Dim record As TripleRecord
         For Each record In records
@@ -474,7 +474,7 @@ Public Class TownManager
     Public Function GetTechLevel(ByVal block As Integer) As Integer
         Dim result As Integer = 1
         Try
-            result = [Shared].Events.buk(block).Value2
+            result = [Shared].Events.FindTrophy(block).Value2
         Catch ex As Exception
         End Try
         Return result
@@ -496,22 +496,22 @@ Public Class TownManager
         For Each tech In techs
             If tech.Slot1 = key Then
                 tech.Slot4 = block
-                tech.Slot3 = [Shared].Player.inc
+                tech.Slot3 = [Shared].Player.TurnCount
                 tech.Flag2 = True
                 tech.Slot5 = zone
 
                 Dim improvement As ProgressRecord
-                improvement = [Shared].Events.bua(block)
+                improvement = [Shared].Events.FindArmy(block)
 
                 'メイン区画作成報酬
                 Dim itemId As Integer = 0
                 Dim itemCount As Integer = 0
-                Dim turns As Integer = [Shared].Events.bqq()
+                Dim turns As Integer = [Shared].Events.ReadCounter4()
                 If TryGetTechRequirement(key, itemId, itemCount) = True Then
-                    If [Shared].Stats.exv(itemId) < itemCount Then
+                    If [Shared].Stats.GetStock(itemId) < itemCount Then
                         turns *= 2
                     Else
-                        [Shared].Stats.exu(itemId, itemCount)
+                        [Shared].Stats.RemoveStock(itemId, itemCount)
                     End If
                 End If
 
@@ -521,7 +521,7 @@ Public Class TownManager
                 If free = True Then
                     turns = 0
                 Else
-                    [Shared].Player.eqd(improvement.SecondValue)
+                    [Shared].Player.SpendMaterials(improvement.SecondValue)
                 End If
 
                 Dim slot As Integer
@@ -549,7 +549,7 @@ Public Class TownManager
             Dim newCount As Integer = CountBlockSlots(newBlock)
 
             'メイン区画解体額
-            [Shared].Player.eqd(cost)
+            [Shared].Player.SpendMaterials(cost)
 
             tech.Slot4 = newBlock
             Dim slot As Integer
@@ -607,7 +607,7 @@ Public Class TownManager
             With row
                 .AppendText = "0"
                 Dim district As PlayerRecord
-                district = [Shared].Events.bto(key)
+                district = [Shared].Events.FindItem(key)
                 .AppendText = district.Label
                 If IsTechResearched(techId) = True Then
                     .AppendText = "済み"
@@ -622,7 +622,7 @@ Public Class TownManager
                     block = GetTechBlock(key)
 
                     Dim improvement As ProgressRecord
-                    improvement = [Shared].Events.bua(block)
+                    improvement = [Shared].Events.FindArmy(block)
 
                     .AppendText = improvement.Label
 
@@ -635,11 +635,11 @@ Public Class TownManager
                 TryGetTechRequirement(key, itemId, itemCount)
                 If itemId <> 0 AndAlso IsTechResearched(techId) = False Then
 
-                    If [Shared].Stats.exv(itemId) < itemCount Then
+                    If [Shared].Stats.GetStock(itemId) < itemCount Then
                         .AltText = "ff0000"
                     End If
 
-                    .AppendText = [Shared].Stats.exw(itemId) & itemCount & "個"
+                    .AppendText = [Shared].Stats.GetItemName(itemId) & itemCount & "個"
 
 
                 ElseIf IsTechResearched(techId) = False Then
@@ -664,7 +664,7 @@ Public Class TownManager
 
         Dim techId As Integer = GetTechIdByKey(key)
 
-        Dim requirements As Collection = [Shared].Events.btj()
+        Dim requirements As Collection = [Shared].Events.GetClasses()
 
         Dim requirement As StatBlock2
         For Each requirement In requirements
@@ -686,7 +686,7 @@ Public Class TownManager
         Dim result As String = ""
 
         Try
-            result = [Shared].Events.bto(key).Label
+            result = [Shared].Events.FindItem(key).Label
         Catch ex As Exception
         End Try
 
@@ -709,7 +709,7 @@ Public Class TownManager
             reasons = MiscTools.JoinWithNewLine(reasons, "")
         End If
 
-        If [Shared].Player.eth() = False Then
+        If [Shared].Player.HasSpareOrders() = False Then
             reasons = MiscTools.JoinWithNewLine(reasons, "")
         End If
 
@@ -780,7 +780,7 @@ Public Class TownManager
     Public Function BuildImprovementList() As ArrayList
         Dim list As New ArrayList
 
-        Dim improvements As Collection = [Shared].Events.bst()
+        Dim improvements As Collection = [Shared].Events.GetShops()
 
         Dim improvement As ProgressRecord
         For Each improvement In improvements
@@ -789,7 +789,7 @@ Public Class TownManager
                 .AppendText = "0"
 
                 .AppendText = improvement.Label
-                If [Shared].Player.inb < improvement.SecondValue Then
+                If [Shared].Player.Materials < improvement.SecondValue Then
                     .AltText = "ff0000"
                 End If
                 .AppendText = improvement.SecondValue
@@ -811,7 +811,7 @@ Public Class TownManager
         Dim result As String
 
         Try
-            result = [Shared].Events.bua(block).Label
+            result = [Shared].Events.FindArmy(block).Label
 
         Catch ex As Exception
             result = ""
@@ -845,7 +845,7 @@ Public Class TownManager
         Dim result As Boolean = False
 
         Try
-            If [Shared].Events.bua(block).SecondValue <= [Shared].Player.inb Then
+            If [Shared].Events.FindArmy(block).SecondValue <= [Shared].Player.Materials Then
                 result = True
             End If
         Catch ex As Exception
@@ -857,7 +857,7 @@ Public Class TownManager
         Dim result As Boolean = False
 
         Try
-            Dim improvements As Collection = [Shared].Events.bst()
+            Dim improvements As Collection = [Shared].Events.GetShops()
 
             Dim improvement As ProgressRecord
             For Each improvement In improvements
@@ -873,8 +873,8 @@ Public Class TownManager
     End Function
     Public Sub GetImprovementDelta(ByVal block As Integer, ByRef cost As Integer, ByRef turns As Integer)
         Dim current As ProgressRecord
-        current = [Shared].Events.bua(block)
-        Dim improvements As Collection = [Shared].Events.bst()
+        current = [Shared].Events.FindArmy(block)
+        Dim improvements As Collection = [Shared].Events.GetShops()
         Dim improvement As ProgressRecord
         For Each improvement In improvements
             If improvement.FourthValue = block Then
@@ -888,7 +888,7 @@ Public Class TownManager
     End Sub
     Public Function GetImprovementBlock(ByVal block As Integer) As Integer
         Dim result As Integer = 0
-        Dim improvements As Collection = [Shared].Events.bst()
+        Dim improvements As Collection = [Shared].Events.GetShops()
         Dim improvement As ProgressRecord
         For Each improvement In improvements
             If improvement.FourthValue = block Then
@@ -947,20 +947,20 @@ Public Class TownManager
             Dim visible As Boolean = True
             Select Case zone
                 Case Is = LabelTables.DistrictZone.Noble
-                    If [Shared].Player.euz("貴族施設制限") = False Then
+                    If [Shared].Player.IsAchievementUnlocked("貴族施設制限") = False Then
                         visible = False
                     End If
                     visible = False
                 Case Is = LabelTables.DistrictZone.Tourism
-                    If [Shared].Player.euz("観光施設制限") = False Then
+                    If [Shared].Player.IsAchievementUnlocked("観光施設制限") = False Then
                         visible = False
                     End If
                 Case Is = LabelTables.DistrictZone.Industrial
-                    If [Shared].Player.euz("工房制限") = False AndAlso [Shared].Player.euz("食品加工場制限") = False AndAlso [Shared].Player.euz("錬金釜制限") = False AndAlso [Shared].Player.euz("プラント制限") = False Then
+                    If [Shared].Player.IsAchievementUnlocked("工房制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("食品加工場制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("錬金釜制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("プラント制限") = False Then
                         visible = False
                     End If
                 Case Is = LabelTables.DistrictZone.Commercial
-                    If [Shared].Player.euz("商店制限") = False AndAlso [Shared].Player.euz("食堂制限") = False AndAlso [Shared].Player.euz("酒場制限") = False Then
+                    If [Shared].Player.IsAchievementUnlocked("商店制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("食堂制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("酒場制限") = False Then
                         visible = False
                     End If
             End Select
@@ -992,7 +992,7 @@ Public Class TownManager
 
     Public Function CountBlockSlots(ByVal block As Integer) As Integer
         Dim count As Integer = 0
-        Dim plots As Collection = [Shared].Events.bsu()
+        Dim plots As Collection = [Shared].Events.GetCharacters()
 
         Dim plot As SaveStatus
         For Each plot In plots
@@ -1095,7 +1095,7 @@ Public Class TownManager
         result = New SaveStatus
 
 
-        Dim plots As Collection = [Shared].Events.bsu()
+        Dim plots As Collection = [Shared].Events.GetCharacters()
 
         Dim plot As SaveStatus
         For Each plot In plots
@@ -1151,7 +1151,7 @@ Public Class TownManager
                     End If
                 End If
 
-                If [Shared].Player.euz("宝珠") = True Then
+                If [Shared].Player.IsAchievementUnlocked("宝珠") = True Then
                     If GetPlotLevel(.Slot1, .Slot2) < 4 Then
                         If CanBlockUpgrade(.Slot1) = True Then
                             AddAction(options, LabelTables.BuildAction.BlockUpgrade)
@@ -1170,7 +1170,7 @@ Public Class TownManager
     Private Function CanBlockUpgrade(ByVal key As Integer) As Boolean
         Dim result As Boolean = False
         Dim improvement As ProgressRecord
-        improvement = [Shared].Events.bua(GetTechBlock(key))
+        improvement = [Shared].Events.FindArmy(GetTechBlock(key))
         If improvement.FourthValue > 0 Then
             result = True
             If improvement.FirstValue = 12 Then
@@ -1190,7 +1190,7 @@ Public Class TownManager
 
         Dim reason As String = ""
 
-        If [Shared].Player.eth() = True Then
+        If [Shared].Player.HasSpareOrders() = True Then
             Dim building As SkillBlock
             building = FindBuildingAt(key, slot)
 
@@ -1198,7 +1198,7 @@ Public Class TownManager
                 Case LabelTables.BuildAction.Operate
 
                 Case LabelTables.BuildAction.Build
-                    If [Shared].Stats.exs() >= [Shared].Stats.exr() Then
+                    If [Shared].Stats.GetStorageCapacity() >= [Shared].Stats.GetTotalQuantity() Then
 
                     Else
                         reason = "商品が道路をふさいでいるため、建設できません"
@@ -1206,7 +1206,7 @@ Public Class TownManager
 
                 Case LabelTables.BuildAction.Demolish
                     Dim typeValue As LabelTables.BuildingType
-                    typeValue = [Shared].Events.bty(building.Slot3).Gold
+                    typeValue = [Shared].Events.FindResearch(building.Slot3).Gold
                     If typeValue = LabelTables.BuildingType.Government Then
                         reason = "行政府は解体できません"
                     ElseIf typeValue = LabelTables.BuildingType.Residential Then
@@ -1219,7 +1219,7 @@ Public Class TownManager
 
                 Case LabelTables.BuildAction.Renovate
                     Dim spec As SaveData
-                    spec = [Shared].Events.bty(building.Slot3)
+                    spec = [Shared].Events.FindResearch(building.Slot3)
 
                     Dim nextSpec As SaveData
                     nextSpec = FindBuildingSpec(spec.Gold, building.Slot5 + 1)
@@ -1233,17 +1233,17 @@ Public Class TownManager
                     For i = 0 To 2
                         hasItem(i) = GetCostForSlot(nextSpec.Id, i + 1, itemIds(i), itemCounts(i))
                         If hasItem(i) = True Then
-                            If [Shared].Stats.exv(itemIds(i)) < itemCounts(i) Then
+                            If [Shared].Stats.GetStock(itemIds(i)) < itemCounts(i) Then
                                 enough = False
                             End If
                         End If
                     Next
 
-                    If nextSpec.Level > [Shared].Player.inb Then enough = False
+                    If nextSpec.Level > [Shared].Player.Materials Then enough = False
 
                     If enough = False Then
                         reason = "改修に必要なものが足りません"
-                        If nextSpec.Level > [Shared].Player.inb Then
+                        If nextSpec.Level > [Shared].Player.Materials Then
                             reason = MiscTools.JoinWithNewLine(reason, "資源 <color ff0000>" & nextSpec.Level & "</color>")
                         Else
                             reason = MiscTools.JoinWithNewLine(reason, "資源 " & nextSpec.Level)
@@ -1251,15 +1251,15 @@ Public Class TownManager
                         Dim j As Integer
                         For j = 0 To 2
                             If hasItem(j) = True Then
-                                If [Shared].Stats.exv(itemIds(j)) < itemCounts(j) Then
-                                    reason = MiscTools.JoinWithNewLine(reason, [Shared].Stats.exw(itemIds(j)) & " <color ff0000>" & itemCounts(j) & "個</color> 所持" & [Shared].Stats.exv(itemIds(j)) & "個")
+                                If [Shared].Stats.GetStock(itemIds(j)) < itemCounts(j) Then
+                                    reason = MiscTools.JoinWithNewLine(reason, [Shared].Stats.GetItemName(itemIds(j)) & " <color ff0000>" & itemCounts(j) & "個</color> 所持" & [Shared].Stats.GetStock(itemIds(j)) & "個")
                                 Else
-                                    reason = MiscTools.JoinWithNewLine(reason, [Shared].Stats.exw(itemIds(j)) & " " & itemCounts(j) & "個 所持" & [Shared].Stats.exv(itemIds(j)) & "個")
+                                    reason = MiscTools.JoinWithNewLine(reason, [Shared].Stats.GetItemName(itemIds(j)) & " " & itemCounts(j) & "個 所持" & [Shared].Stats.GetStock(itemIds(j)) & "個")
                                 End If
                             End If
                         Next
                     Else
-                        If [Shared].Stats.exs() >= [Shared].Stats.exr() Then
+                        If [Shared].Stats.GetStorageCapacity() >= [Shared].Stats.GetTotalQuantity() Then
 
                         Else
                             reason = "商品が道路をふさいでいるため、改修できません"
@@ -1271,8 +1271,8 @@ Public Class TownManager
                     Dim orbs As Integer = 0
                     GetEnhancementCost(building.Slot1, building.Slot2, orbs, funds)
                     Dim affordable As Boolean = False
-                    If [Shared].Player.inq >= orbs Then
-                        If [Shared].Player.ina >= funds Then
+                    If [Shared].Player.Renown >= orbs Then
+                        If [Shared].Player.Funds >= funds Then
                             affordable = True
                         End If
                     End If
@@ -1373,7 +1373,7 @@ Public Class TownManager
 
     Public Function BuildShopList() As ArrayList
         Dim list As New ArrayList
-        Dim specs As Collection = [Shared].Events.bsr()
+        Dim specs As Collection = [Shared].Events.GetDialogs()
 
         Dim category As Integer
         Dim categoryCount As Integer = [Shared].Catalog.GetSetting24()
@@ -1381,48 +1381,48 @@ Public Class TownManager
 
             Dim spec As SaveData
             For Each spec In specs
-                Dim kind As UnitRecord = [Shared].Events.btz(spec.Gold)
+                Dim kind As UnitRecord = [Shared].Events.FindDialog(spec.Gold)
                 Dim kindCategory As LabelTables.BuildingCategory = kind.SecondValue
                 If kind.SecondValue = category Then
                     If spec.Hp > 0 Then
                         Dim visible As Boolean = True
                         If kindCategory = LabelTables.BuildingCategory.Tourism OrElse kindCategory = LabelTables.BuildingCategory.Lodging Then
-                            If [Shared].Player.euz("観光施設制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("観光施設制限") = False Then
                                 visible = False
                             End If
                         ElseIf kindCategory = LabelTables.BuildingCategory.Noble Then
-                            If [Shared].Player.euz("貴族施設制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("貴族施設制限") = False Then
                                 visible = False
                             End If
                         End If
 
                         Select Case kind.Label
                             Case Is = "商店"
-                                If [Shared].Player.euz("商店制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("商店制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "食堂"
-                                If [Shared].Player.euz("食堂制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("食堂制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "酒場"
-                                If [Shared].Player.euz("酒場制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("酒場制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "工房"
-                                If [Shared].Player.euz("工房制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("工房制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "食品加工場"
-                                If [Shared].Player.euz("食品加工場制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("食品加工場制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "錬金釜"
-                                If [Shared].Player.euz("錬金釜制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("錬金釜制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "プラント"
-                                If [Shared].Player.euz("プラント制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("プラント制限") = False Then
                                     visible = False
                                 End If
                         End Select
@@ -1436,35 +1436,35 @@ Public Class TownManager
 
                             row.AppendText = spec.Intellect
 
-                            If [Shared].Player.inb < spec.Level Then
+                            If [Shared].Player.Materials < spec.Level Then
                                 row.AltText = "ff0000"
                             End If
                             row.AppendText = spec.Level
                             row.AppendText = spec.Charm
 
                             If spec.Hp > 0 Then
-                                If [Shared].Stats.exv(spec.Hp) < spec.Mp Then
+                                If [Shared].Stats.GetStock(spec.Hp) < spec.Mp Then
                                     row.AltText = "ff0000"
                                 End If
-                                row.AppendText = [Shared].Stats.exw(spec.Hp) & spec.Mp & "個"
+                                row.AppendText = [Shared].Stats.GetItemName(spec.Hp) & spec.Mp & "個"
                             Else
                                 row.AppendText = "なし"
                             End If
 
                             If spec.Attack > 0 Then
-                                If [Shared].Stats.exv(spec.Attack) < spec.Defense Then
+                                If [Shared].Stats.GetStock(spec.Attack) < spec.Defense Then
                                     row.AltText = "ff0000"
                                 End If
-                                row.AppendText = [Shared].Stats.exw(spec.Attack) & spec.Defense & "個"
+                                row.AppendText = [Shared].Stats.GetItemName(spec.Attack) & spec.Defense & "個"
                             Else
                                 row.AppendText = "なし"
                             End If
 
                             If spec.Speed > 0 Then
-                                If [Shared].Stats.exv(spec.Speed) < spec.Luck Then
+                                If [Shared].Stats.GetStock(spec.Speed) < spec.Luck Then
                                     row.AltText = "ff0000"
                                 End If
-                                row.AppendText = [Shared].Stats.exw(spec.Speed) & spec.Luck & "個"
+                                row.AppendText = [Shared].Stats.GetItemName(spec.Speed) & spec.Luck & "個"
                             Else
                                 row.AppendText = "なし"
                             End If
@@ -1498,15 +1498,15 @@ Public Class TownManager
         For Each building In buildings
             If building.Slot3 > 0 Then
                 If building.Slot5 > 1 OrElse building.Slot9 = 0 Then
-                    Dim typeValue As LabelTables.BuildingType = [Shared].Events.bty(building.Slot3).Gold
+                    Dim typeValue As LabelTables.BuildingType = [Shared].Events.FindResearch(building.Slot3).Gold
                     If typeValue >= LabelTables.BuildingType.Shop AndAlso typeValue <= LabelTables.BuildingType.Tavern Then
                         Dim goodsSlots As Integer
-                        goodsSlots = [Shared].Stats.ews(building.Slot1, building.Slot2)
+                        goodsSlots = [Shared].Stats.CountProducts(building.Slot1, building.Slot2)
                         If goodsSlots > 0 Then
                             Dim allFilled As Boolean = True
                             Dim i As Integer
                             For i = 1 To goodsSlots
-                                If [Shared].Stats.ewr(building.Slot1, building.Slot2, i).ItemId = 0 Then
+                                If [Shared].Stats.FindProduct(building.Slot1, building.Slot2, i).Stat2 = 0 Then
                                     allFilled = False
                                     Exit For
                                 End If
@@ -1530,12 +1530,12 @@ Public Class TownManager
         For Each building In buildings
             If building.Slot3 > 0 Then
                 If building.Slot5 > 1 OrElse building.Slot9 = 0 Then
-                    Dim typeValue As LabelTables.BuildingType = [Shared].Events.bty(building.Slot3).Gold
+                    Dim typeValue As LabelTables.BuildingType = [Shared].Events.FindResearch(building.Slot3).Gold
                     If typeValue = LabelTables.BuildingType.Casino OrElse (typeValue >= LabelTables.BuildingType.Shop AndAlso typeValue <= LabelTables.BuildingType.Gallery) _
                         OrElse (typeValue >= LabelTables.BuildingType.Inn AndAlso typeValue <= LabelTables.BuildingType.Hotel) Then
 
                         Dim district As PlayerRecord
-                        district = [Shared].Events.bto(building.Slot1)
+                        district = [Shared].Events.FindItem(building.Slot1)
                         Dim level As Integer = building.Slot5
                         If building.Slot9 > 0 Then level -= 1
                         Dim row As New FieldRow(20, False)
@@ -1556,11 +1556,11 @@ Public Class TownManager
     Public Sub UnlockFacilities(ByVal category As LabelTables.BuildingCategory, ByVal level As Integer)
 
 
-        Dim specs As Collection = [Shared].Events.bsr()
+        Dim specs As Collection = [Shared].Events.GetDialogs()
 
         Dim spec As SaveData
         For Each spec In specs
-            If [Shared].Events.btz(spec.Gold).SecondValue = category Then
+            If [Shared].Events.FindDialog(spec.Gold).SecondValue = category Then
                 If spec.Flags = level Then
                     If IsUnlocked(spec.Id) = False Then
                         Dim unlock As New PairStatus("体験版　僕は王国行政官プラス")
@@ -1622,7 +1622,7 @@ Public Class TownManager
         Dim building As SkillBlock
         For Each building In buildings
             If building.Slot3 > 0 Then
-                If [Shared].Events.bty(building.Slot3).Gold = typeValue Then
+                If [Shared].Events.FindResearch(building.Slot3).Gold = typeValue Then
                     Dim level As Integer = building.Slot5
                     If building.Slot9 > 0 Then level -= 1
                     If maxLevel < level Then
@@ -1690,10 +1690,10 @@ Public Class TownManager
         Dim result As Boolean = False
 
         Dim spec As SaveData
-        spec = [Shared].Events.bty(specId)
+        spec = [Shared].Events.FindResearch(specId)
 
 
-        result = [Shared].Events.btz(spec.Gold).FlagC
+        result = [Shared].Events.FindDialog(spec.Gold).FlagC
         Return result
     End Function
     Public Function CanUpgrade(ByVal target As SkillBlock) As Boolean
@@ -1715,9 +1715,9 @@ Public Class TownManager
                         If building.Slot5 < plot.Luck + GetEnhancementLevel(building.Slot1, building.Slot2) OrElse plot.Luck = 0 Then
 
                             Dim spec As SaveData
-                            spec = [Shared].Events.bty(building.Slot3)
+                            spec = [Shared].Events.FindResearch(building.Slot3)
                             Dim kind As UnitRecord
-                            kind = [Shared].Events.btz(spec.Gold)
+                            kind = [Shared].Events.FindDialog(spec.Gold)
                             If kind.FlagB = True Then
 
                                 Dim category As LabelTables.BuildingCategory = kind.SecondValue
@@ -1747,7 +1747,7 @@ Public Class TownManager
         building = FindBuildingAt(key, slot)
 
         Dim spec As SaveData
-        spec = [Shared].Events.bty(building.Slot3)
+        spec = [Shared].Events.FindResearch(building.Slot3)
         Dim nextSpec As SaveData
         nextSpec = FindBuildingSpec(spec.Gold, building.Slot5 + 1)
 
@@ -1760,7 +1760,7 @@ Public Class TownManager
         Dim i As Integer
         For i = 0 To 2
             If GetCostForSlot(nextSpec.Id, i + 1, itemId, itemCount) = True Then
-                message = MiscTools.JoinWithNewLine(message, [Shared].Stats.exw(itemId) & "を" & itemCount & "個 所持" & [Shared].Stats.exv(itemId) & "個")
+                message = MiscTools.JoinWithNewLine(message, [Shared].Stats.GetItemName(itemId) & "を" & itemCount & "個 所持" & [Shared].Stats.GetStock(itemId) & "個")
             End If
         Next
         Return message
@@ -1770,28 +1770,28 @@ Public Class TownManager
         building = FindBuildingAt(key, slot)
 
         Dim spec As SaveData
-        spec = [Shared].Events.bty(building.Slot3)
+        spec = [Shared].Events.FindResearch(building.Slot3)
         Dim nextSpec As SaveData
         nextSpec = FindBuildingSpec(spec.Gold, building.Slot5 + 1)
 
         Dim enough As Boolean = True
-        If nextSpec.Level > [Shared].Player.inb Then enough = False
+        If nextSpec.Level > [Shared].Player.Materials Then enough = False
 
         Dim itemId As Integer = 0
         Dim itemCount As Integer = 0
         Dim i As Integer
         For i = 1 To 3
             If GetCostForSlot(nextSpec.Id, i, itemId, itemCount) = True Then
-                If [Shared].Stats.exv(itemId) < itemCount Then
+                If [Shared].Stats.GetStock(itemId) < itemCount Then
                     enough = False
                 End If
             End If
         Next
         If enough = True Then
-            [Shared].Player.eqd(nextSpec.Level)
+            [Shared].Player.SpendMaterials(nextSpec.Level)
             For i = 1 To 3
                 If GetCostForSlot(nextSpec.Id, i, itemId, itemCount) = True Then
-                    [Shared].Stats.exu(itemId, itemCount)
+                    [Shared].Stats.RemoveStock(itemId, itemCount)
                 End If
             Next
             building.Slot8 = nextSpec.Charm
@@ -1800,7 +1800,7 @@ Public Class TownManager
             building.Slot5 += 1
             building.Slot3 = nextSpec.Id
 
-            [Shared].Player.eqm(1)
+            [Shared].Player.AddTourists(1)
         End If
     End Sub
 
@@ -1812,7 +1812,7 @@ Public Class TownManager
             With building
                 If .Slot3 > 0 Then
                     If .Slot9 = 0 OrElse .Slot5 > 1 Then
-                        If [Shared].Events.bty(building.Slot3).Gold = typeValue Then
+                        If [Shared].Events.FindResearch(building.Slot3).Gold = typeValue Then
                             result.Add(building)
                         End If
 
@@ -1841,7 +1841,7 @@ Public Class TownManager
         Dim building As SkillBlock
         For Each building In buildings
             If building.Slot3 > 0 Then
-                Dim buildingTypeValue As LabelTables.BuildingType = [Shared].Events.bty(building.Slot3).Gold
+                Dim buildingTypeValue As LabelTables.BuildingType = [Shared].Events.FindResearch(building.Slot3).Gold
                 If typeValue = buildingTypeValue Then
                     Dim counted As Boolean = True
 
@@ -1870,8 +1870,8 @@ Public Class TownManager
             With building
                 If .Slot3 > 0 Then
                     Dim spec As SaveData
-                    spec = [Shared].Events.bty(.Slot3)
-                    If [Shared].Events.btz(spec.Gold).SecondValue = category Then
+                    spec = [Shared].Events.FindResearch(.Slot3)
+                    If [Shared].Events.FindDialog(spec.Gold).SecondValue = category Then
                         Dim included As Boolean = True
                         If withCapacity = True Then
                             If spec.Rank = 0 Then
@@ -1896,8 +1896,8 @@ Public Class TownManager
             If building.Slot3 > 0 Then
                 If building.Slot9 = 0 OrElse building.Slot5 > 1 Then
                     Dim spec As SaveData
-                    spec = [Shared].Events.bty(building.Slot3)
-                    If [Shared].Events.btz(spec.Gold).SecondValue = category Then
+                    spec = [Shared].Events.FindResearch(building.Slot3)
+                    If [Shared].Events.FindDialog(spec.Gold).SecondValue = category Then
                         count += 1
                     End If
                 End If
@@ -1909,7 +1909,7 @@ Public Class TownManager
     Public Function GetTypeId(ByVal typeValue As LabelTables.BuildingType _
         , ByVal level As Integer) As Integer
         Dim result As Integer = 0
-        Dim specs As Collection = [Shared].Events.bsr()
+        Dim specs As Collection = [Shared].Events.GetDialogs()
 
 
         Dim spec As SaveData
@@ -1932,7 +1932,7 @@ Public Class TownManager
         For Each building In buildings
             If building.Slot3 > 0 Then
                 If building.Slot9 = 0 OrElse building.Slot5 > 1 Then
-                    Dim typeValue As LabelTables.BuildingType = [Shared].Events.bty(building.Slot3).Gold
+                    Dim typeValue As LabelTables.BuildingType = [Shared].Events.FindResearch(building.Slot3).Gold
                     If typeValue = LabelTables.BuildingType.Casino OrElse (typeValue >= LabelTables.BuildingType.Museum AndAlso typeValue <= LabelTables.BuildingType.Gallery) OrElse (typeValue >= LabelTables.BuildingType.Inn AndAlso typeValue <= LabelTables.BuildingType.Hotel) Then
                         count += 1
                     End If
@@ -1946,17 +1946,17 @@ Public Class TownManager
     Public Function ComputeTownRating() As Integer
         Dim rating As Integer = 1
 
-        If [Shared].Player.eua(LabelTables.CityPolicy.GamblingBan) = True Then 'ギャンブル禁止
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.GamblingBan) = True Then 'ギャンブル禁止
             rating += 2
         End If
-        If [Shared].Player.eua(LabelTables.CityPolicy.FreeDiagnosis) = True Then '無料診断
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.FreeDiagnosis) = True Then '無料診断
             rating += 1
         End If
-        If [Shared].Player.eua(LabelTables.CityPolicy.SoldierPatrol) = True Then '兵士巡回
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.SoldierPatrol) = True Then '兵士巡回
             rating += 2
         End If
 
-        If [Shared].Military.bmg() = True Then
+        If [Shared].Military.HasAllTreasuresCollected() = True Then
             rating = rating + 5
         End If
 
@@ -1964,7 +1964,7 @@ Public Class TownManager
         For Each building In buildings
             If building.Slot3 > 0 Then
                 Dim spec As SaveData
-                spec = [Shared].Events.bty(building.Slot3)
+                spec = [Shared].Events.FindResearch(building.Slot3)
 
                 Dim level As Integer
                 level = building.Slot5
@@ -2030,7 +2030,7 @@ Public Class TownManager
             If building.Slot1 = key Then
                 If building.Slot3 > 0 Then
 
-                    Dim typeValue As LabelTables.BuildingType = [Shared].Events.bty(building.Slot3).Gold
+                    Dim typeValue As LabelTables.BuildingType = [Shared].Events.FindResearch(building.Slot3).Gold
 
                     Dim level As Integer
                     level = building.Slot5
@@ -2146,14 +2146,14 @@ Public Class TownManager
         Dim building As SkillBlock
         building = FindBuildingById(buildingId)
         If building.Slot3 > 0 Then
-            capacity = [Shared].Events.bty(building.Slot3).Rank
+            capacity = [Shared].Events.FindResearch(building.Slot3).Rank
         End If
         Return capacity
     End Function
     Public Function GetCapacityByType(ByVal typeValue As LabelTables.BuildingType, ByVal level As Integer) As Integer
         Dim capacity As Integer = 0
         Try
-            Dim specs As Collection = [Shared].Events.bsr()
+            Dim specs As Collection = [Shared].Events.GetDialogs()
 
 
             Dim spec As SaveData
@@ -2180,7 +2180,7 @@ Public Class TownManager
             With building
                 If .Slot3 > 0 Then
                     Dim spec As SaveData
-                    spec = [Shared].Events.bty(.Slot3)
+                    spec = [Shared].Events.FindResearch(.Slot3)
 
                     Dim typeValue As LabelTables.BuildingType = spec.Gold
                     Dim matches As Boolean = False
@@ -2214,7 +2214,7 @@ Public Class TownManager
     Public Function BuildReportList(ByVal key As Integer) As ArrayList
         Dim list As New ArrayList
 
-        Dim specs As Collection = [Shared].Events.bsr()
+        Dim specs As Collection = [Shared].Events.GetDialogs()
 
         GetPolicyOf(key)
 
@@ -2224,7 +2224,7 @@ Public Class TownManager
 
             Dim spec As SaveData
             For Each spec In specs
-                Dim kind As UnitRecord = [Shared].Events.btz(spec.Gold)
+                Dim kind As UnitRecord = [Shared].Events.FindDialog(spec.Gold)
                 Dim kindCategory As LabelTables.BuildingCategory = kind.SecondValue
                 If spec.Flags = 1 Then
                     If kind.SecondValue = category Then
@@ -2238,42 +2238,42 @@ Public Class TownManager
                         End If
 
                         If kindCategory = LabelTables.BuildingCategory.Tourism OrElse kindCategory = LabelTables.BuildingCategory.Lodging Then
-                            If [Shared].Player.euz("観光施設制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("観光施設制限") = False Then
                                 visible = False
                             End If
                         ElseIf kindCategory = LabelTables.BuildingCategory.Noble Then
-                            If [Shared].Player.euz("貴族施設制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("貴族施設制限") = False Then
                                 visible = False
                             End If
                         End If
 
                         Select Case kind.Label
                             Case Is = "商店"
-                                If [Shared].Player.euz("商店制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("商店制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "食堂"
-                                If [Shared].Player.euz("食堂制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("食堂制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "酒場"
-                                If [Shared].Player.euz("酒場制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("酒場制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "工房"
-                                If [Shared].Player.euz("工房制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("工房制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "食品加工場"
-                                If [Shared].Player.euz("食品加工場制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("食品加工場制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "錬金釜"
-                                If [Shared].Player.euz("錬金釜制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("錬金釜制限") = False Then
                                     visible = False
                                 End If
                             Case Is = "プラント"
-                                If [Shared].Player.euz("プラント制限") = False Then
+                                If [Shared].Player.IsAchievementUnlocked("プラント制限") = False Then
                                     visible = False
                                 End If
                         End Select
@@ -2286,36 +2286,36 @@ Public Class TownManager
 
                             row.AppendText = spec.Intellect
 
-                            If [Shared].Player.inb < spec.Level Then
+                            If [Shared].Player.Materials < spec.Level Then
                                 row.AltText = "ff0000"
                             End If
                             row.AppendText = spec.Level
                             row.AppendText = spec.Charm
 
                             If spec.Hp > 0 Then
-                                If [Shared].Stats.exv(spec.Hp) < spec.Mp Then
+                                If [Shared].Stats.GetStock(spec.Hp) < spec.Mp Then
                                     row.AltText = "ff0000"
                                 End If
-                                row.AppendText = [Shared].Stats.exw(spec.Hp) & spec.Mp & "個"
+                                row.AppendText = [Shared].Stats.GetItemName(spec.Hp) & spec.Mp & "個"
                             Else
                                 row.AppendText = "なし"
                             End If
 
                             If spec.Attack > 0 Then
-                                If [Shared].Stats.exv(spec.Attack) < spec.Defense Then
+                                If [Shared].Stats.GetStock(spec.Attack) < spec.Defense Then
                                     row.AltText = "ff0000"
                                 End If
 
-                                row.AppendText = [Shared].Stats.exw(spec.Attack) & spec.Defense & "個"
+                                row.AppendText = [Shared].Stats.GetItemName(spec.Attack) & spec.Defense & "個"
                             Else
                                 row.AppendText = "なし"
                             End If
 
                             If spec.Speed > 0 Then
-                                If [Shared].Stats.exv(spec.Speed) < spec.Luck Then
+                                If [Shared].Stats.GetStock(spec.Speed) < spec.Luck Then
                                     row.AltText = "ff0000"
                                 End If
-                                row.AppendText = [Shared].Stats.exw(spec.Speed) & spec.Luck & "個"
+                                row.AppendText = [Shared].Stats.GetItemName(spec.Speed) & spec.Luck & "個"
                             Else
                                 row.AppendText = "なし"
                             End If
@@ -2344,7 +2344,7 @@ Public Class TownManager
     Public Function BuildFacilityReport() As ArrayList
         Dim list As New ArrayList
         Dim specs As Collection
-        specs = [Shared].Events.bsr()
+        specs = [Shared].Events.GetDialogs()
 
         Dim category As Integer
         Dim categoryCount As Integer
@@ -2355,7 +2355,7 @@ Public Class TownManager
             Dim spec As SaveData
             For Each spec In specs
                 Dim kind As UnitRecord
-                kind = [Shared].Events.btz(spec.Gold)
+                kind = [Shared].Events.FindDialog(spec.Gold)
                 If kind.SecondValue = category Then
                     Dim visible As Boolean = True
 
@@ -2364,45 +2364,45 @@ Public Class TownManager
 
                     Select Case CType(kind.SecondValue, LabelTables.BuildingCategory)
                         Case Is = LabelTables.BuildingCategory.Noble
-                            If [Shared].Player.euz("貴族施設制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("貴族施設制限") = False Then
                                 visible = False
                             End If
 
                         Case Is = LabelTables.BuildingCategory.Tourism
-                            If [Shared].Player.euz("観光施設制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("観光施設制限") = False Then
                                 visible = False
                             End If
                     End Select
 
                     Select Case typeValue
                         Case Is = LabelTables.BuildingType.Shop
-                            If [Shared].Player.euz("商店制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("商店制限") = False Then
                                 visible = False
                             End If
                         Case Is = LabelTables.BuildingType.Diner
-                            If [Shared].Player.euz("食堂制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("食堂制限") = False Then
                                 visible = False
                             End If
                         Case Is = LabelTables.BuildingType.Tavern
-                            If [Shared].Player.euz("酒場制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("酒場制限") = False Then
                                 visible = False
                             End If
 
                         Case Is = LabelTables.BuildingType.Workshop
-                            If [Shared].Player.euz("工房制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("工房制限") = False Then
                                 visible = False
                             End If
                         Case Is = LabelTables.BuildingType.FoodProcessor
-                            If [Shared].Player.euz("食品加工場制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("食品加工場制限") = False Then
                                 visible = False
                             End If
                         Case Is = LabelTables.BuildingType.AlchemyCauldron
-                            If [Shared].Player.euz("錬金釜制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("錬金釜制限") = False Then
                                 visible = False
                             End If
 
                         Case Is = LabelTables.BuildingType.Plant
-                            If [Shared].Player.euz("プラント制限") = False Then
+                            If [Shared].Player.IsAchievementUnlocked("プラント制限") = False Then
                                 visible = False
                             End If
                         Case Is = LabelTables.BuildingType.Casino
@@ -2428,17 +2428,17 @@ Public Class TownManager
                         End If
 
                         If spec.Hp > 0 Then
-                            row.AppendText = [Shared].Stats.exw(spec.Hp) & spec.Mp & "個"
+                            row.AppendText = [Shared].Stats.GetItemName(spec.Hp) & spec.Mp & "個"
                         Else
                             row.AppendText = "なし"
                         End If
                         If spec.Attack > 0 Then
-                            row.AppendText = [Shared].Stats.exw(spec.Attack) & spec.Defense & "個"
+                            row.AppendText = [Shared].Stats.GetItemName(spec.Attack) & spec.Defense & "個"
                         Else
                             row.AppendText = "なし"
                         End If
                         If spec.Speed > 0 Then
-                            row.AppendText = [Shared].Stats.exw(spec.Speed) & spec.Luck & "個"
+                            row.AppendText = [Shared].Stats.GetItemName(spec.Speed) & spec.Luck & "個"
                         Else
                             row.AppendText = "なし"
                         End If
@@ -2464,7 +2464,7 @@ Public Class TownManager
     Public Function FindBuildingSpec(ByVal typeValue As LabelTables.BuildingType, ByVal level As Integer) As SaveData
         Dim result As SaveData
         result = New SaveData
-        Dim specs As Collection = [Shared].Events.bsr()
+        Dim specs As Collection = [Shared].Events.GetDialogs()
 
         Dim spec As SaveData
         For Each spec In specs
@@ -2488,8 +2488,8 @@ Public Class TownManager
 
         Try
             Dim spec As SaveData
-            spec = [Shared].Events.bty(specId)
-            result = [Shared].Events.btz(spec.Gold)
+            spec = [Shared].Events.FindResearch(specId)
+            result = [Shared].Events.FindDialog(spec.Gold)
 
         Catch ex As Exception
             result = New UnitRecord
@@ -2511,40 +2511,40 @@ Public Class TownManager
         Dim result As Boolean = True
 
         Dim spec As SaveData
-        spec = [Shared].Events.bty(specId)
+        spec = [Shared].Events.FindResearch(specId)
 
         Dim lineCount As Integer = 0 '必要な項目の数を取得
 
         With spec
 
-            If .Level > [Shared].Player.inb Then
+            If .Level > [Shared].Player.Materials Then
                 result = False
                 GraphicsHelpers.AddTextBlock(entries, "資源がvalue必要です", .Level, "", "", 0, top + (lineHeight * lineCount), 300, 20, StringAlignment.Near, Nothing, "")
                 lineCount += 1
             End If
 
             If .Hp > 0 Then
-                If [Shared].Stats.exv(.Hp) < .Mp Then
+                If [Shared].Stats.GetStock(.Hp) < .Mp Then
                     result = False
-                    GraphicsHelpers.AddTextBlock(entries, [Shared].Stats.exw(.Hp) & "がvalue個必要です(所有" & [Shared].Stats.exv(.Hp) & "個)" _
+                    GraphicsHelpers.AddTextBlock(entries, [Shared].Stats.GetItemName(.Hp) & "がvalue個必要です(所有" & [Shared].Stats.GetStock(.Hp) & "個)" _
                         , .Mp, "", "", 0, top + (lineHeight * lineCount), 300, 20, StringAlignment.Near, Nothing, "")
                     lineCount += 1
                 End If
             End If
 
             If .Attack > 0 Then
-                If [Shared].Stats.exv(.Attack) < .Defense Then
+                If [Shared].Stats.GetStock(.Attack) < .Defense Then
                     result = False
-                    GraphicsHelpers.AddTextBlock(entries, [Shared].Stats.exw(.Attack) & "がvalue個必要です(所有" & [Shared].Stats.exv(.Attack) & "個)" _
+                    GraphicsHelpers.AddTextBlock(entries, [Shared].Stats.GetItemName(.Attack) & "がvalue個必要です(所有" & [Shared].Stats.GetStock(.Attack) & "個)" _
                         , .Defense, "", "", 0, top + (lineHeight * lineCount), 300, 20, StringAlignment.Near, Nothing, "")
                     lineCount += 1
                 End If
             End If
 
             If .Speed > 0 Then
-                If [Shared].Stats.exv(.Speed) < .Luck Then
+                If [Shared].Stats.GetStock(.Speed) < .Luck Then
                     result = False
-                    GraphicsHelpers.AddTextBlock(entries, [Shared].Stats.exw(.Speed) & "がvalue個必要です(所有" & [Shared].Stats.exv(.Speed) & "個)" _
+                    GraphicsHelpers.AddTextBlock(entries, [Shared].Stats.GetItemName(.Speed) & "がvalue個必要です(所有" & [Shared].Stats.GetStock(.Speed) & "個)" _
                     , .Luck, "", "", 0, top + (lineHeight * lineCount), 300, 20, StringAlignment.Near, Nothing, "")
 
                     lineCount += 1
@@ -2561,23 +2561,23 @@ Public Class TownManager
         Dim building As SkillBlock
         building = FindBuildingAt(key, slot)
         Dim spec As SaveData
-        spec = [Shared].Events.bty(specId)
+        spec = [Shared].Events.FindResearch(specId)
 
         Dim enough As Boolean = True
 
         With spec
             If free = False Then
-                If .Level > [Shared].Player.inb Then enough = False
+                If .Level > [Shared].Player.Materials Then enough = False
                 If .Hp > 0 Then
-                    If .Mp > [Shared].Stats.exv(.Hp) Then enough = False
+                    If .Mp > [Shared].Stats.GetStock(.Hp) Then enough = False
                 End If
 
                 If .Attack > 0 Then
-                    If .Defense > [Shared].Stats.exv(.Attack) Then enough = False
+                    If .Defense > [Shared].Stats.GetStock(.Attack) Then enough = False
                 End If
 
                 If .Speed > 0 Then
-                    If .Luck > [Shared].Stats.exv(.Speed) Then enough = False
+                    If .Luck > [Shared].Stats.GetStock(.Speed) Then enough = False
                 End If
 
             End If
@@ -2589,10 +2589,10 @@ Public Class TownManager
         typeValue = spec.Gold
         If typeValue >= LabelTables.BuildingType.Shop AndAlso typeValue <= LabelTables.BuildingType.Tavern Then
             Dim goodsSlots As Integer
-            goodsSlots = [Shared].Stats.ewu(typeValue, 1)
+            goodsSlots = [Shared].Stats.GetFlatBonus(typeValue, 1)
             Dim i As Integer
             For i = 1 To goodsSlots
-                [Shared].Stats.ewq(key, slot, i)
+                [Shared].Stats.AddProduct(key, slot, i)
             Next
         End If
 
@@ -2600,11 +2600,11 @@ Public Class TownManager
 
             With spec
                 If free = False Then
-                    [Shared].Player.eqd(.Level)
-                    If .Hp > 0 Then [Shared].Stats.exu(.Hp, .Mp)
-                    If .Attack > 0 Then [Shared].Stats.exu(.Attack, .Defense)
-                    If .Speed > 0 Then [Shared].Stats.exu(.Speed, .Luck)
-                    [Shared].Player.eqm(1)
+                    [Shared].Player.SpendMaterials(.Level)
+                    If .Hp > 0 Then [Shared].Stats.RemoveStock(.Hp, .Mp)
+                    If .Attack > 0 Then [Shared].Stats.RemoveStock(.Attack, .Defense)
+                    If .Speed > 0 Then [Shared].Stats.RemoveStock(.Speed, .Luck)
+                    [Shared].Player.AddTourists(1)
                 End If
             End With
 
@@ -2625,11 +2625,11 @@ Public Class TownManager
         building = FindBuildingAt(key, slot)
 
         Dim spec As SaveData
-        spec = [Shared].Events.bty(building.Slot3)
+        spec = [Shared].Events.FindResearch(building.Slot3)
         Dim typeValue As LabelTables.BuildingType
         typeValue = spec.Gold
         Dim category As LabelTables.BuildingCategory
-        category = [Shared].Events.btz(spec.Gold).SecondValue
+        category = [Shared].Events.FindDialog(spec.Gold).SecondValue
 
         Select Case typeValue
             Case Is = LabelTables.BuildingType.Residential
@@ -2652,7 +2652,7 @@ Public Class TownManager
             'ブロック上に2個目以降があれば削除
             'あくまで保険が目的なので、万が一犯罪者や病人が配置されていた場合
             '対処できない
-            [Shared].Stats.ewt(key, slot)
+            [Shared].Stats.RemoveProducts(key, slot)
         End If
 
         building.Slot7 = 0
@@ -2665,14 +2665,14 @@ Public Class TownManager
         building.Slot12 = 0
 
         If silent = False Then
-            [Shared].Player.eqm(1)
+            [Shared].Player.AddTourists(1)
         End If
     End Sub
 
     Public Function GetBuildingName(ByVal specId As Integer) As String
         Dim result As String = ""
         Dim spec As SaveData
-        spec = [Shared].Events.bty(specId)
+        spec = [Shared].Events.FindResearch(specId)
         result = [Shared].Catalog.GetBuildingTypeLabel(spec.Gold)
         Return result
     End Function
@@ -2684,7 +2684,7 @@ Public Class TownManager
         With building
             If .Slot3 > 0 Then
                 If .Slot7 > 0 Then
-                    [Shared].Events.bty(.Slot3)
+                    [Shared].Events.FindResearch(.Slot3)
                     cost = .Slot7
                     funds = .Slot7 * 5
                 End If
@@ -2700,12 +2700,12 @@ Public Class TownManager
 
         GetRepairCost(building, cost, funds)
 
-        If [Shared].Player.inb >= cost Then
-            If [Shared].Player.ina >= funds Then
-                [Shared].Player.eqd(cost)
-                [Shared].Player.epz(funds)
+        If [Shared].Player.Materials >= cost Then
+            If [Shared].Player.Funds >= funds Then
+                [Shared].Player.SpendMaterials(cost)
+                [Shared].Player.SpendFunds(funds)
                 building.Slot7 = 0
-                [Shared].Player.eqm(1)
+                [Shared].Player.AddTourists(1)
             End If
         End If
     End Sub
@@ -2716,7 +2716,7 @@ Public Class TownManager
         itemId = 0
         itemCount = 0
         Dim spec As SaveData
-        spec = [Shared].Events.bty(specId)
+        spec = [Shared].Events.FindResearch(specId)
         Select Case index
             Case Is = 1
                 If spec.Hp > 0 Then
@@ -2839,12 +2839,12 @@ Public Class TownManager
         [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Government)
 
         Dim income As Integer
-        income = [Shared].Events.bqu()
+        income = [Shared].Events.ReadCounter8()
 
         Dim building As SkillBlock
         For Each building In buildings
             If building.Slot3 > 0 Then
-                If [Shared].Events.bty(building.Slot3).Gold = LabelTables.BuildingType.FoodProcessor Then
+                If [Shared].Events.FindResearch(building.Slot3).Gold = LabelTables.BuildingType.FoodProcessor Then
 
 
                     Dim level As Integer
@@ -2868,12 +2868,12 @@ Public Class TownManager
         [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Government)
 
         Dim income As Integer
-        income = [Shared].Events.bqu()
+        income = [Shared].Events.ReadCounter8()
 
         Dim building As SkillBlock
         For Each building In buildings
             If building.Slot3 > 0 Then
-                If [Shared].Events.bty(building.Slot3).Gold = LabelTables.BuildingType.Workshop Then
+                If [Shared].Events.FindResearch(building.Slot3).Gold = LabelTables.BuildingType.Workshop Then
 
 
                     Dim level As Integer
@@ -2961,7 +2961,7 @@ Public Class TownManager
                 If .Slot3 > 0 Then
                     If .Slot5 > 1 Then
                         Dim spec As SaveData
-                        spec = [Shared].Events.bty(.Slot3)
+                        spec = [Shared].Events.FindResearch(.Slot3)
                         .Slot3 = GetTypeId(spec.Gold, .Slot5)
                     End If
 
@@ -2978,9 +2978,9 @@ Public Class TownManager
                 If .Slot3 > 0 Then
                     If .Slot5 > 1 Then
                         Dim spec As SaveData
-                        spec = [Shared].Events.bty(.Slot3)
+                        spec = [Shared].Events.FindResearch(.Slot3)
                         Dim kind As UnitRecord
-                        kind = [Shared].Events.btz(spec.Gold)
+                        kind = [Shared].Events.FindDialog(spec.Gold)
                         If kind.SecondValue = LabelTables.BuildingCategory.Commercial Then
                             Dim level As Integer
                             level = .Slot5
@@ -2988,9 +2988,9 @@ Public Class TownManager
 
 
                             Dim goodsSlots As Integer
-                            goodsSlots = [Shared].Stats.ewu(CType(kind.FirstValue, LabelTables.BuildingType), level)
+                            goodsSlots = [Shared].Stats.GetFlatBonus(CType(kind.FirstValue, LabelTables.BuildingType), level)
 
-                            [Shared].Stats.ewt(.Slot1, .Slot2, goodsSlots)
+                            [Shared].Stats.RemoveProductsAbove(.Slot1, .Slot2, goodsSlots)
 
                         End If
 

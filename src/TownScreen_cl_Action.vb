@@ -14,25 +14,25 @@ Partial Public Class TownScreen
                 ShowArea(0, 0)
             Case LabelTables.MenuCommand.NextTurn
                 Dim pAlert As String = ""
-                If [Shared].Config("alertmoney") = "0" AndAlso Not [Shared].Player.HasEnoughMoney() Then
+                If [Shared].Config("alertmoney") = "0" AndAlso Not [Shared].Player.CanAffordUpkeep() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
-                If [Shared].Config("alertorder") = "0" AndAlso [Shared].Player.HasOrders() Then
+                If [Shared].Config("alertorder") = "0" AndAlso [Shared].Player.HasSpareOrders() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
                 If [Shared].Config("alerthorse") = "0" AndAlso [Shared].Turns.GetHorseCount() < [Shared].Turns.GetHorseDemand() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
-                If [Shared].Config("alertstorage") = "0" AndAlso [Shared].Stats.GetStorageUsed() < [Shared].Stats.GetStorageCapacity() Then
+                If [Shared].Config("alertstorage") = "0" AndAlso [Shared].Stats.GetTotalQuantity() < [Shared].Stats.GetStorageCapacity() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
-                If [Shared].Config("alertunit") = "0" AndAlso [Shared].Military.GetIdleCount() > 0 Then
+                If [Shared].Config("alertunit") = "0" AndAlso [Shared].Military.CountDeployedUnits() > 0 Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
-                If [Shared].Config("alertimprovement") = "0" AndAlso [Shared].Kingdom.HasImprovement() Then
+                If [Shared].Config("alertimprovement") = "0" AndAlso [Shared].Kingdom.HasUnstaffedSite() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
-                If [Shared].Config("alertfood") = "0" AndAlso [Shared].Kingdom.FoodReserve + [Shared].Population.GetFoodStock() < [Shared].Satisfaction.GetFoodDemand() Then
+                If [Shared].Config("alertfood") = "0" AndAlso [Shared].Kingdom.Income + [Shared].Population.GetFoodStock() < [Shared].Satisfaction.GetFoodDemand() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
                 If [Shared].Config("alertstore") = "0" AndAlso [Shared].Population.HasStoreShortage() Then
@@ -51,7 +51,7 @@ Partial Public Class TownScreen
                     pCancel = True
                 End If
             Case LabelTables.MenuCommand.Exchange
-                If [Shared].Player.HasOrders() Then
+                If [Shared].Player.HasSpareOrders() Then
                     ShowDialogBox("", False, 0)
                     pCancel = True
                 Else
@@ -211,9 +211,9 @@ Partial Public Class TownScreen
                         Dim pMessage As String = "資金" & pMoney & "と宝珠" & pGems & "個を消費してブロックの最大レベルを上げますか?" & vbCrLf & "実行には命令書を一枚消費します" & vbCrLf & "(建物のレベルは上がりません)"
                         If ShowDialogBox(pMessage, True, 0) = DialogResult.OK Then
                             [Shared].Population.RaiseMaxLevel(SelectedArea, SelectedBlock)
-                            [Shared].Player.SpendMoney(pMoney)
-                            [Shared].Player.SpendGems(pGems)
-                            [Shared].Player.UseOrders(1)
+                            [Shared].Player.SpendFunds(pMoney)
+                            [Shared].Player.RemoveRenown(pGems)
+                            [Shared].Player.AddTourists(1)
                             ResetToTown()
                         Else
                             pCancel = True
@@ -235,7 +235,7 @@ Partial Public Class TownScreen
         ActionFlag = LabelTables.MapScale.Area
         [Shared].Sounds.PlayTrack("エリア")
         If pArea = 0 Then
-            fArea.EnterArea([Shared].Kingdom.CurrentArea, pBlock)
+            fArea.EnterArea([Shared].Kingdom.CurrentMapId, pBlock)
         Else
             fArea.EnterArea(pArea, pBlock)
         End If

@@ -24,26 +24,26 @@ Partial Public Class TownScreen
                         Case Keys.B, Keys.I, Keys.K, Keys.L, Keys.O, Keys.P, Keys.U, Keys.V, Keys.Y
                         Case Keys.Space, Keys.N
                             Dim pBlock As Integer = 0
-                            Dim pArea As Integer = [Shared].Military.FindIdleUnit(pBlock)
+                            Dim pArea As Integer = [Shared].Military.SelectActiveUnit(pBlock)
                             If pArea > 0 Then
                                 ShowArea(pArea, pBlock)
                             End If
                         Case Keys.M
                             Dim pArea As Integer = 0
                             Dim pBlock As Integer = 0
-                            If [Shared].Kingdom.FindAlertArea(pArea, pBlock) Then
+                            If [Shared].Kingdom.FindWorkTarget(pArea, pBlock) Then
                                 ShowArea(pArea, pBlock)
                             End If
                         Case Keys.J
                             Dim pArea As Integer = 0
                             Dim pBlock As Integer = 0
-                            If [Shared].Kingdom.FindEventArea(pArea, pBlock) Then
+                            If [Shared].Kingdom.FindFarmTarget(pArea, pBlock) Then
                                 ShowArea(pArea, pBlock)
                             End If
                         Case Keys.H
                             Dim pArea As Integer = 0
                             Dim pBlock As Integer = 0
-                            If [Shared].Kingdom.FindTaskArea(pArea, pBlock) Then
+                            If [Shared].Kingdom.FindRepairTarget(pArea, pBlock) Then
                                 ShowArea(pArea, pBlock)
                             End If
                         Case Keys.Q

@@ -43,8 +43,8 @@ Partial Public Class TownScreen
                     MapY = pY
                     MapMoveBasePoint = e.Location
                     MapPaint()
-                    [Shared].Player.MapX = MapX
-                    [Shared].Player.MapY = MapY
+                    [Shared].Player.Lumber = MapX
+                    [Shared].Player.Stone = MapY
                 End If
             End If
             'クリックされていないならエリアとブロックの選択

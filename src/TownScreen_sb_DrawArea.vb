@@ -115,7 +115,7 @@ Partial Public Class TownScreen
                             '建物描画
                             If pDdata.Slot3 > 0 Then
                                 dy = dy - 160
-                                Dim pBData As SaveData = [Shared].Events.GetBuilding(pDdata.Slot3)
+                                Dim pBData As SaveData = [Shared].Events.FindResearch(pDdata.Slot3)
                                 pGr.DrawImage([Shared].Images.Get(pBData.Gold & "_" & pDdata.Slot5), dx, dy, New Rectangle(0, 0, 160, 240), GraphicsUnit.Pixel)
                             End If
                         Next
@@ -139,7 +139,7 @@ Partial Public Class TownScreen
             Using pGr As Graphics = Graphics.FromImage(Me.Disp.Image)
                 MiscTools.DrawTintedRectangle(pGr, New Point(0, Me.Disp.Height - 200), New Size(240, 200), Color.Black, 50)
                 pLData = [Shared].Population.GetBlockAt(SelectedArea, SelectedBlock)
-                pAData = [Shared].Events.GetArea(SelectedArea)
+                pAData = [Shared].Events.FindItem(SelectedArea)
                 pColC = New Collection
                 With pLData
                     '地区
@@ -156,8 +156,8 @@ Partial Public Class TownScreen
                     Dim sOperatingCost As String = ""
                     Dim sCounter As String = ""
                     If .Slot3 > 0 Then '--建物がある--
-                        Dim pBID As SaveData = [Shared].Events.GetBuilding(.Slot3)
-                        Dim pWCID As UnitRecord = [Shared].Events.GetBuildingInfo(pBID.Gold)
+                        Dim pBID As SaveData = [Shared].Events.FindResearch(.Slot3)
+                        Dim pWCID As UnitRecord = [Shared].Events.FindDialog(pBID.Gold)
                         Dim pCID As LabelTables.BuildingCategory = CType(pWCID.SecondValue, LabelTables.BuildingCategory)
                         Dim pType As LabelTables.BuildingType = CType(pBID.Gold, LabelTables.BuildingType)
                         If pWCID.SecondValue = 1 Then
@@ -198,7 +198,7 @@ Partial Public Class TownScreen
                             '種類別処理
                             Select Case pCID
                                 Case LabelTables.BuildingCategory.Farm
-                                    If [Shared].Player.HasPolicy(LabelTables.CityPolicy.FarmTraining) = True Then
+                                    If [Shared].Player.HasDecree(LabelTables.CityPolicy.FarmTraining) = True Then
                                         iGrowth(3) = 1
                                     End If
                                     If [Shared].Population.GetZone(.Slot1) = LabelTables.DistrictZone.Field Then
@@ -206,7 +206,7 @@ Partial Public Class TownScreen
                                     End If
                                     iGrowth(5) = [Shared].Population.GetProductBonus(LabelTables.BuildingType.Wheat)
                                 Case LabelTables.BuildingCategory.Ranch
-                                    If [Shared].Player.HasPolicy(LabelTables.CityPolicy.RanchTraining) = True Then
+                                    If [Shared].Player.HasDecree(LabelTables.CityPolicy.RanchTraining) = True Then
                                         iGrowth(3) = 1
                                     End If
                                     If [Shared].Population.GetZone(.Slot1) = LabelTables.DistrictZone.Pasture Then
@@ -214,14 +214,14 @@ Partial Public Class TownScreen
                                     End If
                                     iGrowth(5) = [Shared].Population.GetProductBonus(LabelTables.BuildingType.Cloth)
                                 Case LabelTables.BuildingCategory.Ruins
-                                    If [Shared].Player.HasPolicy(LabelTables.CityPolicy.RuinsTraining) = True Then
+                                    If [Shared].Player.HasDecree(LabelTables.CityPolicy.RuinsTraining) = True Then
                                         iGrowth(3) = 1
                                     End If
                                     If [Shared].Population.GetZone(.Slot1) = LabelTables.DistrictZone.Ruins Then
                                         iGrowth(4) = 2
                                     End If
                             End Select
-                            If [Shared].Player.HasPolicy(LabelTables.CityPolicy.GeneralsBonfire) = True Then
+                            If [Shared].Player.HasDecree(LabelTables.CityPolicy.GeneralsBonfire) = True Then
                                 iGrowth(3) += 3
                             End If
                             '平地ならプラス
@@ -279,35 +279,35 @@ Partial Public Class TownScreen
                                     Dim iGenryou As Integer
                                     iGenryou = 0
                                     '在庫の数は地区レベル依存とする
-                                    For iCounter As Integer = 1 To [Shared].Stats.GetStockSlotCount(pType, pLevel)
+                                    For iCounter As Integer = 1 To [Shared].Stats.GetFlatBonus(pType, pLevel)
                                         dx2 = 240 + ((iCounter - 1) \ 4) * dx
                                         dy2 = 720 - dy + ((iCounter - 1) Mod 4) * 60
                                         pGr.DrawImage([Shared].Images.Get("枠船アイテム"), dx2, dy2, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                                        Dim pSyouhin As StatsRecord = [Shared].Stats.GetStockItem(.Slot1, .Slot2, iCounter)
+                                        Dim pSyouhin As StatsRecord = [Shared].Stats.FindProduct(.Slot1, .Slot2, iCounter)
                                         If pSyouhin.Stat2 > 0 Then
                                             pGr.DrawImage([Shared].Images.Get("t" & pSyouhin.Stat2.ToString("000")), dx2 + 3, dy2 + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                                             '商品単価
-                                            Dim pSyouhinName As ItemRecord = [Shared].Events.GetItem(pSyouhin.Stat2)
+                                            Dim pSyouhinName As ItemRecord = [Shared].Events.FindFaction(pSyouhin.Stat2)
                                             Dim sKakaku As String = CStr(pSyouhinName.Value4)
                                             Dim iInitV As Integer = pSyouhin.Stat3
                                             Select Case pType
                                                 Case LabelTables.BuildingType.Market
                                                     '商品単価の文字列
-                                                    sKakaku = CStr([Shared].Stats.GetPriceText(pSyouhinName.Value4, CType(pSyouhinName.Value5, LabelTables.ClassTier)))
-                                                    sKakaku = sKakaku & "/仕入値" & [Shared].Stats.GetPurchasePrice(pSyouhinName.Id, True)
-                                                    iInitV = [Shared].Stats.GetInitialStock(CType(pSyouhinName.Value5, LabelTables.ClassTier))
-                                                    iGenryou = iGenryou + [Shared].Stats.GetPurchasePrice(pSyouhinName.Id, True)
+                                                    sKakaku = CStr([Shared].Stats.GetSeatCount(pSyouhinName.Value4, CType(pSyouhinName.Value5, LabelTables.ClassTier)))
+                                                    sKakaku = sKakaku & "/仕入値" & [Shared].Stats.GetProductionCost(pSyouhinName.Id, True)
+                                                    iInitV = [Shared].Stats.GetSeatFee(CType(pSyouhinName.Value5, LabelTables.ClassTier))
+                                                    iGenryou = iGenryou + [Shared].Stats.GetProductionCost(pSyouhinName.Id, True)
                                                 Case LabelTables.BuildingType.Workshop
                                                     iInitV = pSyouhinName.Value3
-                                                    sKakaku = sKakaku & "/原料費 " & [Shared].Stats.GetMaterialCost(pSyouhinName.Id)
-                                                    iGenryou = iGenryou + [Shared].Stats.GetMaterialCost(pSyouhinName.Id)
+                                                    sKakaku = sKakaku & "/原料費 " & [Shared].Stats.GetProductionCost(pSyouhinName.Id)
+                                                    iGenryou = iGenryou + [Shared].Stats.GetProductionCost(pSyouhinName.Id)
                                                 Case LabelTables.BuildingType.Shop
                                                     '商品単価の文字列
-                                                    sKakaku = sKakaku & "/仕入値" & [Shared].Stats.GetPurchasePrice(pSyouhinName.Id, True)
+                                                    sKakaku = sKakaku & "/仕入値" & [Shared].Stats.GetProductionCost(pSyouhinName.Id, True)
                                                     If pSyouhinName.Flag6 = False Then
-                                                        iGenryou = iGenryou + [Shared].Stats.GetPurchasePrice(pSyouhinName.Id, True) * pSyouhin.Stat7
+                                                        iGenryou = iGenryou + [Shared].Stats.GetProductionCost(pSyouhinName.Id, True) * pSyouhin.Stat7
                                                     Else
-                                                        iGenryou = iGenryou + [Shared].Stats.GetPurchasePrice(pSyouhinName.Id, True) * pSyouhin.Stat3
+                                                        iGenryou = iGenryou + [Shared].Stats.GetProductionCost(pSyouhinName.Id, True) * pSyouhin.Stat3
                                                     End If
                                             End Select
                                             '名前

@@ -133,10 +133,10 @@ Partial Public Class TownScreen
     ''' ゲーム開始
     ''' </summary>
     Public Sub BeginSession()
-        [Shared].Player.SetSeed(MiscTools.NextRandom(1, 1000000))
-        [Shared].Military.Initialize()
-        [Shared].Kingdom.Initialize([Shared].Player.Seed)
-        [Shared].Stats.Initialize()
+        [Shared].Player.StartNewGame(MiscTools.NextRandom(1, 1000000))
+        [Shared].Military.RefreshFromMasterData()
+        [Shared].Kingdom.Initialize([Shared].Player.Workers)
+        [Shared].Stats.Reset()
         [Shared].Population.Initialize()
         [Shared].Satisfaction.Initialize()
         [Shared].Turns.Initialize()

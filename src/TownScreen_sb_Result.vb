@@ -2,8 +2,8 @@ Partial Public Class TownScreen
     Private WithEvents fResult As ResourcePanel
     Private Sub fResult_Dismissed() Handles fResult.Dismissed
         Dim pScene As Integer
-        If [Shared].Events.GetLastTurn() > [Shared].Player.Turn Then
-            pScene = [Shared].Player.NextSceneId()
+        If [Shared].Events.ReadCounter6() > [Shared].Player.TurnCount Then
+            pScene = [Shared].Player.CheckAchievements()
             If pScene = 0 Then
                 'フォームの再描画
                 MapPaint()

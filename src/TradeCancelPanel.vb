@@ -32,10 +32,10 @@ Public Class TradeCancelPanel
         For I = 0 To List.LastRowIndex
             If List(I) = True Then
                 Dim ct As Integer = CInt(List.GetCellByHeader(I, "ID"))
-                [Shared].Stats.CancelTrade(ct)
+                [Shared].Stats.CancelContract(ct)
             End If
         Next
-        [Shared].Player.UseOrders(1)
+        [Shared].Player.AddTourists(1)
 
         Dismiss()
     End Sub
@@ -104,11 +104,11 @@ Public Class TradeCancelPanel
         ID = 0
         ResetList()
 
-        Dim tradeList As ArrayList = [Shared].Stats.GetTradeList()
+        Dim tradeList As ArrayList = [Shared].Stats.GetContractSummaries()
 
         drawCMGC(0)  'なんかしらんが更新
         If tradeList.Count > 0 Then
-            ShowList(tradeList, [Shared].Texts.GetWindowList(_listTitle))
+            ShowList(tradeList, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             'ないとき
             GraphicsHelpers.AddTextBlock(_messages, "交易がありません", -10000, "", "", Me.OriginX, Me.OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")

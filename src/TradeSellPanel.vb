@@ -32,7 +32,7 @@ Public Class TradeSellPanel
     Private Function LoadedWeight() As Integer
         Dim w As Integer = 0
         For Each t As FiveTallySet In _goods
-            w += [Shared].Events.GetItem(t.Tally3).Value17 * t.Tally4
+            w += [Shared].Events.FindFaction(t.Tally3).Value17 * t.Tally4
         Next
         Return w
     End Function
@@ -43,7 +43,7 @@ Public Class TradeSellPanel
             If _cityId = 0 Then
                 MiscTools.DrawTextWithOutline(g, "都市を選択してください", UiFonts.UiFont12, 0, 20, lCity.Top + 30, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
             Else
-                Dim e = [Shared].Events.GetCity(_cityId)
+                Dim e = [Shared].Events.FindEvent(_cityId)
                 SP1 = e.Value3
                 MiscTools.DrawTextWithOutline(g, e.Label & "　距離" & e.Value3, UiFonts.UiFont12, 0, 20, lCity.Top + 30, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
             End If
@@ -139,7 +139,7 @@ Public Class TradeSellPanel
         Dim dist = 0
         Dim coat = 0
         If _cityId > 0 Then
-            Dim c = [Shared].Events.GetCity(_cityId)
+            Dim c = [Shared].Events.FindEvent(_cityId)
             dist = c.Value3
             coat = c.Value5
         End If
@@ -171,7 +171,7 @@ Public Class TradeSellPanel
     ''' turn's freight code reads them, and spends the sheet.
     ''' </summary>
     Private Sub OnApprove() Handles MyBase.OkClicked
-        If [Shared].Player.HasOrderSheet() = False Then
+        If [Shared].Player.HasSpareOrders() = False Then
             ShowMessage("命令書が足りません", False, "はい", False)
             Exit Sub
         End If
@@ -181,12 +181,12 @@ Public Class TradeSellPanel
         route.Counter4 = cSlider(False)
         route.Flag1 = (route.Counter4 = 0)
         route.Counter5 = LabelTables.CargoKind.Freight
-        Dim id As Integer = [Shared].Stats.AddRoute(route)
+        Dim id As Integer = [Shared].Stats.AddContract(route)
         For Each t As FiveTallySet In _goods
             t.Tally2 = id
             [Shared].Stats.AddIngredient(t)
         Next
-        [Shared].Player.UseOrderSheets(1)
+        [Shared].Player.AddTourists(1)
         Dismiss()
     End Sub
 End Class

@@ -117,6 +117,97 @@ Public Class VillageState
 
     End Sub
 
+    '新しいゲームの地図を作る（エリア、タイル、街道、迷宮、資源、本拠地）
+    Public Sub Initialize(ByVal seed As Integer)
+        ResetState()
+        GenerateRoads(seed)
+
+        Dim rnd As New Random(seed)
+        Dim width As Integer = [Shared].Events.ReadCounter3
+        Dim count As Integer = width * [Shared].Events.ReadCounter2
+        Dim tileId As Integer = 0
+        For Each za As CharacterRecord In [Shared].Events.GetRegions
+            Dim pa As New PersistentSettings(ProductName)
+            pa.Offset = za.Id
+            pa.Visible = (za.Id = CurrentMapId)
+            records.Add(pa, "ID" & pa.Offset)
+
+            'エリアの地形で多い土地
+            Dim main As LandForm = LandForm.Plains
+            Select Case CType(za.Speed, Terrain)
+                Case Terrain.Mountain, Terrain.Hills
+                    main = LandForm.Mountain
+                Case Terrain.Valley
+                    main = LandForm.Valley
+            End Select
+            For plot As Integer = 1 To count
+                tileId += 1
+                Dim ti As New PlayerStatus(ProductName)
+                Dim px, py As Integer
+                ToCoordinates(plot, px, py)
+                With ti
+                    .Stat01 = tileId
+                    .Stat02 = za.Id
+                    .Stat03 = plot
+                    .Stat15 = px
+                    .Stat16 = py
+                    If (rnd.Next(1, 101) <= 55) Then
+                        .Stat07 = main
+                    Else
+                        .Stat07 = rnd.Next(LandForm.Plains, LandForm.Sea + 1)
+                    End If
+                    If (.Stat07 = LandForm.Plains OrElse .Stat07 = LandForm.Mountain) Then
+                        If (rnd.Next(1, 101) <= If(za.Speed = Terrain.Forest, 50, 15)) Then
+                            .Stat17 = Habitat.Forest
+                        ElseIf (.Stat07 = LandForm.Plains AndAlso rnd.Next(1, 101) <= If(za.Speed = Terrain.Marsh, 40, 5)) Then
+                            .Stat17 = Habitat.Marsh
+                        End If
+                    End If
+                    '肥沃度、気温、降水量
+                    .Stat09 = rnd.Next(1, 4)
+                    .Stat10 = rnd.Next(1, 4)
+                    .Stat11 = rnd.Next(1, 4)
+                End With
+                tiles.Add(ti, "ID" & ti.Stat01)
+            Next
+
+            '本拠地はエリア中央の都市
+            If (za.Id = CurrentMapId) Then
+                Dim home As PlayerStatus = FindPlot(za.Id, (width + 1) \ 2, ([Shared].Events.ReadCounter2 + 1) \ 2)
+                home.Stat05 = MapSpotType.City
+                home.Stat07 = LandForm.Plains
+                home.Stat17 = 0
+            End If
+
+            '迷宮を空きタイルに置き、その位置を部隊側へ知らせる
+            For Each siteId As Integer In [Shared].Military.GetMemberIdsOfGroup(za.Id)
+                Dim ti As PlayerStatus
+                Do
+                    ti = FindPlot(za.Id, rnd.Next(1, count + 1))
+                Loop Until ti.Stat05 = 0
+                ti.Stat05 = MapSpotType.Labyrinth
+                [Shared].Military.SetMemberDetails(siteId, za.Id, ti.Stat16, ti.Stat15)
+            Next
+        Next
+
+        '資源
+        For Each tally As QuadTally In [Shared].Events.GetResourceTallies
+            Dim c As Collection = FindCandidatePlots(tally.Value1, tally.Value2)
+            For i As Integer = 1 To Math.Min(tally.Value3, c.Count)
+                Dim k As Integer = rnd.Next(1, c.Count + 1)
+                CType(c(k), PlayerStatus).Stat08 = tally.Value2
+                c.Remove(k)
+            Next
+        Next
+
+        '本拠地とその周りが見える
+        Dim ct As PlayerStatus = FindPlot(CurrentMapId, FindFarmColumn(CurrentMapId))
+        ct.Flag14 = True
+        ct.Flag06 = True
+        ct.Stat04 = 100
+        OpenNeighbors(CurrentMapId, ct.Stat15, ct.Stat16)
+    End Sub
+
     Public Sub ProcessTurn(ByRef dx As Collection)
 
         farmCursor = 0
@@ -141,7 +232,7 @@ Public Class VillageState
             If (ti.Stat21 > 0) Then
                 With ti
                     .Stat21 -= 1
-                    If ([Shared].Player.HasPolicy(CityPolicy.RapidConstruction)) Then
+                    If ([Shared].Player.HasDecree(CityPolicy.RapidConstruction)) Then
                         .Stat21 -= 1
                         If (.Stat21 < 0) Then
                             .Stat21 = 0
@@ -164,23 +255,23 @@ Public Class VillageState
             '修復が終わると生産を始める
             If (ti.Stat21 = 0 AndAlso ti.Stat23 > 0 AndAlso ti.Stat05 > 0 AndAlso ti.Stat22 = 0 AndAlso ti.Stat19 = 0) Then
                 If (IsBuildableHere(tile)) Then
-                    If ([Shared].Stats.IsReserved(ti.Stat01) = False) Then
-                        [Shared].Stats.AddItem(ti.Stat23, 1)
+                    If ([Shared].Stats.HasTask(ti.Stat01) = False) Then
+                        [Shared].Stats.AddStock(ti.Stat23, 1)
                     Else
-                        [Shared].Stats.ClearReservation(ti.Stat01)
-                        [Shared].Stats.DeliverItem(ti.Stat23, 1)
+                        [Shared].Stats.MarkDelivered(ti.Stat01)
+                        [Shared].Stats.SetCount(ti.Stat23, 1)
                     End If
                     pro += 1
                     GraphicsHelpers.AddOrIncrementCount(products, ti.Stat23, 1)
                 End If
             ElseIf (ti.Stat21 = 0 AndAlso ti.Stat05 > 0 AndAlso ti.Stat08 > 0 AndAlso ti.Stat19 = 0) Then
-                If ([Shared].Events.GetItem(ti.Stat08).Value2 = [Shared].ToLegacyKind(CType(ti.Stat05, MapSpotType))) Then
+                If ([Shared].Events.FindFaction(ti.Stat08).Value2 = [Shared].ToLegacyKind(CType(ti.Stat05, MapSpotType))) Then
                     If (IsBuildableHere(tile)) Then
-                        If ([Shared].Stats.IsReserved(ti.Stat01) = False) Then
-                            [Shared].Stats.AddItem(ti.Stat08, 1)
+                        If ([Shared].Stats.HasTask(ti.Stat01) = False) Then
+                            [Shared].Stats.AddStock(ti.Stat08, 1)
                         Else
-                            [Shared].Stats.ClearReservation(ti.Stat01)
-                            [Shared].Stats.DeliverItem(ti.Stat08, 1)
+                            [Shared].Stats.MarkDelivered(ti.Stat01)
+                            [Shared].Stats.SetCount(ti.Stat08, 1)
                         End If
                         pro += 1
                         GraphicsHelpers.AddOrIncrementCount(products, ti.Stat08, 1)
@@ -188,11 +279,11 @@ Public Class VillageState
                 End If
             ElseIf ti.Stat21 = 0 AndAlso ti.Stat05 = 10 AndAlso IsBuildableHere(tile) AndAlso ti.Stat19 = 0 Then
                 pro += 1
-                If ([Shared].Stats.IsReserved(ti.Stat01) = False) Then
-                    [Shared].Stats.AddItem(88, 1)
+                If ([Shared].Stats.HasTask(ti.Stat01) = False) Then
+                    [Shared].Stats.AddStock(88, 1)
                 Else
-                    [Shared].Stats.ClearReservation(ti.Stat01)
-                    [Shared].Stats.DeliverItem(88, 1)
+                    [Shared].Stats.MarkDelivered(ti.Stat01)
+                    [Shared].Stats.SetCount(88, 1)
                 End If
                 GraphicsHelpers.AddOrIncrementCount(products, 88, 1)
             End If
@@ -232,19 +323,19 @@ Public Class VillageState
         Dim da As Integer = 0
 
         If (farmPlots.Count > 0) Then
-            If ([Shared].Player.Turn > 48) Then
-                Dim rv As Integer() = MiscTools.CreateRandomSelection(farmPlots.Count, 1, 10000, [Shared].Player.Seed + [Shared].Player.Turn)
+            If ([Shared].Player.TurnCount > 48) Then
+                Dim rv As Integer() = MiscTools.CreateRandomSelection(farmPlots.Count, 1, 10000, [Shared].Player.Workers + [Shared].Player.TurnCount)
                 Dim i1 As Integer = 0
 
                 For Each ti As PlayerStatus In farmPlots
 
-                    Dim ch As CharacterRecord = [Shared].Events.GetRegion(ti.Stat02)
+                    Dim ch As CharacterRecord = [Shared].Events.FindUnit(ti.Stat02)
 
                     Dim Num As Integer = rv(i1)
                     Dim er As Integer = MiscTools.NextSeededRandom(1, 100, Num)
                     i1 += 1
                     Dim probil As Integer = 5
-                    If ([Shared].Player.HasPolicy(CityPolicy.HerbicideSpray) = True) Then probil = 1
+                    If ([Shared].Player.HasDecree(CityPolicy.HerbicideSpray) = True) Then probil = 1
                     If (MiscTools.NextRandom(1, 100) <= probil) Then
 
                         ti.IncreaseStat19(MiscTools.NextSeededRandom(3 + ch.Health, 8 + ch.Health * 2, er))
@@ -260,18 +351,18 @@ Public Class VillageState
         Dim dm As Integer = 0
 
         If (minePlots.Count > 0) Then
-            If ([Shared].Player.Turn > 48) Then
-                Dim rv As Integer() = MiscTools.CreateRandomSelection(minePlots.Count, 1, 10000, [Shared].Player.Seed + [Shared].Player.Turn)
+            If ([Shared].Player.TurnCount > 48) Then
+                Dim rv As Integer() = MiscTools.CreateRandomSelection(minePlots.Count, 1, 10000, [Shared].Player.Workers + [Shared].Player.TurnCount)
                 Dim i1 As Integer = 0
                 For Each ti As PlayerStatus In minePlots
 
-                    Dim ch As CharacterRecord = [Shared].Events.GetRegion(ti.Stat02)
+                    Dim ch As CharacterRecord = [Shared].Events.FindUnit(ti.Stat02)
 
                     Dim Num As Integer = rv(i1)
                     Dim er As Integer = MiscTools.NextSeededRandom(1, 100, Num)
                     i1 += 1
                     Dim probil As Integer = 7
-                    If ([Shared].Player.HasPolicy(CityPolicy.RockfallNets) = True) Then probil = 1
+                    If ([Shared].Player.HasDecree(CityPolicy.RockfallNets) = True) Then probil = 1
                     If (MiscTools.NextRandom(1, 100) <= probil) Then
 
                         ti.IncreaseStat19(MiscTools.NextSeededRandom(3 + ch.Health, 8 + ch.Health * 2, er))
@@ -284,8 +375,8 @@ Public Class VillageState
         [Shared].AddTextEntry(dx, "damagemine", dm, "鉱山で落石が発生しました(" & dm & "件)", False, 0, "ff0000")
 
         '地震
-        If ([Shared].Player.Year > 5 AndAlso [Shared].Player.Month = 12) Then
-            Dim er As Integer = [Shared].Player.Seed + [Shared].Player.Turn
+        If ([Shared].Player.Year > 5 AndAlso [Shared].Player.TurnOfSeason = 12) Then
+            Dim er As Integer = [Shared].Player.Workers + [Shared].Player.TurnCount
             Dim qr As Integer = MiscTools.NextSeededRandom(1, 100, er)
 
             MiscTools.LogValues("seed", er, qr, "", False, True)
@@ -301,7 +392,7 @@ Public Class VillageState
                 If (eew.Count > 0) Then
                     Dim dm2 As Integer = 0
                     Dim hit As PersistentSettings = eew(MiscTools.NextSeededRandom(1, eew.Count, er))
-                    Dim cx As CharacterRecord = [Shared].Events.GetRegion(hit.Offset)
+                    Dim cx As CharacterRecord = [Shared].Events.FindUnit(hit.Offset)
 
                     MiscTools.LogValues(hit.Offset, cx.Name, "", "", False, True)
 
@@ -335,7 +426,7 @@ Public Class VillageState
         [Shared].AddTextEntry(dx, "damageimp", dm3, "修復が必要な改善が" & dm3 & "件あります", False, 0, "ff0000")
 
         '買取
-        If ([Shared].Player.HasPolicy(CityPolicy.ResourceBuyback)) Then
+        If ([Shared].Player.HasDecree(CityPolicy.ResourceBuyback)) Then
             Dim count As Integer = 0
             For Each tile As PlayerStatus In tiles
                 Dim ti As PlayerStatus = tile
@@ -343,11 +434,11 @@ Public Class VillageState
                     count += 1
                 End If
             Next
-            [Shared].Player.AddResources(count)
+            [Shared].Player.AddMaterials(count)
             [Shared].AddTextEntry(dx, "kaitori", count, "改善から" & count & "個の資源を買取しました", False, 0, "ffff00")
         End If
         '森林管理
-        If ([Shared].Player.HasPolicy(CityPolicy.ForestManagement)) Then
+        If ([Shared].Player.HasDecree(CityPolicy.ForestManagement)) Then
             Dim nokei As Integer = RollSurveyFind()
             [Shared].Player.AddFood(nokei)
             [Shared].AddTextEntry(dx, "sinrinkanri", nokei, "条例『森林管理』で食料" & nokei & "を入手しました", False, 0, "ffff00")
@@ -389,7 +480,7 @@ Public Class VillageState
         For Each tile As PlayerStatus In tiles
             Dim ti As PlayerStatus = tile
             If (ti.Stat21 = 0 AndAlso ti.Stat23 > 0 AndAlso ti.Stat05 > 0 AndAlso ti.Stat22 = 0 AndAlso ti.Stat19 = 0) Then
-                Dim k As OctetRecord = [Shared].Events.GetCrop(ti.Stat23)
+                Dim k As OctetRecord = [Shared].Events.FindSkill(ti.Stat23)
                 If (ber > 0 AndAlso k.Value6 > 0) Then
                     food += GraphicsHelpers.IncreaseByPercent(k.Value6, rez, cut, True)
                 Else
@@ -397,8 +488,8 @@ Public Class VillageState
                 End If
 
             ElseIf (ti.Stat21 = 0 AndAlso ti.Stat05 > 0 AndAlso ti.Stat08 > 0 AndAlso ti.Stat19 = 0) Then
-                If ([Shared].Events.GetItem(ti.Stat08).Value2 = [Shared].FromLegacyKind(CType(ti.Stat05, FacilityKind))) Then
-                    Dim k As QuadRecord = [Shared].Events.GetYieldRecord(ti.Stat08)
+                If ([Shared].Events.FindFaction(ti.Stat08).Value2 = [Shared].FromLegacyKind(CType(ti.Stat05, FacilityKind))) Then
+                    Dim k As QuadRecord = [Shared].Events.FindScenario(ti.Stat08)
                     food += k.Value4
                 End If
             End If
@@ -413,7 +504,7 @@ Public Class VillageState
         Dim gr As Integer = [Shared].Satisfaction.GetWorkerCount(tile.Stat01)
         If (tile.Stat05 > 0) Then
 
-            With [Shared].Events.GetFacility(tile.Stat05)
+            With [Shared].Events.FindMap(tile.Stat05)
                 If (gr = .Value3) Then
                     ans = True
                 End If
@@ -443,7 +534,7 @@ Public Class VillageState
         For Each tile As PlayerStatus In tiles
             With tile
                 If (.Stat05 > 0 AndAlso .Stat21 = 0) Then
-                    With [Shared].Events.GetFacility(.Stat05)
+                    With [Shared].Events.FindMap(.Stat05)
                         wage += .Value5
                     End With
 
@@ -459,7 +550,7 @@ Public Class VillageState
         Dim ans As Integer = 0
         Try
             Dim qa As Integer = 0
-            Dim ca As OctetRecord = [Shared].Events.GetCrop(cropId)
+            Dim ca As OctetRecord = [Shared].Events.FindSkill(cropId)
             If (ca.Value3 > 0) Then
                 qa += Math.Abs(ca.Value3 - k.Stat10)
             End If
@@ -492,7 +583,7 @@ Public Class VillageState
     Private Function FindCandidatePlots(regionId As Integer, itemId As Integer) As Collection
         Dim c As Collection = New Collection
 
-        [Shared].Events.GetRegion(regionId)
+        [Shared].Events.FindUnit(regionId)
 
         For Each s As PlayerStatus In tiles
             With s
@@ -541,7 +632,7 @@ Public Class VillageState
         Return c
     End Function
     Private Sub GenerateRoads(seed As Integer)
-        Dim ig As Collection = [Shared].Events.GetRoads
+        Dim ig As Collection = [Shared].Events.GetCosts
 
         Dim seeds() As Integer
         seeds = MiscTools.CreateRandomSelection(ig.Count, 1, 100, seed)
@@ -567,13 +658,13 @@ Public Class VillageState
         For Each tile As PlayerStatus In tiles
             With tile
                 If (.Stat23 > 0 AndAlso .Stat05 > 0 AndAlso .Stat22 = 0 AndAlso .Stat19 = 0) Then
-                    With [Shared].Events.GetCrop(.Stat23)
+                    With [Shared].Events.FindSkill(.Stat23)
                         food += .Value6
                     End With
                 ElseIf (.Stat05 > 0 AndAlso .Stat08 > 0 AndAlso .Stat19 = 0) Then
-                    With [Shared].Events.GetItem(.Stat08)
+                    With [Shared].Events.FindFaction(.Stat08)
                         If (.Value2 = [Shared].FromLegacyKind(CType(tile.Stat05, FacilityKind))) Then
-                            With [Shared].Events.GetYieldRecord(tile.Stat08)
+                            With [Shared].Events.FindScenario(tile.Stat08)
                                 food += .Value4
                             End With
                         End If
@@ -585,7 +676,7 @@ Public Class VillageState
     End Function
     Public Function GetTerrainName(regionId As Integer) As String
         Dim ra As String = ""
-        With [Shared].Events.GetRegion(regionId)
+        With [Shared].Events.FindUnit(regionId)
             ra = [Shared].Catalog.GetTerrainLabel(.Speed)
         End With
 
@@ -625,7 +716,7 @@ Public Class VillageState
 
     Public Function GetRegionLabel(regionId As Integer) As String
         Dim ra As String = ""
-        With [Shared].Events.GetRegion(regionId)
+        With [Shared].Events.FindUnit(regionId)
             ra = .Name & [Shared].Catalog.GetTerrainLabel(.Speed)
 
         End With
@@ -634,7 +725,7 @@ Public Class VillageState
     End Function
 
     Public Function GetRegionDifficulty(regionId As Integer) As Integer
-        Dim ra As Integer = [Shared].Events.GetRegion(regionId).Health
+        Dim ra As Integer = [Shared].Events.FindUnit(regionId).Health
 
         Return ra
     End Function
@@ -642,7 +733,7 @@ Public Class VillageState
     Public Function FindRegionId(ByVal row As Integer, ByVal column As Integer) As Integer
         Dim ra As Integer = 0
 
-        For Each cza As CharacterRecord In [Shared].Events.GetRegions
+        For Each cza As CharacterRecord In [Shared].Events.GetUnits
 
             If (cza.Attack = row AndAlso cza.Defense = column) Then
                 ra = cza.Id
@@ -660,7 +751,7 @@ Public Class VillageState
             fromId = toId
             toId = s
         End If
-        For Each za As PairRecord In [Shared].Events.GetRoads
+        For Each za As PairRecord In [Shared].Events.GetCosts
             If (za.Value1 = fromId AndAlso za.Value2 = toId) Then
                 ra = True
                 Exit For
@@ -690,7 +781,7 @@ Public Class VillageState
     Public Function GetNeighborId(ByVal regionId As Integer, ByVal dir As Direction) As Integer
         Dim ans As Integer = 0
 
-        Dim izz As CharacterRecord = [Shared].Events.GetRegion(regionId)
+        Dim izz As CharacterRecord = [Shared].Events.FindUnit(regionId)
         Select Case dir
             Case Direction.North
                 If (izz.Attack > 1) Then
@@ -716,7 +807,7 @@ Public Class VillageState
         Return ans
     End Function
     Public Function IsRegionOpen(regionId As Integer) As Boolean
-        Dim ra As Boolean = [Shared].Events.GetRegion(regionId).IsAlive
+        Dim ra As Boolean = [Shared].Events.FindUnit(regionId).IsAlive
         Return ra
     End Function
     Public Function FindMoveTarget(regionId As Integer, plot As Integer) As Integer
@@ -745,8 +836,8 @@ Public Class VillageState
         px = 0
         py = 0
         If (cg > 0) Then
-            Dim ch As CharacterRecord = [Shared].Events.GetRegion(fromId)
-            Dim ik As CharacterRecord = [Shared].Events.GetRegion(toId)
+            Dim ch As CharacterRecord = [Shared].Events.FindUnit(fromId)
+            Dim ik As CharacterRecord = [Shared].Events.FindUnit(toId)
             If (ch.Attack = ik.Attack) Then
                 If (ch.Defense < ik.Defense) Then
                     px = 7
@@ -805,7 +896,7 @@ Public Class VillageState
     End Function
     Public Function BuildWorkOrders() As ArrayList
         Dim al As New ArrayList
-        Dim kd As Collection = [Shared].Events.GetRegions
+        Dim kd As Collection = [Shared].Events.GetUnits
         Dim ou As Integer = 0
         Do
             For Each za As CharacterRecord In kd
@@ -847,19 +938,19 @@ Public Class VillageState
             ans(0) += " " & GetTerrainDescription(CType(ct.Stat07, LandForm), CType(ct.Stat17, Habitat))
 
             If (ct.Stat04 >= 40 AndAlso ct.Stat08 > 0) Then
-                Dim tru As ItemRecord = [Shared].Events.GetItem(ct.Stat08)
+                Dim tru As ItemRecord = [Shared].Events.FindFaction(ct.Stat08)
                 ans(1) = "資源 " & tru.Title
             End If
             If (ct.Stat05 > 0 AndAlso ct.Stat05 <> 7) Then
-                Dim k = [Shared].Events.GetFacility(ct.Stat05)
+                Dim k = [Shared].Events.FindMap(ct.Stat05)
                 ans(2) = k.Label
 
                 If (ct.Stat23 > 0) Then
-                    Dim tr As ItemRecord = [Shared].Events.GetItem(ct.Stat23)
+                    Dim tr As ItemRecord = [Shared].Events.FindFaction(ct.Stat23)
                     ans(2) += "(" & tr.Title & ")"
                 End If
             ElseIf (ct.Stat05 = 7 AndAlso ct.Stat04 >= 20) Then
-                Dim k = [Shared].Events.GetFacility(ct.Stat05)
+                Dim k = [Shared].Events.FindMap(ct.Stat05)
                 ans(2) = k.Label
 
             End If
@@ -1004,7 +1095,7 @@ next1:
 
         For Each tile As PlayerStatus In tiles
             Dim k As PlayerStatus = tile
-            If (k.Stat05 > 0 AndAlso k.Stat21 = 0 AndAlso k.Stat19 = 0 AndAlso [Shared].Stats.IsReserved(k.Stat01) = False) Then
+            If (k.Stat05 > 0 AndAlso k.Stat21 = 0 AndAlso k.Stat19 = 0 AndAlso [Shared].Stats.HasTask(k.Stat01) = False) Then
                 Select Case k.Stat05
                     Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Mine, MapSpotType.GatheringHut, MapSpotType.Orchard, MapSpotType.LumberCamp
                     Case Else
@@ -1054,7 +1145,7 @@ next1:
         For Each pc As PlayerStatus In tiles
             With pc
                 If (.Stat05 > 0) Then
-                    Dim hm As SextetRecord = [Shared].Events.GetFacility(.Stat05)
+                    Dim hm As SextetRecord = [Shared].Events.FindMap(.Stat05)
                     If (hm.Value3 > 0) Then
                         Dim hn As Integer = [Shared].Satisfaction.GetWorkerCount(.Stat01)
                         If (hm.Value3 > hn) Then
@@ -1228,7 +1319,7 @@ next1:
         Dim ak As Boolean = False
         Select Case dir
             Case Direction.East
-                If (px < [Shared].Events.GetMapWidth) Then
+                If (px < [Shared].Events.ReadCounter3) Then
                     ak = True
                 End If
             Case Direction.North
@@ -1237,7 +1328,7 @@ next1:
                 End If
 
             Case Direction.South
-                If (py < [Shared].Events.GetMapHeight) Then
+                If (py < [Shared].Events.ReadCounter2) Then
                     ak = True
                 End If
 
@@ -1260,10 +1351,10 @@ next1:
                 StepDirection(cc, cd, dir)
                 Dim ea As PlayerStatus = FindPlot(k.Stat02, cc, cd)
                 If (ea.Flag14 = True AndAlso ea.Stat12 = 0) Then
-                    Dim cz As SettingsRecord = [Shared].Military.GetUnit(k.Stat12)
+                    Dim cz As SettingsRecord = [Shared].Military.FindUnit(k.Stat12)
                     Dim dw As Integer = GetBuildCost(CType(ea.Stat07, LandForm), CType(ea.Stat17, Habitat), ea.Stat04)
 
-                    dw -= [Shared].Military.GetTraitBonus(cz.Channel0, Trait.Engineering)
+                    dw -= [Shared].Military.CalcEquipmentBonus(cz.Channel0, Trait.MoveCostDown)
                     If (cz.Channel4 >= dw) Then
 
                         r = True
@@ -1274,16 +1365,16 @@ next1:
                 Dim pz As Integer = GetNeighborId(CurrentMapId, dir)
                 If (pz > 0 AndAlso HasRoad(CurrentMapId, pz)) Then
                     GetRoadDirection(CurrentMapId, pz, cc, cd)
-                    [Shared].Events.GetRegion(pz)
+                    [Shared].Events.FindUnit(pz)
                     If (k.Stat15 = cc AndAlso k.Stat16 = cd) Then
 
                         GetOppositeDirection(k.Stat15, k.Stat16, cc, cd)
                         Dim ea As PlayerStatus = FindPlot(pz, cc, cd)
                         If (ea.Flag14 = True AndAlso ea.Stat12 = 0) Then
-                            Dim cz As SettingsRecord = [Shared].Military.GetUnit(k.Stat12)
+                            Dim cz As SettingsRecord = [Shared].Military.FindUnit(k.Stat12)
                             Dim dw As Integer = GetBuildCost(CType(ea.Stat07, LandForm), CType(ea.Stat17, Habitat), ea.Stat04)
 
-                            dw -= [Shared].Military.GetTraitBonus(cz.Channel0, Trait.Engineering)
+                            dw -= [Shared].Military.CalcEquipmentBonus(cz.Channel0, Trait.MoveCostDown)
                             If (cz.Channel4 >= dw) Then
 
                                 r = True
@@ -1381,8 +1472,8 @@ next1:
     End Function
 
     Public Sub ToCoordinates(ByVal index As Integer, ByRef px As Integer, ByRef py As Integer)
-        px = (index - 1) Mod [Shared].Events.GetMapWidth + 1
-        py = (index - 1) \ [Shared].Events.GetMapHeight + 1
+        px = (index - 1) Mod [Shared].Events.ReadCounter3 + 1
+        py = (index - 1) \ [Shared].Events.ReadCounter3 + 1
 
     End Sub
 
@@ -1390,7 +1481,7 @@ next1:
         Dim r As Boolean = False
         For Each ft As PlayerStatus In tiles
             If (ft.Stat02 = regionId AndAlso ft.Stat12 > 0) Then
-                Dim k As SettingsRecord = [Shared].Military.GetUnit(ft.Stat12)
+                Dim k As SettingsRecord = [Shared].Military.FindUnit(ft.Stat12)
                 If (k.Channel11 = 1 AndAlso k.Channel4 > 0) Then
                     r = True
                     Exit For
@@ -1534,7 +1625,7 @@ next1:
     End Function
     Public Function CountUnvisitedRegions() As Integer
         Dim ans As Integer = 0
-        Dim jc As Collection = [Shared].Events.GetRegions
+        Dim jc As Collection = [Shared].Events.GetUnits
         For Each p As CharacterRecord In jc
             Dim flag As Boolean = True
 
@@ -1702,7 +1793,7 @@ next1:
 
         Select Case action
             Case UnitAction.Develop, UnitAction.Operate, UnitAction.Repair, UnitAction.Clear, UnitAction.Reclaim, UnitAction.Garrison, UnitAction.Planting, UnitAction.CustomBuild
-                If ([Shared].Player.HasOrders() = False AndAlso k.Stat05 <> MapSpotType.Maze) Then
+                If ([Shared].Player.HasSpareOrders() = False AndAlso k.Stat05 <> MapSpotType.Maze) Then
                     ans = "命令書がありません"
 
                 End If
@@ -1710,12 +1801,12 @@ next1:
 
         Select Case action
             Case UnitAction.Garrison
-                If ([Shared].Military.CountUnits = [Shared].Player.UnitLimit) Then
+                If ([Shared].Military.CountActiveUnits() = [Shared].Player.UnitSlots) Then
                     ans = MiscTools.JoinWithNewLine(ans, "")
                 End If
             Case UnitAction.Deliver
                 If (FindFarmColumn(regionId, False) = plot) Then
-                    If ([Shared].Player.HasOrders() = False) Then
+                    If ([Shared].Player.HasSpareOrders() = False) Then
                         ans = "命令書がありません"
 
                     End If
@@ -1771,7 +1862,7 @@ next1:
                 End If
             End If
             '整地
-            If (.Stat05 > 0 AndAlso .Stat21 = 0 AndAlso .Stat22 = 0 AndAlso [Shared].Stats.IsReserved(.Stat01) = False AndAlso .Stat19 = 0) Then
+            If (.Stat05 > 0 AndAlso .Stat21 = 0 AndAlso .Stat22 = 0 AndAlso [Shared].Stats.HasTask(.Stat01) = False AndAlso .Stat19 = 0) Then
                 Select Case CType(.Stat05, MapSpotType)
                     Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Orchard
                         '畑、牧場、果樹園
@@ -1779,7 +1870,7 @@ next1:
                 End Select
             End If
             'カスタムビルド
-            If (.Flag14 = True AndAlso .Stat04 >= 100 AndAlso .Stat05 > 0 AndAlso .Stat19 = 0 AndAlso .Stat21 = 0 AndAlso [Shared].Stats.IsReserved(.Stat01) = False) Then
+            If (.Flag14 = True AndAlso .Stat04 >= 100 AndAlso .Stat05 > 0 AndAlso .Stat19 = 0 AndAlso .Stat21 = 0 AndAlso [Shared].Stats.HasTask(.Stat01) = False) Then
                 Dim hlk As Boolean = False
                 Select Case CType(.Stat05, MapSpotType)
                     '畑、牧場、果樹園
@@ -1834,31 +1925,31 @@ next1:
                 AddCommand(ra, UnitAction.Clear)
             End If
             If (.Stat12 > 0) Then
-                Dim state = [Shared].Military.GetActionState(.Stat12)
-                Dim points = [Shared].Military.GetActionPoints(.Stat12)
+                Dim state = [Shared].Military.GetUnitState(.Stat12)
+                Dim points = [Shared].Military.GetUnitGauge(.Stat12)
                 If (state = ActionState.Ready) Then
 
-                    If (.Stat04 < 100 AndAlso points >= [Shared].Military.GetActionCost(UnitAction.Explore, CType(.Stat07, LandForm), CType(.Stat17, Habitat), regionId)) Then
-                        AddCommand(ra, UnitAction.Explore, [Shared].Military.GetActionCost(UnitAction.Explore, CType(regionId, LandForm), Habitat.None, 0))
+                    If (.Stat04 < 100 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Explore, CType(.Stat07, LandForm), CType(.Stat17, Habitat), regionId)) Then
+                        AddCommand(ra, UnitAction.Explore, [Shared].Military.CalcSkillPower(UnitAction.Explore, CType(regionId, LandForm), Habitat.None, 0))
                     End If
-                    If (.Stat04 < 100 AndAlso points >= [Shared].Military.GetActionCost(UnitAction.Survey, CType(.Stat07, LandForm), CType(.Stat17, Habitat), regionId)) Then
-                        AddCommand(ra, UnitAction.Survey, [Shared].Military.GetActionCost(UnitAction.Survey, LandForm.None, Habitat.None, 0))
+                    If (.Stat04 < 100 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Survey, CType(.Stat07, LandForm), CType(.Stat17, Habitat), regionId)) Then
+                        AddCommand(ra, UnitAction.Survey, [Shared].Military.CalcSkillPower(UnitAction.Survey, LandForm.None, Habitat.None, 0))
                     End If
                     '買収する
                     '家臣に下賜する
-                    If (.Stat05 = 7 AndAlso .Stat04 >= 20 AndAlso points >= [Shared].Military.GetActionCost(UnitAction.Bribe, LandForm.None, Habitat.None, regionId)) Then
-                        Dim iu As Integer = [Shared].Military.FindEventId(.Stat02, .Stat16, .Stat15)
+                    If (.Stat05 = 7 AndAlso .Stat04 >= 20 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Bribe, LandForm.None, Habitat.None, regionId)) Then
+                        Dim iu As Integer = [Shared].Military.FindMemberId(.Stat02, .Stat16, .Stat15)
                         If (iu > 0) Then
-                            [Shared].Events.TriggerEvent(iu)
-                            AddCommand(ra, UnitAction.Bribe, [Shared].Military.GetActionCost(UnitAction.Bribe, LandForm.None, Habitat.None, 0))
+                            [Shared].Events.FindEvent(iu)
+                            AddCommand(ra, UnitAction.Bribe, [Shared].Military.CalcSkillPower(UnitAction.Bribe, LandForm.None, Habitat.None, 0))
 
                         End If
                     End If
-                    If (.Stat05 = 7 AndAlso .Stat04 >= 100 AndAlso points >= [Shared].Military.GetActionCost(UnitAction.Bestow, LandForm.None, Habitat.None, regionId)) Then
-                        Dim iu As Integer = [Shared].Military.FindEventId(.Stat02, .Stat16, .Stat15)
+                    If (.Stat05 = 7 AndAlso .Stat04 >= 100 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Bestow, LandForm.None, Habitat.None, regionId)) Then
+                        Dim iu As Integer = [Shared].Military.FindMemberId(.Stat02, .Stat16, .Stat15)
                         If (iu > 0) Then
-                            [Shared].Events.TriggerEvent(iu)
-                            AddCommand(ra, UnitAction.Bestow, [Shared].Military.GetActionCost(UnitAction.Bestow, LandForm.None, Habitat.None, 0))
+                            [Shared].Events.FindEvent(iu)
+                            AddCommand(ra, UnitAction.Bestow, [Shared].Military.CalcSkillPower(UnitAction.Bestow, LandForm.None, Habitat.None, 0))
 
                         End If
                     End If
@@ -1866,9 +1957,9 @@ next1:
                         '解任
                         AddCommand(ra, UnitAction.Dismiss)
                     End If
-                    If (points >= [Shared].Military.GetActionCost(UnitAction.AwardMedal, LandForm.None, Habitat.None, regionId)) Then
+                    If (points >= [Shared].Military.CalcSkillPower(UnitAction.AwardMedal, LandForm.None, Habitat.None, regionId)) Then
                         '勲章授与
-                        AddCommand(ra, UnitAction.AwardMedal, [Shared].Military.GetActionCost(UnitAction.AwardMedal, LandForm.None, Habitat.None, 0))
+                        AddCommand(ra, UnitAction.AwardMedal, [Shared].Military.CalcSkillPower(UnitAction.AwardMedal, LandForm.None, Habitat.None, 0))
                     End If
                 End If
 
@@ -1892,7 +1983,7 @@ next1:
         Dim r As String = ""
         Dim k As PlayerStatus = FindPlot(regionId, plot)
 
-        r = [Shared].Events.GetFacility(k.Stat05).Label & "を解体しますか" & vbCrLf & "解体には命令書一枚が必要です"
+        r = [Shared].Events.FindMap(k.Stat05).Label & "を解体しますか" & vbCrLf & "解体には命令書一枚が必要です"
 
         Return r
     End Function
@@ -1914,7 +2005,7 @@ next1:
             .Stat21 = 0
             [Shared].Satisfaction.ReleaseWorkers(Occupation.Laborer, .Stat01)
         End With
-        [Shared].Player.UseOrders(1)
+        [Shared].Player.AddTourists(1)
     End Sub
 
     Public Sub Dismantle(ByVal plot As Integer)
@@ -1924,7 +2015,7 @@ next1:
     End Sub
     Public Function GetProductOptions(ByVal regionId As Integer, ByVal plot As Integer) As ArrayList
         Dim al As New ArrayList
-        [Shared].Events.PrepareFacilities()
+        [Shared].Events.GetFactions()
 
         Dim k As PlayerStatus = FindPlot(regionId, plot)
         Dim cg As LandForm = k.Stat07
@@ -1945,17 +2036,17 @@ next1:
                     AddProductOption(al, k, MapSpotType.LumberCamp)
                 End If
                 If (k.Stat08 > 0) Then
-                    Dim r As ItemRecord = [Shared].Events.GetItem(k.Stat08)
+                    Dim r As ItemRecord = [Shared].Events.FindFaction(k.Stat08)
                     AddProductOption(al, k, [Shared].FromLegacyKind(CType(r.Value2, FacilityKind)))
                 End If
             Case LandForm.Coast
                 If (k.Stat08 > 0) Then
-                    Dim r As ItemRecord = [Shared].Events.GetItem(k.Stat08)
+                    Dim r As ItemRecord = [Shared].Events.FindFaction(k.Stat08)
                     AddProductOption(al, k, [Shared].FromLegacyKind(CType(r.Value2, FacilityKind)))
                 End If
             Case LandForm.Valley
                 If (k.Stat08 > 0) Then
-                    Dim r As ItemRecord = [Shared].Events.GetItem(k.Stat08)
+                    Dim r As ItemRecord = [Shared].Events.FindFaction(k.Stat08)
                     AddProductOption(al, k, [Shared].FromLegacyKind(CType(r.Value2, FacilityKind)))
                 End If
             Case LandForm.Mountain
@@ -1966,7 +2057,7 @@ next1:
                     AddProductOption(al, k, MapSpotType.LumberCamp)
                 End If
                 If (k.Stat08 > 0) Then
-                    Dim r As ItemRecord = [Shared].Events.GetItem(k.Stat08)
+                    Dim r As ItemRecord = [Shared].Events.FindFaction(k.Stat08)
                     AddProductOption(al, k, [Shared].FromLegacyKind(CType(r.Value2, FacilityKind)))
                 End If
         End Select
@@ -1974,13 +2065,13 @@ next1:
         Return al
     End Function
     Private Sub AddProductOption(ByVal list As ArrayList, ByVal ct As PlayerStatus, ByVal kind As MapSpotType)
-        Dim k As SextetRecord = [Shared].Events.GetFacility(kind)
+        Dim k As SextetRecord = [Shared].Events.FindMap(kind)
         Dim cik As New FieldRow(10, False)
         With cik
             .AppendText = 0
             .AppendText = k.Label
 
-            If ([Shared].Player.Resources < k.Value4) Then
+            If ([Shared].Player.Materials < k.Value4) Then
                 .AltText = "ff0000"
 
             End If
@@ -1994,14 +2085,14 @@ next1:
         list.Add(cik)
     End Sub
     Public Sub Construct(ByVal regionId As Integer, ByVal plot As Integer, ByVal kind As MapSpotType)
-        Dim pa As SextetRecord = [Shared].Events.GetFacility(CType(kind, Integer))
+        Dim pa As SextetRecord = [Shared].Events.FindMap(CType(kind, Integer))
         Dim ty As PlayerStatus = FindPlot(regionId, plot)
-        If ([Shared].Player.Resources >= pa.Value4) Then
-            [Shared].Player.SpendResources(pa.Value4)
+        If ([Shared].Player.Materials >= pa.Value4) Then
+            [Shared].Player.SpendMaterials(pa.Value4)
             ty.Stat05 = pa.Value1
             ty.Stat20 = pa.Value2
             ty.Stat21 = ty.Stat20
-            [Shared].Player.UseOrders(1)
+            [Shared].Player.AddTourists(1)
         End If
     End Sub
     Public Function CountWorkedPlots() As Integer
@@ -2054,7 +2145,7 @@ next1:
     Public Sub AddUpkeepRows(ByRef lol As ArrayList)
         For Each tile As PlayerStatus In tiles
             If (tile.Stat05 > 0) Then
-                Dim pa As SextetRecord = [Shared].Events.GetFacility(tile.Stat05)
+                Dim pa As SextetRecord = [Shared].Events.FindMap(tile.Stat05)
                 If (pa.Value5 > 0) Then
                     Dim s As New FieldRow(20, False)
                     s.AppendText = pa.Label
@@ -2106,7 +2197,7 @@ next1:
             End If
             If (IsMapped(regionId) = False AndAlso IsRegionFullyBuilt(regionId) = True) Then
                 MarkMapped(regionId)
-                cup = [Shared].Events.GetRegion(regionId).Health * 3
+                cup = [Shared].Events.FindUnit(regionId).Health * 3
 
                 s = MiscTools.JoinWithNewLine(s, GetRegionLabel(regionId) & "の全タイルが判明したので、" & cup & "王国ポイントをもらいました")
                 [Shared].Player.AddKingdomPoints(cup)
@@ -2120,7 +2211,7 @@ next1:
 
             s = MiscTools.JoinWithNewLine(s, "")
             [Shared].Player.AddKingdomPoints(1)
-            [Shared].Player.AddFavor(1)
+            [Shared].Player.AddMorale(1)
 
         End If
 
@@ -2138,7 +2229,7 @@ next1:
                     GetRoadDirection(regionId, nb, ax, ay)
                     If (tile.Stat15 = ax AndAlso tile.Stat16 = ay) Then
                         If (IsSurveyed(nb) = False) Then
-                            cup = ([Shared].Events.GetRegion(nb).Health - 1) * 8
+                            cup = ([Shared].Events.FindUnit(nb).Health - 1) * 8
                             s = MiscTools.JoinWithNewLine(s, GetRegionLabel(nb) & "を発見したので" & cup & "王国ポイントをもらいました")
                             [Shared].Player.AddKingdomPoints(cup)
                             MarkSurveyed(nb)
@@ -2166,13 +2257,13 @@ next1:
             s = MiscTools.JoinWithNewLine(s, "")
 
             [Shared].Player.AddKingdomPoints(1)
-            [Shared].Player.AddFavor(1)
+            [Shared].Player.AddMorale(1)
             tile.Flag06 = True
             tile.Stat04 = 100
 
             If (IsNotified(regionId) = False AndAlso IsRegionUnexplored(regionId) = True) Then
                 MarkNotified(regionId)
-                cup = [Shared].Events.GetRegion(regionId).Health * 8
+                cup = [Shared].Events.FindUnit(regionId).Health * 8
 
                 s = MiscTools.JoinWithNewLine(s, GetRegionLabel(regionId) & "の全タイルの探索が完了したので、" & cup & "王国ポイントをもらいました")
                 [Shared].Player.AddKingdomPoints(cup)
@@ -2188,7 +2279,7 @@ next1:
     End Function
     Public Function GetCompletionCost(ByVal regionId As Integer, ByVal plot As Integer) As Integer
         Dim ev As Integer = 0
-        Dim th As CharacterRecord = [Shared].Events.GetRegion(regionId)
+        Dim th As CharacterRecord = [Shared].Events.FindUnit(regionId)
         Dim k As PlayerStatus = FindPlot(regionId, plot)
 
         ev = th.Health * 20 * 3
@@ -2203,7 +2294,7 @@ next1:
     End Function
     Public Function GetBaseYield(ByVal regionId As Integer, ByVal plot As Integer) As Integer
         Dim ev As Integer = 0
-        Dim th As CharacterRecord = [Shared].Events.GetRegion(regionId)
+        Dim th As CharacterRecord = [Shared].Events.FindUnit(regionId)
         Dim k As PlayerStatus = FindPlot(regionId, plot)
 
         ev = th.Health * 20
@@ -2217,14 +2308,14 @@ next1:
     Public Sub PayCompletionCost(ByVal regionId As Integer, ByVal plot As Integer)
         Dim ev As Integer = GetCompletionCost(regionId, plot)
         Dim k As PlayerStatus = FindPlot(regionId, plot)
-        If (ev <= [Shared].Player.Gold) Then
+        If (ev <= [Shared].Player.Funds) Then
 
-            [Shared].Player.SpendGold(ev)
-            [Shared].Player.UseOrders(1)
+            [Shared].Player.SpendFunds(ev)
+            [Shared].Player.AddTourists(1)
             If (k.Stat17 = Habitat.Forest) Then
                 Dim v As Integer = GetBaseYield(regionId, plot)
 
-                [Shared].Player.AddResources(v)
+                [Shared].Player.AddMaterials(v)
 
             End If
             k.Stat17 = 0
@@ -2245,14 +2336,14 @@ next1:
     End Function
     Public Function GetPlotDetails(ByVal regionId As Integer, ByVal plot As Integer) As ArrayList
         Dim al As New ArrayList
-        Dim qw As Collection = [Shared].Events.GetItems
+        Dim qw As Collection = [Shared].Events.GetResearches
         Dim ct As PlayerStatus = FindPlot(regionId, plot)
 
         Dim kind As FacilityKind = [Shared].ToLegacyKind(CType(ct.Stat05, MapSpotType))
 
         For Each gik As ItemRecord In qw
             If (gik.Value2 = kind) Then
-                Dim pa As OctetRecord = [Shared].Events.GetCrop(gik.Id)
+                Dim pa As OctetRecord = [Shared].Events.FindSkill(gik.Id)
                 Dim s As New FieldRow(20, False)
 
                 s.AppendText = 0
@@ -2289,8 +2380,8 @@ next1:
     End Function
     Public Sub CollectOutputs(ByRef list As Collection)
         For Each tile As PlayerStatus In tiles
-            If (tile.Stat05 > 0 AndAlso tile.Stat19 = 0 AndAlso tile.Stat21 = 0 AndAlso [Shared].Stats.IsReserved(tile.Stat01) = False) Then
-                If ([Shared].Events.GetFacility(tile.Stat05).Value3 = [Shared].Satisfaction.GetWorkerCount(tile.Stat01)) Then
+            If (tile.Stat05 > 0 AndAlso tile.Stat19 = 0 AndAlso tile.Stat21 = 0 AndAlso [Shared].Stats.HasTask(tile.Stat01) = False) Then
+                If ([Shared].Events.FindMap(tile.Stat05).Value3 = [Shared].Satisfaction.GetWorkerCount(tile.Stat01)) Then
 
                     Select Case CType(tile.Stat05, MapSpotType)
                         Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Orchard
@@ -2314,7 +2405,7 @@ next1:
         Dim al As New ArrayList
         Dim em As New Collection
         For Each tile As PlayerStatus In tiles
-            If (tile.Stat05 > 0 AndAlso tile.Stat19 = 0 AndAlso tile.Stat21 = 0 AndAlso [Shared].Events.GetFacility(tile.Stat05).Value3 = [Shared].Satisfaction.GetWorkerCount(tile.Stat01)) Then
+            If (tile.Stat05 > 0 AndAlso tile.Stat19 = 0 AndAlso tile.Stat21 = 0 AndAlso [Shared].Events.FindMap(tile.Stat05).Value3 = [Shared].Satisfaction.GetWorkerCount(tile.Stat01)) Then
                 '返却されるのは資源か、作っている物に限られる
                 Select Case CType(tile.Stat05, MapSpotType)
                     Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Orchard
@@ -2334,11 +2425,11 @@ next1:
 
         Next
         For Each tyyc As FieldRow In em
-            Dim dgo As ItemRecord = [Shared].Events.GetItem(tyyc.GetText(0))
+            Dim dgo As ItemRecord = [Shared].Events.FindFaction(tyyc.GetText(0))
             Dim s As New FieldRow(20, False)
             s.AppendText = dgo.Title
             s.AppendText = tyyc.GetText(1)
-            s.AppendText = [Shared].Stats.GetPrice(dgo.Id)
+            s.AppendText = [Shared].Stats.GetBaseValue(dgo.Id)
             s.AppendText = dgo.Value4
             s.AppendText = [Shared].Catalog.GetClassTierLabel(CType(dgo.Value5, ClassTier))
             s.AppendText = dgo.Value17
@@ -2354,7 +2445,7 @@ next1:
 
         Dim gr As Integer = [Shared].Population.CountBuildings(BuildingType.AgricultureOffice)
         Dim ddv As Integer = 0
-        Dim pa As OctetRecord = [Shared].Events.GetCrop(cropId)
+        Dim pa As OctetRecord = [Shared].Events.FindSkill(cropId)
         Select Case gr
             Case 1
                 ddv = 30
@@ -2425,13 +2516,13 @@ next1:
     End Function
     Public Sub AssignWorker(ByVal regionId As Integer, ByVal plot As Integer, ByVal cropId As Integer)
         Dim th As PlayerStatus = FindPlot(regionId, plot)
-        Dim pa As OctetRecord = [Shared].Events.GetCrop(cropId)
+        Dim pa As OctetRecord = [Shared].Events.FindSkill(cropId)
 
         With th
             If (.Stat23 <> cropId) Then
                 .Stat23 = cropId
                 .Stat22 = pa.Value2
-                [Shared].Player.UseOrders(1)
+                [Shared].Player.AddTourists(1)
             End If
         End With
     End Sub
@@ -2439,7 +2530,7 @@ next1:
     Public Function SumBonusByKind(ByVal kind As Occupation) As Integer
         Dim ga As Integer = 0
 
-        Dim bje As Collection = [Shared].Events.GetCrops
+        Dim bje As Collection = [Shared].Events.GetScenarios
         For Each pa As OctetRecord In bje
             If (pa.Value7 = kind) Then
                 Dim er As Boolean = False
@@ -2475,7 +2566,7 @@ next1:
         Dim th As PlayerStatus = FindPlot(regionId, plot)
 
 
-        Dim pb As CharacterRecord = [Shared].Events.GetRegion(th.Stat02)
+        Dim pb As CharacterRecord = [Shared].Events.FindUnit(th.Stat02)
         ReleaseWorker(regionId)
 
         Dim sk As Integer = GetDistanceFactor(GetJobSupply(regionId), pb.Health)
@@ -2522,7 +2613,7 @@ next1:
 
             ef = GetCapacity(tile) - .Stat24
 
-            If ([Shared].Player.HasPolicy(CityPolicy.WiseRuler)) Then
+            If ([Shared].Player.HasDecree(CityPolicy.WiseRuler)) Then
                 '名君
                 ef -= 15
 
@@ -2545,7 +2636,7 @@ next1:
         Dim ef As Integer = 16
         With k
 
-            Dim pb As CharacterRecord = [Shared].Events.GetRegion(.Stat02)
+            Dim pb As CharacterRecord = [Shared].Events.FindUnit(.Stat02)
             Dim land As LandForm = CType(.Stat07, LandForm)
             Dim hab As Habitat = CType(.Stat17, Habitat)
 
@@ -2594,7 +2685,7 @@ next1:
     Public Function GetUnfinishedValue() As Integer
         Dim ans As Integer = 0
 
-        Dim kd As Collection = [Shared].Events.GetRegions
+        Dim kd As Collection = [Shared].Events.GetUnits
         For Each za As CharacterRecord In kd
             If (IsSurveyed(za.Id) = True) Then
                 Dim flag As Boolean = True
@@ -2617,7 +2708,7 @@ next1:
     Public Function CountUnfinishedRegions(Optional weighted As Boolean = False) As Integer
         Dim ans As Integer = 0
 
-        Dim kd As Collection = [Shared].Events.GetRegions
+        Dim kd As Collection = [Shared].Events.GetUnits
         For Each za As CharacterRecord In kd
             If (IsSurveyed(za.Id) = True) Then
                 Dim flag As Boolean = True
@@ -2646,7 +2737,7 @@ next1:
         Dim ans As Integer = 0
 
         For Each pa As PersistentSettings In records
-            Dim th As CharacterRecord = [Shared].Events.GetRegion(pa.Offset)
+            Dim th As CharacterRecord = [Shared].Events.FindUnit(pa.Offset)
             If (pa.Visible = True) Then
                 ans += th.Health * 5
 
@@ -2660,7 +2751,7 @@ next1:
         Dim ans As Integer = 0
 
         For Each pa As PersistentSettings In records
-            Dim th As CharacterRecord = [Shared].Events.GetRegion(pa.Offset)
+            Dim th As CharacterRecord = [Shared].Events.FindUnit(pa.Offset)
             If (pa.Visible = True AndAlso MiscTools.NextRandom(1, 100) <= 25) Then '25%
 
                 ans += MiscTools.NextRandom(1, th.Health * 2)
@@ -2677,16 +2768,16 @@ next1:
         Dim eg, eh As Integer
         GetRepairCost(regionId, plot, eg, eh)
         Skim = "修理には命令書一枚と資源" & eg & "個とお金" & eh & "が必要です"
-        If ([Shared].Player.Gold >= eh AndAlso [Shared].Player.Resources >= eg) Then
+        If ([Shared].Player.Funds >= eh AndAlso [Shared].Player.Materials >= eg) Then
             rb = True
             Skim += vbCrLf & "修理しますか?"
         Else
-            If (eh > [Shared].Player.Gold) Then
+            If (eh > [Shared].Player.Funds) Then
 
                 Skim += vbCrLf & "お金が足りません(" & eh & "エニス)"
             End If
-            If (eg > [Shared].Player.Resources) Then
-                Skim += vbCrLf & "資源が足りません(所持" & [Shared].Player.Resources & "個)"
+            If (eg > [Shared].Player.Materials) Then
+                Skim += vbCrLf & "資源が足りません(所持" & [Shared].Player.Materials & "個)"
             End If
 
         End If
@@ -2699,7 +2790,7 @@ next1:
         Dim k As PlayerStatus = FindPlot(regionId, plot)
         If (k.Stat19 > 0) Then
             rb = True
-            Dim pa As CharacterRecord = [Shared].Events.GetRegion(k.Stat02)
+            Dim pa As CharacterRecord = [Shared].Events.FindUnit(k.Stat02)
             resources = k.Stat19
             gold = k.Stat19 * 5 * pa.Health
         End If
@@ -2713,12 +2804,12 @@ next1:
         Dim eg, eh As Integer
         If (GetRepairCost(regionId, plot, eg, eh) = True) Then
 
-            If ([Shared].Player.Gold >= eh AndAlso [Shared].Player.Resources >= eg) Then
+            If ([Shared].Player.Funds >= eh AndAlso [Shared].Player.Materials >= eg) Then
 
-                [Shared].Player.SpendGold(eh)
-                [Shared].Player.SpendResources(eg)
+                [Shared].Player.SpendFunds(eh)
+                [Shared].Player.SpendMaterials(eg)
                 ker.Stat19 = 0
-                [Shared].Player.UseOrders(1)
+                [Shared].Player.AddTourists(1)
                 RecalculateIncome()
             End If
         End If
@@ -2727,7 +2818,7 @@ next1:
     Public Sub SetWorkerJob(ByVal regionId As Integer, ByVal jobId As Integer)
         Dim eg As PersistentSettings = FindRecord(regionId)
         If (eg.LowerBound > 0) Then
-            [Shared].Stats.AddItem(eg.LowerBound, 1)
+            [Shared].Stats.AddStock(eg.LowerBound, 1)
 
         End If
 
@@ -2735,11 +2826,11 @@ next1:
         eg.UpperBound = 0
         eg.Step = 0
         If (jobId > 0) Then
-            [Shared].Stats.RemoveItem(eg.LowerBound, 1)
+            [Shared].Stats.RemoveStock(eg.LowerBound, 1)
         End If
 
 
-        [Shared].Player.UseOrders(1)
+        [Shared].Player.AddTourists(1)
     End Sub
 
     Public Function HasJob(ByVal regionId As Integer) As Boolean
@@ -2755,7 +2846,7 @@ next1:
         Dim eo As Integer = 0
         Dim wz As PersistentSettings = FindRecord(regionId)
         If (wz.LowerBound > 0) Then
-            eo = [Shared].Events.GetJob(wz.LowerBound).Capacity
+            eo = [Shared].Events.FindCharacter(wz.LowerBound).Field2
         End If
         Return eo
 
@@ -2773,7 +2864,7 @@ next1:
         Dim eo As Integer = 0
         With eg
             If (.LowerBound > 0) Then
-                eo = [Shared].Events.GetJob(.LowerBound).Pay
+                eo = [Shared].Events.FindCharacter(.LowerBound).Field3
             End If
 
         End With
@@ -2785,7 +2876,7 @@ next1:
         Dim eg As PersistentSettings = FindRecord(regionId)
 
         If (eg.LowerBound > 0) Then
-            eo = [Shared].Events.GetJob(eg.LowerBound).Supply
+            eo = [Shared].Events.FindCharacter(eg.LowerBound).Field4
         End If
 
         Return eo
@@ -2814,7 +2905,7 @@ next1:
 
     Public Sub BuildMapText()
         Dim du As String = ""
-        Dim zj As Collection = [Shared].Events.GetRegions
+        Dim zj As Collection = [Shared].Events.GetUnits
         For i As Integer = 1 To 5
 
             Dim ice(1) As String
@@ -2861,9 +2952,9 @@ next1:
     End Sub
 
     Public Sub BuildRegionReport()
-        Dim kd As Collection = [Shared].Events.GetRegions
+        Dim kd As Collection = [Shared].Events.GetUnits
         Dim report As String = ""
-        Dim bju As Collection = [Shared].Events.GetResourceTallies
+        Dim bju As Collection = [Shared].Events.GetStages
         Dim paint As QuadTally
 
         Dim line As String

@@ -311,11 +311,11 @@ Partial Public Class WorkshopManager
         Dim oddsA As Integer = 50
 
         '商品情報取得
-        Dim itmZ As ItemRecord = [Shared].Events.GetItem(itm_id_)
+        Dim itmZ As ItemRecord = [Shared].Events.FindFaction(itm_id_)
         Dim itmUnitZ As GoodsCategory = CType(itmZ.Value19, GoodsCategory)
 
         '建物情報取得
-        Dim tmp As ElevenPartRecord = [Shared].Events.GetLocation(tmp_id_)
+        Dim tmp As ElevenPartRecord = [Shared].Events.FindEvent(tmp_id_)
         Dim ankZ As ClassTier = CType(itmZ.Value5, ClassTier)
 
         'ねばり
@@ -515,13 +515,13 @@ Partial Public Class WorkshopManager
 
         For Each igA In shopProducts
             kan_zZ = [Shared].Population.GetPlot(igA.Stat5, igA.Stat4)
-            igtB = CType([Shared].Events.GetBuildingData(kan_zZ.Slot3).Gold, BuildingType)
+            igtB = CType([Shared].Events.FindResearch(kan_zZ.Slot3).Gold, BuildingType)
 
             If igtB = BuildingType.Shop Then
                 '商店のみ
                 If 0 < igA.Stat2 AndAlso 0 < igA.Stat3 Then
                     '品物が存在する
-                    Dim itmZ As ItemRecord = [Shared].Events.GetItem(igA.Stat2)
+                    Dim itmZ As ItemRecord = [Shared].Events.FindFaction(igA.Stat2)
                     '補充数計算
                     Dim su As Integer = igA.Stat3
                     If itmZ.Flag6 = False Then
@@ -582,7 +582,7 @@ Partial Public Class WorkshopManager
         [Shared].AddTextEntry(m_t, "endcarry", qnmA, qnmA & "本の観光客運搬回数が終了しました", False, 0, "ffffff")
 
         '商品の開発を行う
-        Dim kanCB As Collection = [Shared].Events.GetItems()
+        Dim kanCB As Collection = [Shared].Events.GetResearches()
         Dim quA As Integer = 0
         For Each tmp As ItemRecord In kanCB
             If tmp.Value7 > 0 AndAlso IsAvailable(tmp.Id) = False Then
@@ -630,7 +630,7 @@ Partial Public Class WorkshopManager
                     [suB] += 1
 
                     'メッセージ出力
-                    [Shared].AddTextEntry(m_t, "contract" & [suB], [suB], [Shared].Player.GetTownName(ihX.Counter2) & "へ" & GetItemName(ihX.Counter3) & "を" & CStr(ihX.Counter6) & "個、契約金" & CStr(ihX.Counter5), False, 0, "ffffff")
+                    [Shared].AddTextEntry(m_t, "contract" & [suB], [suB], [Shared].Player.GetRegionName(ihX.Counter2) & "へ" & GetItemName(ihX.Counter3) & "を" & CStr(ihX.Counter6) & "個、契約金" & CStr(ihX.Counter5), False, 0, "ffffff")
 
                     contracts.Remove(i)
 
@@ -640,7 +640,7 @@ Partial Public Class WorkshopManager
 
         End If
         '支払
-        [Shared].Player.AddMoney(kiB)
+        [Shared].Player.AddFunds(kiB)
         'メッセージ出力
         [Shared].AddTextEntry(m_t, "contract", [suB], "長期契約が" & [suB] & "件終了し、" & kiB & "エニス支払われました", True, 0, "00ffff")
 
@@ -659,7 +659,7 @@ Partial Public Class WorkshopManager
 
         End If
 
-        If [Shared].Player.QuestMode = 1 Then
+        If [Shared].Player.TurnOfSeason = 1 Then
             '納品依頼の発生
             GenerateQuests(m_t)
 
@@ -724,7 +724,7 @@ Partial Public Class WorkshopManager
             '基本原価
             natA = 0
 
-            Dim unmA As GoodsCategory = CType([Shared].Events.GetItem(itm_id_).Value19, GoodsCategory)
+            Dim unmA As GoodsCategory = CType([Shared].Events.FindFaction(itm_id_).Value19, GoodsCategory)
             If unmA = GoodsCategory.Weapon OrElse unmA = GoodsCategory.Armor Then
                 Dim zoku_idT As Integer = 0
                 Dim count As Integer = 0
@@ -732,7 +732,7 @@ Partial Public Class WorkshopManager
                 Do
                     If TryGetIngredient(itm_id_, zoku_in, zoku_idT, count) = True Then
                         '属性があれば
-                        Dim zoku_gen As Integer = [Shared].Events.GetItem(zoku_idT).Value4 '標準原価
+                        Dim zoku_gen As Integer = [Shared].Events.FindFaction(zoku_idT).Value4 '標準原価
                         Dim mae_su As Integer = GetCount(zoku_idT)
                         If mae_su <> 0 Then
                             If mae_su <= 10 Then
@@ -770,7 +770,7 @@ Partial Public Class WorkshopManager
         Dim kabutaA As Integer
         kabutaA = 0
 
-        Dim itmZ As ItemRecord = [Shared].Events.GetItem(num)
+        Dim itmZ As ItemRecord = [Shared].Events.FindFaction(num)
 
         If itmZ.Value18 > 0 Then
             Dim goukei As Double
@@ -810,7 +810,7 @@ Partial Public Class WorkshopManager
         kenageA = 0
 
         Try
-            Dim itmZ As ItemRecord = [Shared].Events.GetItem(num)
+            Dim itmZ As ItemRecord = [Shared].Events.FindFaction(num)
 
             If itmZ.Value18 = 0 Then
                 '価格テーブルがない場合
@@ -825,7 +825,7 @@ Partial Public Class WorkshopManager
                 Do
                     If TryGetIngredient(num, zoku_in, zoku_idT, count) = True Then
                         '属性があれば
-                        Dim zoku_gen As Integer = [Shared].Events.GetItem(zoku_idT).Value4 '標準原価
+                        Dim zoku_gen As Integer = [Shared].Events.FindFaction(zoku_idT).Value4 '標準原価
                         Dim mae_su As Integer = GetCount(zoku_idT)
                         If mae_su <> 0 Then
                             If mae_su <= 10 Then
@@ -893,7 +893,7 @@ Partial Public Class WorkshopManager
         Dim uletA As Integer = 5
 
         '商品情報取得
-        Dim itmZ As ItemRecord = [Shared].Events.GetItem(itm_id_)
+        Dim itmZ As ItemRecord = [Shared].Events.FindFaction(itm_id_)
         Dim itm_unite_ As GoodsCategory = CType(itmZ.Value19, GoodsCategory)
 
         '種別補正
@@ -975,7 +975,7 @@ Partial Public Class WorkshopManager
         '引数：itm_  アイテムID
         '*********************************************************************************
         Dim kemC As New Collection
-        Dim itmZ As ItemRecord = [Shared].Events.GetItem(itm_)
+        Dim itmZ As ItemRecord = [Shared].Events.FindFaction(itm_)
         Dim unitU As GoodsCategory = CType(itmZ.Value19, GoodsCategory)
         Dim bu_ritu1_ As Double = 1.0 '属性の1つあたりの割合
         Dim zoku_ritu2_ As Integer = 0
@@ -1072,7 +1072,7 @@ Partial Public Class WorkshopManager
                 Dim tuika_ As New PairSet
                 tuika_.Value1 = .Value20
                 tuika_.Value2 = .Value18 * 2
-                [Shared].Events.GetItem(.Value20)
+                [Shared].Events.FindFaction(.Value20)
                 Select Case unitU
                     Case GoodsCategory.Weapon, GoodsCategory.Armor, GoodsCategory.Carriage
                         tuika_.Value2 = 200 + .Value18 * 4
@@ -1130,10 +1130,10 @@ Partial Public Class WorkshopManager
                 '派遣隊が存在する
                 Dim daA As Integer = GetSeatsForType(tniA.Counter6)
 
-                Dim mapB As ElevenPartRecord = [Shared].Events.GetLocation(tniA.Counter3)
+                Dim mapB As ElevenPartRecord = [Shared].Events.FindEvent(tniA.Counter3)
 
                 '距離を算出
-                Dim kyoA As Integer = [Shared].Player.GetRelation(tniA.Counter3)
+                Dim kyoA As Integer = [Shared].Player.GetCityScore(tniA.Counter3)
                 Dim moto_otori As Integer = 65 - (mapB.Value3 * 5)
 
                 Dim kan As ControllerSettings = [Shared].Turns.GetWorker(tniA.Counter2)
@@ -1203,7 +1203,7 @@ Partial Public Class WorkshopManager
                 End If
 
                 '売却ゲージ増加
-                Dim zou As Integer = CInt((50 - Math.Ceiling(Math.Sqrt(mapB.Value2))) \ 2)
+                Dim zou As Integer = CInt(50 - Math.Ceiling(Math.Sqrt(mapB.Value2))) \ 2
 
                 For kiA As Integer = 1 To daA
 
@@ -1213,7 +1213,7 @@ Partial Public Class WorkshopManager
 
                         Dim hiokA As New Counters
                         hiokA.First = tniA.Counter3
-                        hiokA.Third = CInt([Shared].Player.GetTownValue(tniA.Counter3))
+                        hiokA.Third = CInt([Shared].Player.RollResourceKind(tniA.Counter3))
 
                         hiokA.FlagTwo = True
                         Select Case itmA
@@ -1296,7 +1296,7 @@ Partial Public Class WorkshopManager
         For Each p_t As StatsRecord In shopProducts
             If p_t.Stat2 > 0 Then
                 Dim tanA As New FieldRow(20, False)
-                Dim itmB As ItemRecord = [Shared].Events.GetItem(p_t.Stat2)
+                Dim itmB As ItemRecord = [Shared].Events.FindFaction(p_t.Stat2)
                 Dim kang As SkillBlock = [Shared].Population.GetPlot(p_t.Stat5, p_t.Stat4)
                 Dim uniA As GoodsCategory = CType(itmB.Value19, GoodsCategory)
                 Dim [suB] As Integer = 0
@@ -1319,7 +1319,7 @@ Partial Public Class WorkshopManager
 
                 tanA.AppendText = [Shared].Catalog.GetClassTierLabel(CType(itmB.Value5, ClassTier))
                 tanA.AppendText = [Shared].Population.GetBuildingName(kang.Slot3)
-                Dim tiktA As PlayerRecord = [Shared].Events.GetDistrict(kang.Slot1)
+                Dim tiktA As PlayerRecord = [Shared].Events.FindItem(kang.Slot1)
                 tanA.AppendText = tiktA.Label & "地区" & kang.Slot2 & "番地"
 
                 '品数 売却金額 ID
@@ -1504,7 +1504,7 @@ Partial Public Class WorkshopManager
             '商品が在庫の中に存在している
             Dim uktB As Boolean = False
 
-            Dim itmA As ItemRecord = [Shared].Events.GetItem(ibA.Counter1)
+            Dim itmA As ItemRecord = [Shared].Events.FindFaction(ibA.Counter1)
             Dim itmunitZ As GoodsCategory = CType(itmA.Value19, GoodsCategory)
             Select Case kamA
                 Case BuildingType.Shop
@@ -1658,7 +1658,7 @@ Partial Public Class WorkshopManager
 
         If urgentOrders.Count > 0 Then
             Dim idT As SixCounterSet = CType(urgentOrders.Item(1), SixCounterSet)
-            Dim itmZ As ItemRecord = [Shared].Events.GetItem(idT.Counter2)
+            Dim itmZ As ItemRecord = [Shared].Events.FindFaction(idT.Counter2)
             If idT.Counter3 = 0 Then
                 '自動生産ならば
                 natA = GetProductionCost(idT.Counter2) + (idT.Counter4 * 10)
@@ -1682,11 +1682,11 @@ Partial Public Class WorkshopManager
         Dim funnA As String = ""
         If 0 < urgentOrders.Count Then
             Dim idT As SixCounterSet = DirectCast(urgentOrders(1), SixCounterSet) '工房生産リストの表
-            Dim itmZ As ItemRecord = [Shared].Events.GetItem(idT.Counter2)
+            Dim itmZ As ItemRecord = [Shared].Events.FindFaction(idT.Counter2)
             Dim millU As Integer = GetUrgentProductionCost()
-            If [Shared].Player.Money >= millU Then
-                [Shared].Player.SpendMoney(millU)
-                [Shared].Player.UseOrders(1)
+            If [Shared].Player.Funds >= millU Then
+                [Shared].Player.SpendFunds(millU)
+                [Shared].Player.AddTourists(1)
 
                 AddStock(idT.Counter2, itmZ.Value3 * idT.Counter5)
                 funnA = itmZ.Title & "を" & CStr(itmZ.Value3 * idT.Counter5) & "個、緊急生産しました"
@@ -1719,7 +1719,7 @@ Partial Public Class WorkshopManager
                     funnA = "工房の生産リストがありません"
                 Else
                     Dim idT As SixCounterSet = DirectCast(urgentOrders(1), SixCounterSet)
-                    itmZ = [Shared].Events.GetItem(idT.Counter2)
+                    itmZ = [Shared].Events.FindFaction(idT.Counter2)
 
                     funnA = "費用" & CStr(GetUrgentProductionCost()) & "を払って、" & GetItemName(idT.Counter2) & "(" & CStr(itmZ.Value3) & "個)を" & idT.Counter5 & "セット緊急生産する"
                     idT = Nothing
@@ -1729,7 +1729,7 @@ Partial Public Class WorkshopManager
             Else
                 '確認メッセージ
                 Dim idT As SixCounterSet = DirectCast(urgentOrders(1), SixCounterSet)        '工房生産リストの表
-                itmZ = [Shared].Events.GetItem(idT.Counter2)
+                itmZ = [Shared].Events.FindFaction(idT.Counter2)
 
                 funnA = GetItemName(idT.Counter2) & "(" & CStr(itmZ.Value3) & "個)を" & idT.Counter5 & "セット緊急生産しますか"
                 funnA &= vbCrLf & "必要な費用" & CStr(GetUrgentProductionCost()) & vbCrLf & "命令書を一枚消費します"
@@ -1751,7 +1751,7 @@ Partial Public Class WorkshopManager
 
         fuA = ""
 
-        If [Shared].Player.HasOrders() = False Then
+        If [Shared].Player.HasSpareOrders() = False Then
             fuA = "命令書がありません"
 
         End If
@@ -1762,7 +1762,7 @@ Partial Public Class WorkshopManager
         End If
 
         If fuA = "" Then
-            If GetUrgentProductionCost() > [Shared].Player.Money Then
+            If GetUrgentProductionCost() > [Shared].Player.Funds Then
                 fuA = MiscTools.JoinWithNewLine(fuA, "緊急生産に必要な費用" & CStr(GetUrgentProductionCost()) & "がありません")
 
             End If
@@ -1783,7 +1783,7 @@ Partial Public Class WorkshopManager
         Dim natA As Integer = 0
         If processingOrders.Count > 0 Then
             Dim idT As SixCounterSet = CType(processingOrders.Item(1), SixCounterSet)
-            Dim itmZ As ItemRecord = [Shared].Events.GetItem(idT.Counter2)
+            Dim itmZ As ItemRecord = [Shared].Events.FindFaction(idT.Counter2)
             If idT.Counter3 = 0 Then
                 '自動生産ならば
                 natA = GetProductionCost(idT.Counter2) + (idT.Counter4 * 10)
@@ -1805,11 +1805,11 @@ Partial Public Class WorkshopManager
         Dim funnA As String = ""
         If 0 < processingOrders.Count Then
             Dim idT As SixCounterSet = DirectCast(processingOrders(1), SixCounterSet)
-            Dim itmZ As ItemRecord = [Shared].Events.GetItem(idT.Counter2)
+            Dim itmZ As ItemRecord = [Shared].Events.FindFaction(idT.Counter2)
             Dim millU As Integer = GetProcessingCost()
-            If [Shared].Player.Money >= millU Then
-                [Shared].Player.SpendMoney(millU)
-                [Shared].Player.UseOrders(1)
+            If [Shared].Player.Funds >= millU Then
+                [Shared].Player.SpendFunds(millU)
+                [Shared].Player.AddTourists(1)
 
                 AddStock(idT.Counter2, itmZ.Value3 * idT.Counter5)
                 funnA = itmZ.Title & "を" & CStr(itmZ.Value3 * idT.Counter5) & "個、緊急生産しました"
@@ -1842,7 +1842,7 @@ Partial Public Class WorkshopManager
                     funnA = "加工場の生産リストがありません"
                 Else
                     Dim idT As SixCounterSet = DirectCast(processingOrders(1), SixCounterSet)
-                    itmZ = [Shared].Events.GetItem(idT.Counter2)
+                    itmZ = [Shared].Events.FindFaction(idT.Counter2)
 
                     funnA = "費用" & CStr(GetProcessingCost()) & "を払って、" & GetItemName(idT.Counter2) & "(" & CStr(itmZ.Value3) & "個)を" & idT.Counter5 & "セット緊急生産する"
                     idT = Nothing
@@ -1852,7 +1852,7 @@ Partial Public Class WorkshopManager
             Else
                 '確認メッセージ
                 Dim idT As SixCounterSet = DirectCast(processingOrders(1), SixCounterSet)
-                itmZ = [Shared].Events.GetItem(idT.Counter2)
+                itmZ = [Shared].Events.FindFaction(idT.Counter2)
 
                 funnA = GetItemName(idT.Counter2) & "(" & CStr(itmZ.Value3) & "個)を" & idT.Counter5 & "セット緊急生産しますか"
                 funnA &= vbCrLf & "必要な費用" & CStr(GetProcessingCost()) & vbCrLf & "命令書を一枚消費します"
@@ -1874,7 +1874,7 @@ Partial Public Class WorkshopManager
 
         fuA = ""
 
-        If [Shared].Player.HasOrders() = False Then
+        If [Shared].Player.HasSpareOrders() = False Then
             fuA = "命令書がありません"
 
         End If
@@ -1886,7 +1886,7 @@ Partial Public Class WorkshopManager
 
 
         If fuA = "" Then
-            If GetProcessingCost() > [Shared].Player.Money Then
+            If GetProcessingCost() > [Shared].Player.Funds Then
                 fuA = MiscTools.JoinWithNewLine(fuA, "緊急生産に必要な費用" & CStr(GetProcessingCost()) & "がありません")
 
             End If
@@ -1934,7 +1934,7 @@ Partial Public Class WorkshopManager
         tmpB.Level1 = meketA
         tmpB.Level2 = itm_id_
         tmpB.Level3 = irA
-        tmpB.Level5 = [Shared].Player.Turn
+        tmpB.Level5 = [Shared].Player.TurnCount
         tmpB.Level4 = kan_id_
         productionQueue.Add(tmpB, "ID" & meketA)
 
@@ -1962,7 +1962,7 @@ Partial Public Class WorkshopManager
 
         Dim ary_ As New System.Collections.ArrayList
 
-        Dim syouC As Collection = [Shared].Events.GetItems()
+        Dim syouC As Collection = [Shared].Events.GetResearches()
 
         For Each episB As ItemRecord In syouC
 
@@ -2029,11 +2029,11 @@ Partial Public Class WorkshopManager
             tanA.AppendText = GetItemName(temp.Level2)
             tanA.AppendText = CStr(temp.Level3)
             tanA.AppendText = CStr(GetStock(temp.Level2))
-            tanA.AppendText = CStr([Shared].Player.Turn - temp.Level5) & "turn前"
+            tanA.AppendText = CStr([Shared].Player.TurnCount - temp.Level5) & "turn前"
             If temp.Level4 > 0 Then
-                Dim sokA As SaveData = [Shared].Events.GetBuildingData(temp.Level4)
+                Dim sokA As SaveData = [Shared].Events.FindResearch(temp.Level4)
 
-                Dim tiktA As UnitRecord = [Shared].Events.GetBuildingKind(sokA.Gold)
+                Dim tiktA As UnitRecord = [Shared].Events.FindDialog(sokA.Gold)
                 tanA.AppendText = tiktA.Label & " Lv" & CStr(sokA.Flags) & "の建材"
 
             Else
@@ -2077,7 +2077,7 @@ Partial Public Class WorkshopManager
     Public Sub AddReminders(ByVal harA As Integer)
         '建材が必要なので、必要数だけ生産キューに登録
 
-        Dim gen As SaveData = [Shared].Events.GetBuildingData(harA)
+        Dim gen As SaveData = [Shared].Events.FindResearch(harA)
 
         If 0 < gen.Hp Then
             AddReminder(gen.Hp, gen.Mp, harA)
@@ -2111,7 +2111,7 @@ Partial Public Class WorkshopManager
         Dim hegB As ElevenPartRecord
         If harT.Count < 10 Then
             If hegA > 0 Then
-                hegB = [Shared].Events.GetLocation(hegA)
+                hegB = [Shared].Events.FindEvent(hegA)
                 nniA = CType(hegB.Value6, ClassTier)
 
             End If
@@ -2125,7 +2125,7 @@ Partial Public Class WorkshopManager
 
             Dim supA As Integer = 0
             For Each harZ As FiveTallySet In harT
-                Dim itmZ As ItemRecord = [Shared].Events.GetItem(harZ.Tally3)
+                Dim itmZ As ItemRecord = [Shared].Events.FindFaction(harZ.Tally3)
                 supA += (itmZ.Value17 * harZ.Tally4)
                 harZ = Nothing
             Next harZ
@@ -2226,7 +2226,7 @@ Partial Public Class WorkshopManager
                         End If
                     Next iiX
 
-                    Dim iteA As GoodsCategory = CType([Shared].Events.GetItem(ibA.Counter1).Value19, GoodsCategory)
+                    Dim iteA As GoodsCategory = CType([Shared].Events.FindFaction(ibA.Counter1).Value19, GoodsCategory)
                     If iteA = GoodsCategory.Pet Then
                         mae_o = False
 
@@ -2282,7 +2282,7 @@ Partial Public Class WorkshopManager
                     Dim itmA As Integer = CInt(item.GetText(0))
                     Dim su As Integer = CInt(item.GetText(1))
 
-                    Dim itm_ As ItemRecord = [Shared].Events.GetItem(itmA)
+                    Dim itm_ As ItemRecord = [Shared].Events.FindFaction(itmA)
 
                     Dim out_B As Boolean = False
                     If hegA = 0 Then
@@ -2365,7 +2365,7 @@ Partial Public Class WorkshopManager
                     For maxA As Integer = 1 To hosiC.Count
 
                         Dim yupA As FieldRow = CType(hosiC(maxA), FieldRow)
-                        Dim kunA As ItemRecord = [Shared].Events.GetItem(CInt(yupA.GetText(0)))
+                        Dim kunA As ItemRecord = [Shared].Events.FindFaction(CInt(yupA.GetText(0)))
                         Dim suA As Integer = CInt(yupA.GetText(1))
                         '搬送できる数分
 
@@ -2526,7 +2526,7 @@ Partial Public Class WorkshopManager
         '汎用
 
         For Each p2 As FieldRow In yaA
-            Dim idA As ItemRecord = [Shared].Events.GetItem(CInt(p2.GetText(0)))
+            Dim idA As ItemRecord = [Shared].Events.FindFaction(CInt(p2.GetText(0)))
             p2 = Nothing
         Next p2
 
@@ -2546,7 +2546,7 @@ Partial Public Class WorkshopManager
 
     Public Function GetStorageCapacity() As Integer
         '所持上限
-        Dim midA As Integer = [Shared].Events.GetBaseStorage()
+        Dim midA As Integer = [Shared].Events.ReadCounter10()
         Dim kanC As Collection = [Shared].Population.GetPlotsOfType(BuildingType.Warehouse)
         For Each kanA As SkillBlock In kanC
             Dim hancA As Integer = kanA.Slot5
@@ -2641,7 +2641,7 @@ Partial Public Class WorkshopManager
     ''' <param name="num_"></param>
     Public Function GetItemName(ByVal num_ As Integer) As String
         Dim itemA As String = ""
-        itemA = [Shared].Events.GetItem(num_).Title
+        itemA = [Shared].Events.FindFaction(num_).Title
 
         Return itemA
 
@@ -2650,7 +2650,7 @@ Partial Public Class WorkshopManager
     Public Function GetItemPrice(ByVal num_ As Integer) As Integer
         '値段
         Dim neA As Integer = 0
-        neA = [Shared].Events.GetItem(num_).Value4
+        neA = [Shared].Events.FindFaction(num_).Value4
         Return neA
     End Function
 
@@ -2662,7 +2662,7 @@ Partial Public Class WorkshopManager
 
     Public Function TryGetIngredient(ByVal itm_id_ As Integer, ByVal num_ As Integer, ByRef zoku_id_ As Integer, ByRef kazu_ As Integer) As Boolean
         '属性
-        Dim itmZ As ItemRecord = [Shared].Events.GetItem(itm_id_)
+        Dim itmZ As ItemRecord = [Shared].Events.FindFaction(itm_id_)
 
         zoku_id_ = 0
         kazu_ = 0
@@ -2765,7 +2765,7 @@ Partial Public Class WorkshopManager
 
 
         For Each abA As FourCounterSet In stockRecords
-            If [Shared].Events.GetItem(abA.Counter1).Value19 = CType(kanA, Integer) AndAlso
+            If [Shared].Events.FindFaction(abA.Counter1).Value19 = CType(kanA, Integer) AndAlso
                 abA.Flag = True Then
                 '開発された
                 yunA = True
@@ -2782,7 +2782,7 @@ Partial Public Class WorkshopManager
         '全商品が開発されているか
 
         Dim enA As Boolean = True
-        Dim kanC As Collection = [Shared].Events.GetItems()
+        Dim kanC As Collection = [Shared].Events.GetResearches()
 
         For Each episB As ItemRecord In kanC
             If episB.Value7 > 0 Then
@@ -2804,7 +2804,7 @@ Partial Public Class WorkshopManager
 
         Dim ary_ As New System.Collections.ArrayList
 
-        Dim kanC As Collection = [Shared].Events.GetItems()
+        Dim kanC As Collection = [Shared].Events.GetResearches()
 
         '燃料
         Dim zyunA As Integer = [Shared].Population.GetFuelRate()
@@ -2901,7 +2901,7 @@ Partial Public Class WorkshopManager
 
         Dim ary_ As New System.Collections.ArrayList
 
-        Dim kanC As Collection = [Shared].Events.GetItems()
+        Dim kanC As Collection = [Shared].Events.GetResearches()
 
         Dim zyunA As Integer = [Shared].Population.GetFoodRate()
 
@@ -3009,7 +3009,7 @@ Partial Public Class WorkshopManager
 
         For Each item As FourCounterSet In stockRecords
             If item.Counter1 = seA AndAlso item.Counter2 >= inA Then
-                Dim itmZ As ItemRecord = [Shared].Events.GetItem(item.Counter1)
+                Dim itmZ As ItemRecord = [Shared].Events.FindFaction(item.Counter1)
                 item.DecreaseCounter2(inA)
                 sueA = inA * (itmZ.Value4 \ 2)
                 Exit For
@@ -3030,7 +3030,7 @@ Partial Public Class WorkshopManager
 
             If temp.Counter2 > 0 Then
                 Dim tanA As New FieldRow(20, False)
-                Dim itmZ As ItemRecord = [Shared].Events.GetItem(temp.Counter1)
+                Dim itmZ As ItemRecord = [Shared].Events.FindFaction(temp.Counter1)
                 '名前
                 tanA.AppendText = itmZ.Title
                 '売却値
@@ -3099,7 +3099,7 @@ Partial Public Class WorkshopManager
 
                 If niku = True Then
                     Dim tanA As New FieldRow(20, False)
-                    Dim idA As ItemRecord = [Shared].Events.GetItem(temp.Counter1)
+                    Dim idA As ItemRecord = [Shared].Events.FindFaction(temp.Counter1)
                     tanA.AppendText = CStr(0)
                     tanA.AppendText = idA.Title
                     tanA.AppendText = CStr(idA.Value4)
@@ -3130,7 +3130,7 @@ Partial Public Class WorkshopManager
 
         Dim ary_ As New System.Collections.ArrayList
 
-        Dim kanC As Collection = [Shared].Events.GetItems()
+        Dim kanC As Collection = [Shared].Events.GetResearches()
 
         For Each episB As ItemRecord In kanC
 
@@ -3174,7 +3174,7 @@ Partial Public Class WorkshopManager
 
         Dim ary_ As New System.Collections.ArrayList
 
-        Dim kanC As Collection = [Shared].Events.GetItems()
+        Dim kanC As Collection = [Shared].Events.GetResearches()
 
         For Each episB As ItemRecord In kanC
             With episB
@@ -3270,12 +3270,12 @@ Partial Public Class WorkshopManager
 
         Dim ary_ As New System.Collections.ArrayList
 
-        Dim syouC As Collection = [Shared].Events.GetRecipes()
+        Dim syouC As Collection = [Shared].Events.GetScenarios()
 
 
         For Each kaC As OctetRecord In syouC
             Dim tanA As New FieldRow(20, False)
-            Dim itemB As ItemRecord = [Shared].Events.GetItem(kaC.Value1)
+            Dim itemB As ItemRecord = [Shared].Events.FindFaction(kaC.Value1)
 
             tanA.AppendText = itemB.Title
             tanA.AppendText = [Shared].Catalog.GetFarmTypeLabel(CType(itemB.Value2, LabelTables.FarmType))
@@ -3451,13 +3451,13 @@ Partial Public Class WorkshopManager
         End If
 
         For Each ibA As FourCounterSet In stockRecords
-            Dim itmD As ItemRecord = [Shared].Events.GetItem(ibA.Counter1)
+            Dim itmD As ItemRecord = [Shared].Events.FindFaction(ibA.Counter1)
             Dim mapA As GoodsCategory = CType(itmD.Value19, GoodsCategory)
 
             If ibA.Counter2 > 0 AndAlso mapA = GoodsCategory.Cannon Then
                 '大砲 所持品
 
-                Dim pahA As QuadStatRecord = [Shared].Events.GetCannon(ibA.Counter1)
+                Dim pahA As QuadStatRecord = [Shared].Events.FindEquipment(ibA.Counter1)
 
                 tanA = New FieldRow(10, False)
 
@@ -3495,7 +3495,7 @@ Partial Public Class WorkshopManager
             Dim sisA As CargoKind = CType(tniA.Counter5, CargoKind)
 
             tanA.AppendText = [Shared].Catalog.GetCargoKindLabel(sisA)
-            tanA.AppendText = [Shared].Player.GetTownName(tniA.Counter3)
+            tanA.AppendText = [Shared].Player.GetRegionName(tniA.Counter3)
 
             If tniA.Flag1 = False Then
                 tanA.AppendText = CStr(tniA.Counter4) & "回"
@@ -3517,7 +3517,7 @@ Partial Public Class WorkshopManager
                     tanA.AppendText = "重量 " & CStr(GetMaterialWeight(tniA.Counter1)) & " / " & CStr([Shared].Turns.GetCapacity(niA.QuaternaryLevel) * niA.TertiaryLevel)
 
                 Case CargoKind.Passenger
-                    Dim pahC As ItemRecord = [Shared].Events.GetItem(tniA.Counter6)
+                    Dim pahC As ItemRecord = [Shared].Events.FindFaction(tniA.Counter6)
                     tanA.AppendText = pahC.Title & " 重量" & CStr(pahC.Value17) & " 席" & CStr(GetSeatsForType(tniA.Counter6))
 
             End Select
@@ -3544,7 +3544,7 @@ Partial Public Class WorkshopManager
             Dim sisA As CargoKind = CType(tniA.Counter5, CargoKind)
 
             tanA.AppendText = CStr(0)
-            tanA.AppendText = [Shared].Player.GetTownName(tniA.Counter3)
+            tanA.AppendText = [Shared].Player.GetRegionName(tniA.Counter3)
 
             If tniA.Flag1 = False Then
                 tanA.AppendText = CStr(tniA.Counter4) & "回"
@@ -3567,7 +3567,7 @@ Partial Public Class WorkshopManager
                     tanA.AppendText = "重量 " & CStr(GetMaterialWeight(tniA.Counter1)) & " / " & CStr([Shared].Turns.GetCapacity(niA.QuaternaryLevel) * niA.TertiaryLevel)
 
                 Case CargoKind.Passenger
-                    Dim pahC As ItemRecord = [Shared].Events.GetItem(tniA.Counter6)
+                    Dim pahC As ItemRecord = [Shared].Events.FindFaction(tniA.Counter6)
                     tanA.AppendText = pahC.Title & " 重量" & CStr(pahC.Value17) & " 席" & CStr(GetSeatsForType(tniA.Counter6))
 
             End Select
@@ -3590,7 +3590,7 @@ Partial Public Class WorkshopManager
 
             If qnfhB.Tally2 = num_ Then
 
-                Dim itemA As ItemRecord = [Shared].Events.GetItem(qnfhB.Tally3)
+                Dim itemA As ItemRecord = [Shared].Events.FindFaction(qnfhB.Tally3)
                 omaA += (itemA.Value17 * qnfhB.Tally4)
 
             End If
@@ -3705,7 +3705,7 @@ Partial Public Class WorkshopManager
     Public Function GetMaxSlots() As Integer
         '最大派遣可能数
 
-        Dim yaA As Integer = [Shared].Events.GetBaseDispatchLimit()
+        Dim yaA As Integer = [Shared].Events.ReadCounter9()
 
         Dim mitC As Collection = [Shared].Population.GetPlotsOfType(BuildingType.Lodge)
         For Each mamA As SkillBlock In mitC
@@ -3909,7 +3909,7 @@ Partial Public Class WorkshopManager
             If ibA.Flag = True OrElse ibA.Counter2 >= 0 Then
 
                 Dim ikeB As Boolean = True
-                Dim itmB As ItemRecord = [Shared].Events.GetItem(ibA.Counter1)
+                Dim itmB As ItemRecord = [Shared].Events.FindFaction(ibA.Counter1)
                 Dim unine As GoodsCategory = CType(itmB.Value19, GoodsCategory)
 
                 '条件
@@ -4023,7 +4023,7 @@ Partial Public Class WorkshopManager
 
             If ibA.Counter2 > 0 Then
                 '在庫があるなら
-                Dim itemB As ItemRecord = [Shared].Events.GetItem(ibA.Counter1)
+                Dim itemB As ItemRecord = [Shared].Events.FindFaction(ibA.Counter1)
                 If itemB.Value19 = CType(GoodsCategory.Pet, Integer) Then
                     Dim tanA As New FieldRow(20, False)
                     tanA.AppendText = CStr(0)
@@ -4130,7 +4130,7 @@ Partial Public Class WorkshopManager
 
         ihX.Counter1 = meketA
         contracts.Add(ihX, "ID" & CStr(ihX.Counter1))
-        [Shared].Player.UseOrders(1)
+        [Shared].Player.AddTourists(1)
 
     End Sub
 
@@ -4141,7 +4141,7 @@ Partial Public Class WorkshopManager
             Dim temp As SevenCounterSet = DirectCast(contracts(kosu_), SevenCounterSet)
             If temp.Counter4 = num_ Then
                 contracts.Remove(kosu_)
-                [Shared].Player.UseOrders(1)
+                [Shared].Player.AddTourists(1)
                 Exit For
             End If
         Next
@@ -4153,7 +4153,7 @@ Partial Public Class WorkshopManager
 
         Dim hegC As New Collection
 
-        Dim itC As Collection = [Shared].Events.GetLocations()
+        Dim itC As Collection = [Shared].Events.GetEvents()
 
         Dim houB As PlayerStatus = [Shared].Kingdom.FindPlotById(kei_)
 
@@ -4178,12 +4178,12 @@ Partial Public Class WorkshopManager
                   CStr(kei_), "", "", False, True)
         Else
             Dim kosuA As Integer = 1
-            Dim ite As ItemRecord = [Shared].Events.GetItem(nin)
+            Dim ite As ItemRecord = [Shared].Events.FindFaction(nin)
             Dim sheA As GoodsCategory = CType(ite.Value19, GoodsCategory)
             For Each episB As ElevenPartRecord In itC
 
-                If [Shared].Player.GetRelation(episB.Value1) >= 10 Then
-                    Dim hegA As Integer = [Shared].Player.DayCount + [Shared].Player.Turn + kei_
+                If [Shared].Player.GetCityScore(episB.Value1) >= 10 Then
+                    Dim hegA As Integer = [Shared].Player.Workers + [Shared].Player.TurnCount + kei_
                     Dim tem() As Integer = MiscTools.CreateRandomSelection(20, 1, 5, hegA)
 
                     Dim bairituA As Double = 0.6 + (tem(0) / 50)
@@ -4243,7 +4243,7 @@ Partial Public Class WorkshopManager
                             bairituA += 0.2
                     End Select
 
-                    Select Case [Shared].Player.GetRelation(episB.Value1)
+                    Select Case [Shared].Player.GetCityScore(episB.Value1)
                         Case Is < 20
                             bairituA -= 0.15
 
@@ -4342,11 +4342,11 @@ Partial Public Class WorkshopManager
         For Each temp As SevenCounterSet In contracts
             Dim tanA As New FieldRow(20, False)
 
-            Dim itemA As ItemRecord = [Shared].Events.GetItem(temp.Counter3)
+            Dim itemA As ItemRecord = [Shared].Events.FindFaction(temp.Counter3)
             tanA.AppendText = itemA.Title
             tanA.AppendText = [Shared].Kingdom.GetPlotAddress(temp.Counter4)
 
-            tanA.AppendText = [Shared].Player.GetTownName(temp.Counter2)
+            tanA.AppendText = [Shared].Player.GetRegionName(temp.Counter2)
             tanA.AppendText = CStr(temp.Counter6)
             tanA.AppendText = CStr(temp.Counter6 - temp.Counter7)
             tanA.AppendText = CStr(temp.Counter5)
@@ -4383,14 +4383,14 @@ Partial Public Class WorkshopManager
 
     Private Function GenerateQuests(ByVal ina As Collection) As Integer
         'クエスト
-        Dim hiV As Integer = [Shared].Player.DayCount + [Shared].Player.Turn
+        Dim hiV As Integer = [Shared].Player.Workers + [Shared].Player.TurnCount
         Dim actB() As Integer = MiscTools.CreateRandomSelection(10, 1, 10000, hiV)
 
         '対象になる品目の数
         Dim kosuZ As Integer = 0
         For Each ibA As FourCounterSet In stockRecords
 
-            Dim koyu As GoodsCategory = CType([Shared].Events.GetItem(ibA.Counter1).Value19, GoodsCategory)
+            Dim koyu As GoodsCategory = CType([Shared].Events.FindFaction(ibA.Counter1).Value19, GoodsCategory)
             If koyu <> GoodsCategory.Weapon AndAlso
                 koyu <> GoodsCategory.Armor Then
                 kosuZ += 1
@@ -4410,7 +4410,7 @@ Partial Public Class WorkshopManager
                 For Each ibA As FourCounterSet In stockRecords
 
                     If ibA.Flag = True Then
-                        Dim koyu2 As GoodsCategory = CType([Shared].Events.GetItem(ibA.Counter1).Value19, GoodsCategory)
+                        Dim koyu2 As GoodsCategory = CType([Shared].Events.FindFaction(ibA.Counter1).Value19, GoodsCategory)
                         If koyu2 <> GoodsCategory.Weapon AndAlso
                             koyu2 <> GoodsCategory.Armor Then
                             If kosu_j = tayoA Then
@@ -4445,7 +4445,7 @@ Partial Public Class WorkshopManager
                     Next kosu2
 
                     Dim questA As New SixTallySet("体験版　僕は王国行政官プラス")
-                    Dim itemA As ItemRecord = [Shared].Events.GetItem(nanamaA)
+                    Dim itemA As ItemRecord = [Shared].Events.FindFaction(nanamaA)
                     Dim syokuB As GoodsCategory = CType(itemA.Value19, GoodsCategory)
 
                     With questA
@@ -4469,19 +4469,19 @@ Partial Public Class WorkshopManager
                         Dim su_ As Integer = CInt(Fix(itemA.Value18 / itemA.Value3 * .Tally6))
                         Select Case su_
                             Case Is <= 100
-                                .Tally3 = [Shared].Events.GetMonthLength() * 2 - 1
+                                .Tally3 = [Shared].Events.ReadCounter1() * 2 - 1
 
                             Case Is <= 200
-                                .Tally3 = [Shared].Events.GetMonthLength() * 3 - 1
+                                .Tally3 = [Shared].Events.ReadCounter1() * 3 - 1
 
                             Case Is <= 400
-                                .Tally3 = [Shared].Events.GetMonthLength() * 4 - 1
+                                .Tally3 = [Shared].Events.ReadCounter1() * 4 - 1
 
                             Case Is <= 800
-                                .Tally3 = [Shared].Events.GetMonthLength() * 5 - 1
+                                .Tally3 = [Shared].Events.ReadCounter1() * 5 - 1
 
                             Case Else
-                                .Tally3 = [Shared].Events.GetMonthLength() * 6 - 1
+                                .Tally3 = [Shared].Events.ReadCounter1() * 6 - 1
 
                         End Select
 
@@ -4522,7 +4522,7 @@ Partial Public Class WorkshopManager
         Dim ary_ As New System.Collections.ArrayList
 
         For Each questA As SixTallySet In quests
-            Dim itemB As ItemRecord = [Shared].Events.GetItem(questA.Tally2)
+            Dim itemB As ItemRecord = [Shared].Events.FindFaction(questA.Tally2)
             Dim tanA As New FieldRow(20, False)
             tanA.AppendText = CStr(0)
             tanA.AppendText = itemB.Title
@@ -4587,7 +4587,7 @@ Partial Public Class WorkshopManager
                 '数は充分
                 RemoveStock(questA.Tally2, questA.Tally6)
                 '報酬
-                [Shared].Player.AddMoney(questA.Tally5)
+                [Shared].Player.AddFunds(questA.Tally5)
                 [Shared].Player.AddKingdomPoints(questA.Tally4)
                 SetCount(questA.Tally2, questA.Tally6)
 
@@ -4597,7 +4597,7 @@ Partial Public Class WorkshopManager
             questA = Nothing
 
             quests.Remove("ID" & CStr(i_))
-            [Shared].Player.UseOrders(1)
+            [Shared].Player.AddTourists(1)
 
         Catch ex As Exception
         End Try
@@ -4626,12 +4626,12 @@ Partial Public Class WorkshopManager
     Public Sub BuildItemDump()
         '均衡が保たれているか
 
-        Dim kanC As Collection = [Shared].Events.GetFoodTable()
+        Dim kanC As Collection = [Shared].Events.GetMaps()
 
         Dim strA As String = ""
         For Each ans As QuadRecord In kanC
 
-            Dim itmA As ItemRecord = [Shared].Events.GetItem(ans.Value1)
+            Dim itmA As ItemRecord = [Shared].Events.FindFaction(ans.Value1)
             strA = MiscTools.JoinWithNewLine(strA, "ID" & CStr(ans.Value1) & " " & itmA.Title & " Price = " & CStr(itmA.Value4) &
                 " Weight = " & CStr(itmA.Value17) & " Food = " & CStr(ans.Value4))
 
@@ -4645,11 +4645,11 @@ Partial Public Class WorkshopManager
         Dim p2 As New Collection
         Dim p3 As New Collection
 
-        Dim kanC As Collection = [Shared].Events.GetDrops()
+        Dim kanC As Collection = [Shared].Events.GetStages()
 
         For Each rec As QuadTally In kanC
 
-            Dim kanB As CharacterRecord = [Shared].Events.GetCharacter(rec.Value2)
+            Dim kanB As CharacterRecord = [Shared].Events.FindUnit(rec.Value2)
             GraphicsHelpers.AddOrIncrementCount(p2, rec.Value3, rec.Value4)
 
             If kanB.IsAlive = False Then
@@ -4660,13 +4660,13 @@ Partial Public Class WorkshopManager
 
         For Each item As FieldRow In p3
 
-            Dim itmA As ItemRecord = [Shared].Events.GetItem(CInt(item.GetText(0)))
+            Dim itmA As ItemRecord = [Shared].Events.FindFaction(CInt(item.GetText(0)))
 
         Next item
 
         For Each item As FieldRow In p2
 
-            Dim itmA As ItemRecord = [Shared].Events.GetItem(CInt(item.GetText(0)))
+            Dim itmA As ItemRecord = [Shared].Events.FindFaction(CInt(item.GetText(0)))
 
         Next item
     End Sub
@@ -4674,7 +4674,7 @@ Partial Public Class WorkshopManager
     Public Sub ExportRecipes()
         '品目 開発素材 数量を書き出す
 
-        Dim ibC As Collection = [Shared].Events.GetItems()
+        Dim ibC As Collection = [Shared].Events.GetResearches()
         Dim strA As String = ""
         Dim itmC As New Collection
 
@@ -4762,7 +4762,7 @@ Partial Public Class WorkshopManager
 
     Public Sub ComputeValueStats()
         '費用対効果
-        Dim kanC As Collection = [Shared].Events.GetItems()
+        Dim kanC As Collection = [Shared].Events.GetResearches()
 
         Dim minA As Integer = 0
         Dim maxA As Integer = 0
@@ -4793,7 +4793,7 @@ Partial Public Class WorkshopManager
     Public Sub RefreshAvailability()
         '開発済みなのに素材が足りない商品
         For Each ibA As FourCounterSet In stockRecords
-            If [Shared].Events.GetItem(ibA.Counter1).Value7 > 0 AndAlso
+            If [Shared].Events.FindFaction(ibA.Counter1).Value7 > 0 AndAlso
                 IsAvailable(ibA.Counter1) = True Then
                 '建材がいる
                 Dim strmC As Collection = GetDevelopmentMaterials(ibA.Counter1)

@@ -54,10 +54,10 @@ Public Class WorkshopPanel
 
         '既存のユニットのリストへのアドオン系・オフ系のセット
         For tj As Integer = 1 To (Me.Items.Count - 1)
-            Dim tl As Integer = [Shared].Stats.eyu(tj)
+            Dim tl As Integer = [Shared].Stats.FindUrgentId(tj)
             If tl > 0 Then
                 '0でない場合
-                Dim tr As SixCounterSet = [Shared].Stats.eyw(tl)
+                Dim tr As SixCounterSet = [Shared].Stats.GetUrgentOrder(tl)
                 Dim tm As SixCounterSet = Me.Items(tj)
                 tm.Counter1 = tr.Counter1
                 tm.Counter4 = tr.Counter4
@@ -142,10 +142,10 @@ Public Class WorkshopPanel
                 tr.Counter5 = teid
 
                 'problist登録
-                [Shared].Events.btx(sid)
+                [Shared].Events.FindFaction(sid)
                 ' Counter4 is the per-unit amount from ewi times the quantity: 30 per unit for 4
                 ' units gives 120.
-                tr.Counter4 = [Shared].Stats.ewi(sid) * tr.Counter5
+                tr.Counter4 = [Shared].Stats.GetBaseValue(sid) * tr.Counter5
                 Modified = True
 
                 Exit Do
@@ -166,9 +166,9 @@ Public Class WorkshopPanel
 
 
     Private Sub cv_SelectCommand() Handles MyBase.OkClicked
-        If [Shared].Player.eth() Then
+        If [Shared].Player.HasSpareOrders() Then
             'データ初期化
-            [Shared].Stats.eyq()
+            [Shared].Stats.ClearUrgent()
 
             'ここに実際の実行処理
             Dim pas As Integer = 1
@@ -177,7 +177,7 @@ Public Class WorkshopPanel
                 ' Stops at the first empty slot, so only the unbroken run from slot 1 is stored
                 ' after eyq.
                 If tlist.Counter2 > 0 Then
-                    [Shared].Stats.eys(tlist)
+                    [Shared].Stats.CopyUrgentOrder(tlist)
                 Else
                     Exit Do
                 End If
@@ -186,14 +186,14 @@ Public Class WorkshopPanel
             Loop While pas <= 10
 
             '命令書を消費してデータに反映
-            [Shared].Player.eqm(1)
+            [Shared].Player.AddTourists(1)
             Dismiss()
 
         Else
             '命令書がない場合の表示
             Me._choices.Clear()
             GraphicsHelpers.AddTextBlock(Me._choices, "命令書がありません", , , , 0, 0, , 20, StringAlignment.Near)
-            Me.ebs(Me._choices, False)
+            Me.ShowMessage(Me._choices, False)
         End If
 
     End Sub

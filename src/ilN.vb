@@ -14,9 +14,9 @@ Public Sub Start(ByVal Reserves() As Integer)
 	Me.List.Visible = False
 	Call ResetList()
 	Call pShowDetailList(0)
-	Dim clList As ArrayList = [Shared].Player.eue(Reserves)
+	Dim clList As ArrayList = [Shared].Player.GetAvailableDecrees(Reserves)
 	If clList.Count > 0 Then
-		Call ShowList(clList, [Shared].Texts.abq(Me._listTitle))
+		Call ShowList(clList, [Shared].Texts.GetColumnLayout(Me._listTitle))
 	Else
 		GraphicsHelpers.AddTextBlock(_messages, "選択できる条例がありません", -10000, "", "", Me.OriginX, Me.OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
 		Call pShowDetailList(0)
@@ -41,7 +41,7 @@ Private Sub Selected(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBa
 	Me._selectedId = 0
 	Me.OkButton.Enabled = False
 	If Me.List(Index) = True Then
-		Me._selectedId = CInt(Me.List.aio(Index, "ID"))
+		Me._selectedId = CInt(Me.List.GetCellByHeader(Index, "ID"))
 		Me.OkButton.Enabled = True
 	End If
 End Sub

@@ -16,7 +16,7 @@ Private Sub pShowDetailList(Optional ByVal TradeID As Integer = 0)
 	Dim category As LabelTables.GoodsCategory
 	Dim materialId As Integer = 0, materialCount As Integer = 0
 	If TradeID > 0 Then
-		goods = [Shared].Events.btx(TradeID)
+		goods = [Shared].Events.FindFaction(TradeID)
 		category = CType(goods.Value19, LabelTables.GoodsCategory)
 		Dim row As Integer = 0
 		Dim px As Integer = 480
@@ -28,8 +28,8 @@ Private Sub pShowDetailList(Optional ByVal TradeID As Integer = 0)
 		' Only materials that exz reports are drawn, and row advances only for those, so the lines
 		' pack down from y = 500 without gaps.
 		For i As Integer = 1 To 5
-			If [Shared].Stats.exz(TradeID, i, materialId, materialCount) Then
-				Dim line As String = "原料" & CStr(i) & " " & [Shared].Stats.exw(materialId) & " " & CStr(materialCount) & "個 値段 " & CStr([Shared].Stats.exx(materialId)) & " 売却数 " & CStr([Shared].Stats.eyn(materialId))
+			If [Shared].Stats.TryGetIngredient(TradeID, i, materialId, materialCount) Then
+				Dim line As String = "原料" & CStr(i) & " " & [Shared].Stats.GetItemName(materialId) & " " & CStr(materialCount) & "個 値段 " & CStr([Shared].Stats.GetItemPrice(materialId)) & " 売却数 " & CStr([Shared].Stats.GetCount(materialId))
 				MiscTools.DrawTextWithOutline(g, line, UiFonts.UiFont14, 0, 550, 500 + row * 20, 400, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
 				row += 1
 			End If
@@ -37,10 +37,10 @@ Private Sub pShowDetailList(Optional ByVal TradeID As Integer = 0)
 		Dim info As String = ""
 		Select Case category
 			Case LabelTables.GoodsCategory.Weapon
-				Dim stat As QuadStatRecord = [Shared].Events.bun(goods.Id)
+				Dim stat As QuadStatRecord = [Shared].Events.FindEquipment(goods.Id)
 				info = "威力" & CStr(stat.Value2) & " 距離" & CStr(stat.Value3) & " 弾" & CStr(stat.Value4)
 			Case LabelTables.GoodsCategory.Vehicle
-				info = "席" & CStr([Shared].Stats.ezs(goods.Id))
+				info = "席" & CStr([Shared].Stats.GetSeatsForType(goods.Id))
 		End Select
 		' The stats line goes on the row after the last material, e.g. y = 560 after three
 		' materials. Categories other than Weapon and Vehicle get no stats line.
@@ -65,14 +65,14 @@ Public Sub Start(ByVal nA As Collection)
 	Dim clList As New ArrayList
 	Select Case Me._mode
 		Case ProductionMode.Food
-			clList = [Shared].Stats.eyf(nA)
+			clList = [Shared].Stats.GetCraftableItems(nA)
 		Case ProductionMode.Workshop
-			clList = [Shared].Stats.eye(nA)
+			clList = [Shared].Stats.GetPurchaseList(nA)
 		Case Else
 			'なし
 	End Select
 	If clList.Count > 0 Then
-		Call ShowList(clList, [Shared].Texts.abq(Me._listTitle))
+		Call ShowList(clList, [Shared].Texts.GetColumnLayout(Me._listTitle))
 	Else
 		GraphicsHelpers.AddTextBlock(_messages, "生産できる商品がありません", -10000, "", "", Me.OriginX, Me.OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
 		Call pShowDetailList(0)
@@ -125,7 +125,7 @@ Private Sub pShowDetail() Handles MyBase.Activated
 	Call pShowDetailList(Me._selectedId)
 End Sub
 Private Sub pShowRowDetail(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBase.RowSelected
-	Dim nb As Integer = CInt(Me.List.aio(Index, "ID"))
+	Dim nb As Integer = CInt(Me.List.GetCellByHeader(Index, "ID"))
 	Call pShowDetailList(nb)
 End Sub
 Private Sub pSelectRow(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBase.CellHovered
@@ -134,7 +134,7 @@ Private Sub pSelectRow(ByVal Index As Integer, ByVal tag2 As Integer) Handles My
 	Me._selectedId = 0
 	Me.OkButton.Enabled = False
 	If Me.List(Index) = True Then
-		Me._selectedId = CInt(Me.List.aio(Index, "ID"))
+		Me._selectedId = CInt(Me.List.GetCellByHeader(Index, "ID"))
 		Me.OkButton.Enabled = True
 	End If
 End Sub

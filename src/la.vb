@@ -142,13 +142,13 @@ Private Sub pClickMove2(ByVal Index As Integer, Optional ByVal ShowMessage As Bo
 		Else
 			If ShowMessage Then
 				GraphicsHelpers.AddTextBlock(_choices, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-				Call ebs(_choices, False, "はい")
+				Call MyBase.ShowMessage(_choices, False, "はい")
 			End If
 		End If
 	Else
 		If ShowMessage Then
 			GraphicsHelpers.AddTextBlock(_choices, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-			Call ebs(_choices, False, "はい")
+			Call MyBase.ShowMessage(_choices, False, "はい")
 		End If
 	End If
 End Sub
@@ -172,13 +172,13 @@ Private Sub pClickDown2(ByVal Index As Integer, Optional ByVal ShowMessage As Bo
 		Else
 			If ShowMessage Then
 				GraphicsHelpers.AddTextBlock(_choices, "空欄とは入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-				Call ebs(_choices, False, "はい")
+				Call MyBase.ShowMessage(_choices, False, "はい")
 			End If
 		End If
 	Else
 		If ShowMessage Then
 			GraphicsHelpers.AddTextBlock(_choices, "入れ替えできません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-			Call ebs(_choices, False, "はい")
+			Call MyBase.ShowMessage(_choices, False, "はい")
 		End If
 	End If
 End Sub
@@ -191,7 +191,7 @@ Private Sub pClickDel(ByVal Index As Object)
 		Dim Text As String = CStr(idx) & "を削除しますか(生産中の場合は破棄します)"
 		GraphicsHelpers.AddTextBlock(_choices, Text, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
 		' Only an OK result deletes; any other answer leaves the slot as it was.
-		If ebs(_choices, True, "はい") = DialogResult.OK Then
+		If ShowMessage(_choices, True, "はい") = DialogResult.OK Then
 			With Me.Items(idx)
 				.Counter4 = 0
 				.Counter5 = 0
@@ -211,7 +211,7 @@ Private Sub pClickDel(ByVal Index As Object)
 		End If
 	Else
 		GraphicsHelpers.AddTextBlock(_choices, "空欄は削除できません", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
-		Call ebs(_choices, False, "はい")
+		Call ShowMessage(_choices, False, "はい")
 	End If
 End Sub
 '----------------------------------------------------------------------
@@ -236,7 +236,7 @@ Private Sub pRegister(ByVal sender As Object, ByVal e As System.EventArgs) Handl
 		For i% = 0 To Me.Items.Count - 1
 			With Me.Items(i%)
 				If .Counter2 > 0 Then
-					Dim goods As ItemRecord = [Shared].Events.btx(.Counter2)
+					Dim goods As ItemRecord = [Shared].Events.FindFaction(.Counter2)
 					GraphicsHelpers.AddOrIncrementCount(clReserve, .Counter2, goods.Value3 * .Counter5)
 				End If
 			End With
@@ -244,7 +244,7 @@ Private Sub pRegister(ByVal sender As Object, ByVal e As System.EventArgs) Handl
 		RaiseEvent ReservationRequested(clReserve)
 	Else
 		Dim Text As String = "予約数がいっぱいです"
-		Call ebs(Text, False, "はい", False)
+		Call ShowMessage(Text, False, "はい", False)
 	End If
 End Sub
 

@@ -52,6 +52,17 @@ Public Class FileHelper
         Call fs.Close()
         Return bs
     End Function
+    ''' <summary>
+    ''' Writes data as the whole file, replacing any old one. The folder that holds it is created
+    ''' first when missing (the Save folder beside the program).
+    ''' </summary>
+    Public Sub WriteAll(ByVal path As String, ByVal data() As Byte)
+        Dim cut As Integer = path.LastIndexOfAny(New Char() {"\"c, "/"c})
+        If cut > 0 Then CreateDirectory(path.Substring(0, cut))
+        Using fs As New FileStream(path, FileMode.Create, FileAccess.Write)
+            Call fs.Write(data, 0, data.Length)
+        End Using
+    End Sub
     Public Function ReadAllBytes(ByVal path As String) As Byte()
         Dim fs As New FileStream(path, FileMode.Open, FileAccess.Read)
         ' An empty file gives an empty array.
