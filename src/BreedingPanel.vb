@@ -25,7 +25,7 @@ Partial Public Class BreedingPanel
         Call DrawHorses()
 
         '牡馬リスト作成
-        Dim ga As ArrayList = [Shared].Turns.fgt(1)
+        Dim ga As ArrayList = [Shared].Turns.ListHorsesBySex(1)
         ' With no stallions, a notice takes the list's place at the same position. Mares are
         ' handled the same way below.
         If ga.Count > 0 Then
@@ -36,7 +36,7 @@ Partial Public Class BreedingPanel
         End If
 
         '牝馬リスト作成
-        Dim gb As ArrayList = [Shared].Turns.fgt(2)
+        Dim gb As ArrayList = [Shared].Turns.ListHorsesBySex(2)
         If gb.Count > 0 Then
             ShowSecondList(gb, [Shared].Texts.GetColumnLayout("交配リスト"))
         Else
@@ -77,7 +77,7 @@ Partial Public Class BreedingPanel
 
     Private Sub cv_SelectGrid() Handles MyBase.OkClicked
         'システムにデータを送る
-        [Shared].Turns.fgm(Me.stallionId, Me.mareId)
+        [Shared].Turns.Breed(Me.stallionId, Me.mareId)
 
         ' 交配はコマンドを消費します
         Dismiss()

@@ -154,7 +154,7 @@ Public Class CityPopulation
             Dim citizen As QuadCounter = CType(Me.citizenList(i), QuadCounter)
             If citizen.ValueC = 0 Then
                 Dim jid As LabelTables.Occupation = CType(citizen.ValueB, LabelTables.Occupation)
-                Dim joif As Integer = [Shared].Population.FindHousing(jid)
+                Dim joif As Integer = [Shared].Population.FindOverCapacityBuilding(jid)
                 If joif > 0 Then
                     citizen.ValueC = joif
                 Else
@@ -283,18 +283,18 @@ Public Class CityPopulation
 
                         If [Shared].Player.HasDecree(LabelTables.CityPolicy.NobleFavor) Then revadd += 10
 
-                        Dim jff As Integer = [Shared].Population.CountDistricts(LabelTables.DistrictZone.Slum)
+                        Dim jff As Integer = [Shared].Population.CountPolicy(LabelTables.DistrictZone.Slum)
                         revbad += jff * 5
 
                         Dim ilw As Integer = 0
                         Dim ilag() As Integer = {0, 3, 7, 14, 26}
-                        ilw = [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Prison)
+                        ilw = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Prison)
                         revbad += ilag(ilw)
-                        ilw = [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Tannery)
+                        ilw = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Tannery)
                         revbad += ilag(ilw)
-                        ilw = [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Cemetery)
+                        ilw = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Cemetery)
                         revbad += ilag(ilw)
-                        ilw = [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Slaughterhouse)
+                        ilw = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Slaughterhouse)
                         revbad += ilag(ilw)
 
                         revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.NobleSupportUp)
@@ -330,7 +330,7 @@ Public Class CityPopulation
 
                 If [Shared].Player.HasDecree(LabelTables.CityPolicy.Curfew) Then revadd -= 3
 
-                If [Shared].Player.HasDecree(LabelTables.CityPolicy.ChurchSupport) Then revadd += [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Church) * 2
+                If [Shared].Player.HasDecree(LabelTables.CityPolicy.ChurchSupport) Then revadd += [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Church) * 2
                 If [Shared].Player.HasDecree(LabelTables.CityPolicy.MartialLaw) Then revadd -= 6
 
                 If Me.GetRemainingBonusTurns(id) > 0 Then
@@ -338,13 +338,13 @@ Public Class CityPopulation
                 End If
 
                 revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.CitizenSupportUp)
-                If [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Church) > 0 Then
+                If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Church) > 0 Then
                     revbad += 2
                 End If
                 revbad += [Shared].Kingdom.SumBonusByKind(id)
 
                 Dim lvl100count As Integer = 0
-                lvl100count = [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Park)
+                lvl100count = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Park)
                 revbad -= lvl100count * 4
 
                 Dim heyaka As Integer = [Shared].Player.Discontent
@@ -529,7 +529,7 @@ Public Class CityPopulation
     End Function
     Public Function AddCitizenOfType(ByVal job As LabelTables.Occupation) As Integer
         AddCitizenOfType = 0
-        Dim settlernum As Integer = [Shared].Population.FindHousing(job)
+        Dim settlernum As Integer = [Shared].Population.FindOverCapacityBuilding(job)
         Dim jiinnum As Integer = 0
         Select Case job
             Case LabelTables.Occupation.Merchant, LabelTables.Occupation.Craftsman

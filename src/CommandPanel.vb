@@ -71,9 +71,9 @@ Public Class CommandPanel
                     Select Case fCommandNames(i)
                         Case "交配2　牝馬選択"
                             ' Mares use PairCount(2) and stallions use PairCount(1).
-                            MiscTools.DrawTextWithOutline(g, "交配可能牝馬" & [Shared].Turns.PairCount(2) & "頭", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                            MiscTools.DrawTextWithOutline(g, "交配可能牝馬" & [Shared].Turns.CountHorsesBySex(2) & "頭", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         Case "交配2　牡馬選択"
-                            MiscTools.DrawTextWithOutline(g, "交配可能牡馬" & [Shared].Turns.PairCount(1) & "頭", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                            MiscTools.DrawTextWithOutline(g, "交配可能牡馬" & [Shared].Turns.CountHorsesBySex(1) & "頭", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         Case "商品売却"
                             MiscTools.DrawTextWithOutline(g, "交易路" & [Shared].Stats.ContractCount(LabelTables.CargoKind.Goods) & "本", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         Case "観光客運搬"
@@ -152,7 +152,7 @@ Public Class CommandPanel
                     ' A non-empty list from PairTextList is shown as a dialog instead of opening
                     ' the breeding screen. Only an empty list lets breeding proceed. Commands 4
                     ' and 5 follow the same rule.
-                    _choices = [Shared].Turns.PairTextList()
+                    _choices = [Shared].Turns.GetWarnings()
                     If _choices.Count = 0 Then
                         fMating.ShowBreedingScreen()
                     Else
@@ -160,7 +160,7 @@ Public Class CommandPanel
                     End If
                 Case 4
                     _choices.Clear()
-                    _choices = [Shared].Turns.PairTextList()
+                    _choices = [Shared].Turns.GetWarnings()
                     If _choices.Count = 0 Then
                         fHorseRating.Open(BreedingPanel2.BreedingMode.Female)
                     Else
@@ -168,7 +168,7 @@ Public Class CommandPanel
                     End If
                 Case 5
                     _choices.Clear()
-                    _choices = [Shared].Turns.PairTextList()
+                    _choices = [Shared].Turns.GetWarnings()
                     If _choices.Count = 0 Then
                         fHorseRating.Open(BreedingPanel2.BreedingMode.Male)
                     Else

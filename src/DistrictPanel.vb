@@ -158,7 +158,7 @@ Public Class DistrictPanel
                 If [Shared].Population.TryGetTechRequirement(selectedId, kpid, value) Then
                     ' Owning fewer than value of item kpid is allowed but doubles the development
                     ' time, so the player must confirm first. Cancel returns before ResearchTech
-                    ' or eqm run.
+                    ' or AddTourists run.
                     If [Shared].Stats.GetStock(kpid) < value Then
                         '消費アイテムを持ってない場合の表示
                         Me._choices.Clear()

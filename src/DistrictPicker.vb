@@ -27,7 +27,7 @@ Partial Public Class DistrictPicker
         subRefSentakSelect(0)
 
         ' No message is drawn for an empty district list, unlike the other pickers.
-        ShowList([Shared].Population.getList_区画リスト(), [Shared].Texts.GetColumnLayout("区画リスト"))
+        ShowList([Shared].Population.BuildImprovementList(), [Shared].Texts.GetColumnLayout("区画リスト"))
     End Sub
 
     Public Sub New(ByVal pic対象ピクチャボックス As PictureBox)

@@ -219,13 +219,26 @@ Partial Public Class HorseRanch
     Public Function IsFull() As Boolean
         Dim ret As Boolean = False
 
-        ' This is True while the living count does not exceed capacity, which is the opposite
-        ' of IsOverCapacity. With capacity 6, 6 living gives True and 7 living gives False.
-        If GetCapacity() > CountLiving() - 1 Then
+        ' True once the living count has reached capacity, so no more horses fit. With capacity
+        ' 6, 5 living gives False and 6 living gives True.
+        If CountLiving() > GetCapacity() - 1 Then
             ret = True
         End If
 
         Return ret
+    End Function
+
+    ''' <summary>
+    ''' 馬車馬を登録し、まだ使われていない番号(今ある最大の番号+1)を付けて返す
+    ''' </summary>
+    Private Function AddHorse(svc As ControllerSettings) As Integer
+        Dim newId As Integer = 1
+        For Each sv As ControllerSettings In horses
+            If sv.PrimaryLevel >= newId Then newId = sv.PrimaryLevel + 1
+        Next sv
+        svc.PrimaryLevel = newId
+        horses.Add(svc, "ID" & newId)
+        Return newId
     End Function
 
     ''' <summary>
@@ -1042,7 +1055,7 @@ Partial Public Class HorseRanch
 
         ' HorseAppraisal gates detail: above 0 shows trait marks, growth and the pregnancy
         ' countdown, and above 1 also shows the maturity countdown and generation.
-        Dim mutMin As Integer = [Shared].Player(RewardKind.HorseAppraisal)
+        Dim mutMin As Integer = [Shared].Player(LabelTables.RewardKind.HorseAppraisal)
         For Each sv As ControllerSettings In horses
             Dim flag As Boolean = False
 
@@ -1271,7 +1284,7 @@ Partial Public Class HorseRanch
                     ' The generation column is only added when opt > 0, so the index of every
                     ' later column depends on opt.
                     If opt > 0 Then
-                        If [Shared].Player(RewardKind.HorseAppraisal) > 1 Then
+                        If [Shared].Player(LabelTables.RewardKind.HorseAppraisal) > 1 Then
                             row.AppendText = svp.Level7
                         Else
                             row.AppendText = "不明"
@@ -1354,7 +1367,7 @@ Partial Public Class HorseRanch
                         row.AppendText = GetTraitMarks(.PrimaryLevel, 2)
                         row.AppendText = GetTraitMarks(.PrimaryLevel, 3)
 
-                        If [Shared].Player(RewardKind.HorseAppraisal) > 1 Then
+                        If [Shared].Player(LabelTables.RewardKind.HorseAppraisal) > 1 Then
                             row.AppendText = .Level7
                         Else
                             row.AppendText = "不明"
@@ -1399,7 +1412,7 @@ Partial Public Class HorseRanch
         Try
             ' Each of the five flags in group id (1 = D flags, 2 = B, 3 = C) becomes "o" or
             ' "-". Any other id gives "-----".
-            If [Shared].Player(RewardKind.HorseAppraisal) > 0 Then
+            If [Shared].Player(LabelTables.RewardKind.HorseAppraisal) > 0 Then
                 Dim svc As ControllerSettings = FindHorse(idp)
                 Dim marks(4) As Boolean
 
@@ -1445,7 +1458,7 @@ Partial Public Class HorseRanch
     Private Function GetGrowthLabel(idp As Integer) As String
         GetGrowthLabel = ""
 
-        If [Shared].Player(RewardKind.HorseAppraisal) > 0 Then
+        If [Shared].Player(LabelTables.RewardKind.HorseAppraisal) > 0 Then
             ' The labels follow the Level9 grade from 1 (slowest) to 5. Values outside 1 to 5
             ' give an empty string.
             Select Case idp
@@ -1505,7 +1518,7 @@ Partial Public Class HorseRanch
     Public Function GetCapacity() As Integer
         Dim ret As Integer = [Shared].Events.ReadCounter7()
 
-        Dim twk As Collection = [Shared].Population.GetBuildings(BuildingType.Stable)
+        Dim twk As Collection = [Shared].Population.GetBuildingsOfType(LabelTables.BuildingType.Stable)
         For Each sgs As SkillBlock In twk
             Dim lv As Integer = sgs.Slot5
             Dim flag As Boolean = True

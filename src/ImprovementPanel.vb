@@ -108,7 +108,7 @@ Public Class ImprovementPanel
 
     ''' <summary>
     ''' Only the clicked row decides. SelectType stays nonzero only if that row is checked and its
-    ''' BuildCost is at most ImprovementPoints; otherwise it is 0 and OK is disabled.
+    ''' BuildCost is at most Player.Materials; otherwise it is 0 and OK is disabled.
     ''' </summary>
     Private Sub clickRow2(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.CellHovered
         '選択した、し低いを押せるか、決定

@@ -689,7 +689,7 @@ Public Class KingdomState
     Public Sub AdvanceTurn(ByRef messages As Collection)
         turnCountCounter.Increment(1)
         touristsCounter.SetValue(0)
-        If [Shared].Population.IsTouristSeason() Then
+        If [Shared].Population.HasUnfinishedBuildings() Then
             touristsCounter.Increment(1)
         End If
 
@@ -831,7 +831,7 @@ Public Class KingdomState
         End If
 
         '保管数を超えた分の売却
-        Dim foodCapacity As Integer = [Shared].Population.GetFoodCapacity()
+        Dim foodCapacity As Integer = [Shared].Population.GetTier1Cost()
         If Food > foodCapacity Then
             Dim surplusFood As Integer = Food - foodCapacity
             Food = foodCapacity
@@ -839,7 +839,7 @@ Public Class KingdomState
             [Shared].AddTextEntry(messages, "surplusfood", surplusFood, "保管数を超えた食料" & CStr(surplusFood) & "を売却しました(金+" & CStr(surplusFood * 2) & ")", False, 0, "ffffff")
         End If
 
-        Dim materialCapacity As Integer = [Shared].Population.GetMaterialCapacity()
+        Dim materialCapacity As Integer = [Shared].Population.GetTier2Cost()
         If Materials > materialCapacity Then
             Dim surplusMaterials As Integer = Materials - materialCapacity
             Materials = materialCapacity
@@ -860,26 +860,26 @@ Public Class KingdomState
 
     '毎ターンの維持費
     Public Function GetUpkeepCost() As Integer
-        Dim cost As Integer = [Shared].Military.GetReserved() + [Shared].Kingdom.GetTotalTransportCost() + GetDecreeCostTotal() + [Shared].Satisfaction.GetUpkeep() + [Shared].Turns.GetUpkeep() + [Shared].Stats.GetUpkeepCost()
+        Dim cost As Integer = [Shared].Military.GetReserved() + [Shared].Kingdom.GetTotalTransportCost() + GetDecreeCostTotal() + [Shared].Satisfaction.GetUpkeep() + [Shared].Turns.GetTotalValue() + [Shared].Stats.GetUpkeepCost()
         Return cost
     End Function
 
     '季節の維持費
     Public Function GetBaseUpkeep() As Integer
-        Dim cost As Integer = [Shared].Population.GetSeasonalUpkeep() + [Shared].Kingdom.GetTotalUpkeep()
+        Dim cost As Integer = [Shared].Population.TotalBuildingValue() + [Shared].Kingdom.GetTotalUpkeep()
         Return cost
     End Function
 
     '各都市の生産
     Public Sub SpawnVisitors(ByRef results As Collection, ByRef counts As Collection)
         Dim cityList As Collection = [Shared].Events.GetEvents()
-        Dim bonusLevel As Integer = [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Workshop)
+        Dim bonusLevel As Integer = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Workshop)
         For Each city As ElevenPartRecord In cityList
             With city
                 Dim attempts As Integer = .Value2 \ 100
                 Dim chance As Integer = 4
                 chance = CInt(chance + Math.Ceiling(Math.Sqrt(GetCityScore(.Value1)) * 1))
-                chance += ([Shared].Population.ProductionBonus - .Value3 * 4)
+                chance += ([Shared].Population.Points - .Value3 * 4)
                 Select Case CType(city.Value6, LabelTables.ClassTier)
                     Case LabelTables.ClassTier.High
                         chance -= 10
@@ -947,7 +947,7 @@ Public Class KingdomState
             CStr([Shared].Satisfaction.GetOccupationCount(LabelTables.Occupation.Artisan)),
             CStr([Shared].Satisfaction.GetOccupationCount(LabelTables.Occupation.Farmer)),
             CStr(Funds),
-            CStr([Shared].Population.GetDistrictCount()),
+            CStr([Shared].Population.CountResearched()),
             CStr(Food),
             CStr(Materials),
             versionInfo.FormatElapsed(DateDiff(DateInterval.Second, startTime, Now)),
@@ -1458,23 +1458,23 @@ Public Class KingdomState
             Case LabelTables.CityPolicy.NeighborhoodWatch
                 cost = [Shared].Population.CountBuildingsOfType(LabelTables.BuildingType.Housing, True) * 10
             Case LabelTables.CityPolicy.TourismPromotion
-                cost = [Shared].Population.CountBuildingsInCategory(LabelTables.BuildingCategory.Tourism) * 10
+                cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Tourism) * 10
             Case LabelTables.CityPolicy.FreeMarket
                 cost = 100
             Case LabelTables.CityPolicy.Patrol
-                cost = [Shared].Population.GetDistrictCount() * 15
+                cost = [Shared].Population.CountResearched() * 15
             Case LabelTables.CityPolicy.CraftSupport
-                cost = [Shared].Population.GetBuildingTotal() * 5
+                cost = [Shared].Population.CountActiveBuildings() * 5
             Case LabelTables.CityPolicy.NobleFavor
-                cost = [Shared].Population.CountDistrictsInZone(LabelTables.DistrictZone.Noble) * 500
+                cost = [Shared].Population.CountPolicy(LabelTables.DistrictZone.Noble) * 500
             Case LabelTables.CityPolicy.ResourceSurvey
                 cost = [Shared].Kingdom.CountWorkedPlots() * 2
             Case LabelTables.CityPolicy.GamblingBan
                 cost = [Shared].Satisfaction.GetTotalResidents() * 2
             Case LabelTables.CityPolicy.CommercePromotion
-                cost = [Shared].Population.CountBuildingsInCategory(LabelTables.BuildingCategory.Commerce) * 10
+                cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Commerce) * 10
             Case LabelTables.CityPolicy.IndustryPromotion
-                cost = [Shared].Population.CountBuildingsInCategory(LabelTables.BuildingCategory.Industry) * 10
+                cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Industry) * 10
             Case LabelTables.CityPolicy.FarmSupport
                 cost = [Shared].Kingdom.CountWorkedPlots() * 2
             Case LabelTables.CityPolicy.Foraging
@@ -1484,17 +1484,17 @@ Public Class KingdomState
             Case LabelTables.CityPolicy.MonsterHunt
                 cost = [Shared].Kingdom.GetUnfinishedValue()
             Case LabelTables.CityPolicy.GrandFestival
-                cost = CInt(Math.Pow([Shared].Population.GetDistrictCount(), 2) * 20)
+                cost = CInt(Math.Pow([Shared].Population.CountResearched(), 2) * 20)
             Case LabelTables.CityPolicy.ConstructionRush
-                cost = [Shared].Population.GetConstructionCount() * 30
+                cost = [Shared].Population.CountUpgrading() * 30
             Case LabelTables.CityPolicy.HerbicideSpray
                 cost = ([Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Farm) + [Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Ranch) + [Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Orchard)) * 4
             Case LabelTables.CityPolicy.MineSafety
                 cost = [Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Mine) * 4
             Case LabelTables.CityPolicy.Curfew
-                cost = [Shared].Population.GetDistrictCount() * 20
+                cost = [Shared].Population.CountResearched() * 20
             Case LabelTables.CityPolicy.CityGuard
-                cost = CInt(Math.Pow([Shared].Population.GetDistrictCount(), 2) * 40)
+                cost = CInt(Math.Pow([Shared].Population.CountResearched(), 2) * 40)
         End Select
         Return cost
     End Function
@@ -1556,7 +1556,7 @@ Public Class KingdomState
         Dim available As Boolean = True
         Select Case policy
             Case LabelTables.CityPolicy.NobleFavor
-                If [Shared].Population.CountDistrictsInZone(LabelTables.DistrictZone.Noble) = 0 Then
+                If [Shared].Population.CountPolicy(LabelTables.DistrictZone.Noble) = 0 Then
                     available = False
                 End If
             Case LabelTables.CityPolicy.GamblingBan
@@ -1564,15 +1564,15 @@ Public Class KingdomState
                     available = False
                 End If
             Case LabelTables.CityPolicy.GrandFestival
-                If [Shared].Population.GetDistrictCount() = 1 Then
+                If [Shared].Population.CountResearched() = 1 Then
                     available = False
                 End If
             Case LabelTables.CityPolicy.Healthcare
-                If [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Hospital) < 1 Then
+                If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Hospital) < 1 Then
                     available = False
                 End If
             Case LabelTables.CityPolicy.CityGuard
-                If [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Guardhouse) < 3 Then
+                If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Guardhouse) < 3 Then
                     available = False
                 End If
         End Select
@@ -2155,7 +2155,7 @@ Public Class KingdomState
                             reached = True
                         End If
                     Case "貴族施設制限"
-                        If [Shared].Population.GetTourismValue() >= 5 Then
+                        If [Shared].Population.Points >= 5 Then
                             reached = True
                         End If
                     Case "工房制限"
@@ -2192,7 +2192,7 @@ Public Class KingdomState
                             reached = True
                         End If
                     Case "地区"
-                        If [Shared].Population.GetCityBuildingCount() > 3 Then
+                        If [Shared].Population.CountActiveBuildings() > 3 Then
                             reached = True
                         End If
                     Case "タイル探索完了"

@@ -42,7 +42,7 @@ Public Class MapScreen
     Private WithEvents fContract As ContractPanel
     Private catchOptionLabels(3) As LabelBox
     ''' <summary>
-    ''' These names are indexed by the policy value from blj and by the choice list in
+    ''' These names are indexed by the policy value from GetMemberKind and by the choice list in
     ''' SelectCapturePolicy, so their order defines the stored values 0 to 2.
     ''' </summary>
     Private capturePolicyNames() As String = {"厩舎に運ぶ", "空いてたら運ぶ", "厩舎に運ばない"}
@@ -132,7 +132,7 @@ Public Class MapScreen
             Dim map2 As CharacterRecord = [Shared].Events.FindUnit([Shared].Kingdom.CurrentMapId)
             ' The terrain image is cropped to the size of Disp, not scaled.
             gr.DrawImage([Shared].Images.Get([Shared].Catalog.GetTerrainLabel(map2.Speed)), 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
-            Dim isc1 As Integer = [Shared].Population.egr(LabelTables.BuildingType.Workshop)
+            Dim isc1 As Integer = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Workshop)
             Dim sand1 As Integer = 0
             Dim sand2 As Integer = 0
             [Shared].Kingdom.GetLevelRange(sand1, sand2)
@@ -172,7 +172,7 @@ Public Class MapScreen
                         ' below 100.
                         If taipu.Value1 = 7 AndAlso .Stat04 >= 20 Then
                             gr.DrawImage([Shared].Images.Get("枠空欄"), tilePositions(ctlcnt).X + 0, tilePositions(ctlcnt).Y + 0, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                            ' This is the same bli lookup on Stat16/Stat15 that ExploreDungeon and
+                            ' This is the same FindMemberId lookup on Stat16/Stat15 that ExploreDungeon and
                             ' the capture policy action use.
                             Dim dungeonId As Integer = [Shared].Military.FindMemberId(.Stat02, .Stat16, .Stat15)
                             If dungeonId > 0 Then
@@ -187,7 +187,7 @@ Public Class MapScreen
                                 MiscTools.DrawTextWithOutline(gr, [Shared].Military.GetMemberRank(monster.Value1), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 20, tilePositions(ctlcnt).Y + 76, 60, 25, Color.SlateBlue, Color.Yellow, StringAlignment.Near, StringAlignment.Near)
                                 MiscTools.DrawTextWithOutline(gr, [Shared].Military.GetMemberInjury(dungeonId), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, 50, 50, Color.LimeGreen, Color.White, StringAlignment.Near, StringAlignment.Far)
                                 MiscTools.DrawTextWithOutline(gr, [Shared].Military.GetMemberLimit(dungeonId), UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 3, 50, 50, Color.OrangeRed, Color.White, StringAlignment.Near, StringAlignment.Near)
-                                ' blj must return 0, 1 or 2, because the value indexes
+                                ' GetMemberKind must return 0, 1 or 2, because the value indexes
                                 ' capturePolicyNames directly.
                                 MiscTools.DrawTextWithOutline(gr, "方針:" & capturePolicyNames([Shared].Military.GetMemberKind(dungeonId)), UiFonts.UiFont9, 2, tilePositions(ctlcnt).X + 3, tilePositions(ctlcnt).Y + 20, 127, 20, Color.Black, Color.YellowGreen, StringAlignment.Far, StringAlignment.Far)
                             End If
@@ -1112,7 +1112,7 @@ Public Class MapScreen
         Dim fuyana As MapScreen2.EncounterMode = MapScreen2.EncounterMode.Field
         Dim rrr As Integer = 0
         ' For field exploration, rrr is the current area and sand1 comes from GetRemainingCapacity. For a dungeon,
-        ' rrr is the dungeon id at the tile's Stat16/Stat15, sand1 comes from bla, and the place
+        ' rrr is the dungeon id at the tile's Stat16/Stat15, sand1 comes from GetMemberRank, and the place
         ' name becomes "迷宮".
         If nana = False Then
             rrr = [Shared].Kingdom.CurrentMapId
@@ -1141,7 +1141,7 @@ Public Class MapScreen
             End If
 
             ginza.IncrementChannel16(kainou.Field5)
-            ' The cap is the same bjr plus CarryCapacity sum the unit tip shows after Channel16,
+            ' The cap is the same GetUnitCapacity plus CarryCapacity sum the unit tip shows after Channel16,
             ' so collected resources never exceed the displayed limit.
             If [Shared].Military.GetUnitCapacity(ginza.Channel1) + [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.Strength) < ginza.Channel16 Then ginza.Channel16 = [Shared].Military.GetUnitCapacity(ginza.Channel1) + [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.Strength)
 
@@ -1154,7 +1154,7 @@ Public Class MapScreen
 
             ginza.DecrementChannel4([Shared].Military.CalcSkillPower(tt, map.Stat07, map.Stat17, map.Stat02))
             ' The EncounterReduction trait is multiplied by the repeat count. It is applied to the
-            ' area through AddPlotProgress or to the dungeon through blb, matching what rrr holds.
+            ' area through AddPlotProgress or to the dungeon through SetMemberRank, matching what rrr holds.
             Dim hisa As Integer = [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.EncounterRateDown) * bbb
             If hisa > 0 Then
                 If nana = False Then
@@ -1170,26 +1170,26 @@ Public Class MapScreen
                 fumei = [Shared].Kingdom.ApplyExploration(map.Stat03, kainou.Field1)
             ElseIf kainou.Field6 > 0 Then
                 ' Config("catch") holds the Tag of the clicked catch option label, 0 to 3. Value 3
-                ' defers to the dungeon's own policy from blj.
+                ' defers to the dungeon's own policy from GetMemberKind.
                 Select Case CInt([Shared].Config("catch"))
                     Case 0
                         'なし
                     Case 1
-                        If [Shared].Turns.fgf() = True Then
+                        If [Shared].Turns.IsFull() = True Then
                             '満員なので、逃がす
                         Else
-                            [Shared].Turns.fhf(kainou.Field6)
+                            [Shared].Turns.AddHorseFromMaze(kainou.Field6)
                         End If
                     Case 2
-                        [Shared].Turns.fhf(kainou.Field6)
+                        [Shared].Turns.AddHorseFromMaze(kainou.Field6)
                     Case 3
                         Select Case [Shared].Military.GetMemberKind(rrr)
                             Case LabelTables.CapturePolicy.IfSpace
-                                If [Shared].Turns.fgf() = False Then
-                                    [Shared].Turns.fhf(kainou.Field6)
+                                If [Shared].Turns.IsFull() = False Then
+                                    [Shared].Turns.AddHorseFromMaze(kainou.Field6)
                                 End If
                             Case LabelTables.CapturePolicy.Always
-                                [Shared].Turns.fhf(kainou.Field6)
+                                [Shared].Turns.AddHorseFromMaze(kainou.Field6)
                         End Select
                 End Select
             End If
@@ -1200,7 +1200,7 @@ Public Class MapScreen
             ' On defeat, a horse reported in Field6 always goes to fhf whatever the catch setting.
             ' The branch above follows Config("catch") instead.
             If kainou.Field6 > 0 Then
-                [Shared].Turns.fhf(kainou.Field6)
+                [Shared].Turns.AddHorseFromMaze(kainou.Field6)
             End If
             [Shared].Military.DismissUnit(ginza.Channel0)
             [Shared].Kingdom.SetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03, 0)
@@ -1281,7 +1281,7 @@ Public Class MapScreen
 
     Private Function ConfirmNoFood(unit As Integer) As Boolean
         Dim okr As Boolean = True
-        ' Confirmation is asked only when Config("checknofood") is "0" and bkn returns True for
+        ' Confirmation is asked only when Config("checknofood") is "0" and IsUnitReady returns True for
         ' the unit. Only Cancel stops the action.
         If [Shared].Config("checknofood") = "0" Then
             If [Shared].Military.IsUnitReady(unit) Then
@@ -1532,7 +1532,7 @@ Public Class MapScreen
                 Next
             End If
             ' This loop also covers index xx after the first loop cleared it. Buttons below the
-            ' chosen speed end inactive, and the chosen one and those above end active. With ibd =
+            ' chosen speed end inactive, and the chosen one and those above end active. With PrimaryResource =
             ' 2, buttons 0 and 1 are inactive and 2 to 4 are active. A value outside 0 to 4 leaves
             ' the buttons unchanged.
             For sb As Integer = xx To exploreSpeedButtons.Count - 1
@@ -1551,7 +1551,7 @@ Public Class MapScreen
                     battleSpeedButtons(sb).UseActiveImage = False
                 Next
             End If
-            ' Same rule as UpdateExploreSpeed, driven by ibe.
+            ' Same rule as UpdateExploreSpeed, driven by SecondaryResource.
             For sb As Integer = xx To battleSpeedButtons.Count - 1
                 battleSpeedButtons(sb).UseActiveImage = True
             Next

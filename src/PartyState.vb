@@ -25,6 +25,9 @@ Public Class PartyState
 
     Private extraStats As New Collection
 
+    ''' <summary>
+    ''' MapScreen's exploration speed setting, 0 to 4 (the index of the chosen speed button).
+    ''' </summary>
     Public Property PrimaryResource As Integer
         Get
             PrimaryResource = CInt(Me.primaryCounter.GetValue())
@@ -34,6 +37,9 @@ Public Class PartyState
         End Set
     End Property
 
+    ''' <summary>
+    ''' MapScreen's battle speed setting, 0 to 4, used like PrimaryResource.
+    ''' </summary>
     Public Property SecondaryResource As Integer
         Get
             SecondaryResource = CInt(Me.secondaryCounter.GetValue())
@@ -691,10 +697,10 @@ Public Class PartyState
                     Case LabelTables.Skill.Focus
                         ' One building type with a count of two or more is enough. The three
                         ' types are alternatives, not a sum.
-                        If [Shared].Population.GetBuildingCount(LabelTables.BuildingType.SignalTower) >= 2 OrElse [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Lighthouse) >= 2 OrElse [Shared].Population.GetBuildingCount(LabelTables.BuildingType.RuinFinder) >= 2 Then granted = True
+                        If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.SignalTower) >= 2 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Lighthouse) >= 2 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.RuinFinder) >= 2 Then granted = True
                     Case LabelTables.Skill.MentalUnity
                         If Me.GetSkillCount(LabelTables.Skill.Focus) >= 50 Then
-                            If [Shared].Population.GetBuildingCount(LabelTables.BuildingType.SignalTower) >= 4 OrElse [Shared].Population.GetBuildingCount(LabelTables.BuildingType.Lighthouse) >= 4 OrElse [Shared].Population.GetBuildingCount(LabelTables.BuildingType.RuinFinder) >= 4 Then
+                            If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.SignalTower) >= 4 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Lighthouse) >= 4 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.RuinFinder) >= 4 Then
                                 granted = True
                             End If
                         End If
@@ -1240,7 +1246,7 @@ Public Class PartyState
     End Function
 
     ''' <summary>
-    ''' Recruits the unit and places it at the free column FindFreeColumn gives for the row. It
+    ''' Recruits the unit and places it at the city or fort plot Kingdom.FindFarmColumn gives for the area. It
     ''' then makes the new unit current, so the next SelectActiveUnit moves on from it.
     ''' </summary>
     Public Function RecruitUnitToGroup(ByVal personId As Integer, ByVal row As Integer) As Integer
@@ -1350,7 +1356,7 @@ Public Class PartyState
                 ' Strength also grows by the count of the linked building type times the
                 ' person's rank.
                 If person.ScoreValue17 > 0 Then
-                    value += [Shared].Population.GetBuildingCount(person.ScoreValue17) * person.ScoreValue18
+                    value += [Shared].Population.GetMaxLevel(person.ScoreValue17) * person.ScoreValue18
                 End If
             Case LabelTables.SkillCategory.Supply
                 value = person.ScoreValue7 + (person.ScoreValue13 * level) \ divisor

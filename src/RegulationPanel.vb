@@ -84,7 +84,7 @@ Public Class RegulationPanel
         fNumberMax = [Shared].Player.GetOrdinanceCapacity()
         ShowOverlay()
         For i As Integer = 0 To fValue.Count - 1
-            ' RuleGet is 1-based. All twelve slots are read, even beyond fNumberMax.
+            ' GetDecreeLevel takes a 1-based slot. All twelve slots are read, even beyond fNumberMax.
             fValue(i) = [Shared].Player.GetDecreeLevel(i + 1)
             fValuePrev(i) = fValue(i)
         Next
@@ -172,14 +172,14 @@ Public Class RegulationPanel
 
     ' OKボタンをクリック
     Private Sub FcBtnMain() Handles MyBase.OkClicked
-        ' Without a ticket, nothing is paid or written. With one, payment is taken once, before
-        ' any slot is stored.
+        ' Without an order sheet, nothing is written. With one, the old ordinances are cleared
+        ' and every shown slot is stored again.
         If [Shared].Player.HasSpareOrders() Then
             [Shared].Player.ClearDecrees()
             For i As Integer = 0 To fNumberMax - 1
                 [Shared].Player.AddDecree(i + 1, fValue(i))
             Next
-            ' Saved only after every slot has been written.
+            ' One order sheet is used for the whole change.
             [Shared].Player.AddTourists(1)
             Dismiss()
         Else

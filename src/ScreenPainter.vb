@@ -402,7 +402,7 @@ Module ScreenPainter
     End Sub
 
     Public Sub DrawHorseBreedingInfo(ByRef g As Graphics, par_世代ID As Integer, x As Integer, y As Integer)
-        Dim 世代 As ControllerSettings = [Shared].Turns.GetGeneration(par_世代ID)
+        Dim 世代 As ControllerSettings = [Shared].Turns.FindHorse(par_世代ID)
 
         '
         ' ステータス(世代)

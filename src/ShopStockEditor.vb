@@ -74,7 +74,7 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
     '初期化
     Public Sub LoadShop(y As Integer, x As Integer)
         '選択している情報
-        gOrderInfo = [Shared].Population.getSellInfo(y, x)
+        gOrderInfo = [Shared].Population.FindBuildingAt(y, x)
         ' Cleared on every load so the OK button is not turned on until the player actually edits
         ' a slot.
         gChanged = False

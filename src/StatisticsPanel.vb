@@ -64,7 +64,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
                     g.DrawImage(CType([Shared].Images.Get("地区ブロック"), Image), lbx, lby, New Rectangle(0, 0, 160, 240), GraphicsUnit.Pixel)
                     'タイルパターン
                     g.DrawImage(CType([Shared].Images.Get(tctg.Gold & "_" & tctg.Flags), Image), lbx, lby, New Rectangle(0, 0, 160, 240), GraphicsUnit.Pixel)
-                    MiscTools.DrawStringSmooth(g, [Shared].Population.GetBuildingTypeName(CType(tctg.Gold, LabelTables.BuildingType)), UiFonts.UiFont12, New RectangleF(lbx + 180, lby + 240 - 20, 600, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+                    MiscTools.DrawStringSmooth(g, [Shared].Population.GetBuildingName(id), UiFonts.UiFont12, New RectangleF(lbx + 180, lby + 240 - 20, 600, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
 
                 Case "モンスター"
@@ -154,8 +154,8 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
 
         Valu(8) = [Shared].Kingdom.CountWorkedPlots()
-        Valu(9) = [Shared].Population.GetBuildingCount()
-        Valu(10) = [Shared].Population.GetTotalBuildingLevel()
+        Valu(9) = [Shared].Population.CountActiveBuildings()
+        Valu(10) = [Shared].Population.SumBuildingLevels()
 
 
         Dim Xnow As Integer = 180
@@ -445,7 +445,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
                 Textlist = [Shared].Military.BuildTreasureMenu()
 
             Case "建物"
-                Textlist = [Shared].Population.GetBuildingList()
+                Textlist = [Shared].Population.BuildFacilityReport()
 
             Case "レシピ"
                 Textlist = [Shared].Stats.GetRecipeList()
@@ -455,7 +455,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
                 Textlist = [Shared].Military.BuildCatalogMenu()
 
             Case "建物売上"
-                Textlist = [Shared].Population.GetBuildingSalesList()
+                Textlist = [Shared].Population.BuildIdleList()
 
             Case "商品売上"
                 Textlist = [Shared].Stats.GetInventoryList()
@@ -468,7 +468,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
             Case "維持費"
                 ' Building upkeep is appended first, then improvement upkeep, into the same new
                 ' list.
-                [Shared].Population.AddBuildingUpkeep(Textlist)
+                [Shared].Population.BuildUpkeepReport(Textlist)
                 [Shared].Kingdom.AddUpkeepRows(Textlist)
             Case "長期契約"
                 Textlist = [Shared].Stats.GetTaskList()

@@ -166,6 +166,12 @@ Public Class TownManager
 
         Return total
     End Function
+    '食料の生産(改善と錬金釜)を超えた人口の重さ。農民の不満になる
+    Public Function GetOvercrowding() As Integer
+        Dim excess As Integer = [Shared].Satisfaction.GetTotalPopulationWeight() - ([Shared].Kingdom.Income + TotalLevelBonus())
+        If excess < 0 Then excess = 0
+        Return excess
+    End Function
     Private Function LevelBonus(ByVal level As Integer) As Integer
         Dim result As Integer
 
@@ -750,6 +756,24 @@ Public Class TownManager
             End Select
         End If
         Return result
+    End Function
+    '地区番号ごとの町マップ上のエリア番号(町画面のエリア中心座標と同じ並び)
+    Private Shared ReadOnly districtUnits() As Integer = {0, 11, 16, 21, 15, 20, 25, 19, 24, 29, 10, 12, 28, 30}
+    Public Function GetAreaIndex(ByVal key As Integer) As Integer
+        Return districtUnits(key)
+    End Function
+    'エリア番号の地区番号、地区でなければ0
+    Public Function GetAreaId(ByVal unit As Integer) As Integer
+        Dim key As Integer = Array.IndexOf(districtUnits, unit)
+        If key < 0 Then key = 0
+        Return key
+    End Function
+    Public Function IsDistrictBlock(ByVal unit As Integer) As Boolean
+        Return GetAreaId(unit) > 0
+    End Function
+    '地区以外のエリアはエリアごとの絵(mp0～mp39)
+    Public Function GetMapTileId(ByVal unit As Integer) As Integer
+        Return unit
     End Function
     Public Function GetPlotLevel(ByVal key As Integer, ByVal slot As Integer) As Integer
         Dim level As Integer = 0
@@ -2205,6 +2229,25 @@ Public Class TownManager
                     End If
                 End If
             End With
+        Next
+        If candidates.Count > 0 Then
+            result = CType(candidates(MiscTools.NextRandom(1, candidates.Count)), SkillBlock).Slot0
+        End If
+        Return result
+    End Function
+    '商人は商業系、職人は工業系の建物から労働者に空きのあるものを選ぶ
+    Public Function FindWorkplace(ByVal job As LabelTables.Occupation) As Integer
+        Dim result As Integer = 0
+        Dim category As LabelTables.BuildingCategory = LabelTables.BuildingCategory.Industrial
+        If job = LabelTables.Occupation.Merchant Then category = LabelTables.BuildingCategory.Commercial
+        Dim candidates As New Collection
+        Dim building As SkillBlock
+        For Each building In GetBuildingsByCategory(category)
+            Dim level As Integer = building.Slot5
+            If building.Slot9 > 0 Then level -= 1
+            If GetCapacityByType(GetBuildingKind(building.Slot3).FirstValue, level) > [Shared].Satisfaction.eoj(building.Slot0) Then
+                candidates.Add(building)
+            End If
         Next
         If candidates.Count > 0 Then
             result = CType(candidates(MiscTools.NextRandom(1, candidates.Count)), SkillBlock).Slot0

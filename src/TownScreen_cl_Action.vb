@@ -20,7 +20,7 @@ Partial Public Class TownScreen
                 If [Shared].Config("alertorder") = "0" AndAlso [Shared].Player.HasSpareOrders() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
-                If [Shared].Config("alerthorse") = "0" AndAlso [Shared].Turns.GetHorseCount() < [Shared].Turns.GetHorseDemand() Then
+                If [Shared].Config("alerthorse") = "0" AndAlso [Shared].Turns.IsOverCapacity() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
                 If [Shared].Config("alertstorage") = "0" AndAlso [Shared].Stats.GetTotalQuantity() < [Shared].Stats.GetStorageCapacity() Then
@@ -32,10 +32,10 @@ Partial Public Class TownScreen
                 If [Shared].Config("alertimprovement") = "0" AndAlso [Shared].Kingdom.HasUnstaffedSite() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
-                If [Shared].Config("alertfood") = "0" AndAlso [Shared].Kingdom.Income + [Shared].Population.GetFoodStock() < [Shared].Satisfaction.GetFoodDemand() Then
+                If [Shared].Config("alertfood") = "0" AndAlso [Shared].Kingdom.Income + [Shared].Population.TotalLevelBonus() < [Shared].Satisfaction.GetFoodDemand() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
-                If [Shared].Config("alertstore") = "0" AndAlso [Shared].Population.HasStoreShortage() Then
+                If [Shared].Config("alertstore") = "0" AndAlso [Shared].Population.HasIdleBuilding() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
                 If pAlert <> "" Then
@@ -175,7 +175,7 @@ Partial Public Class TownScreen
             Dim pAction As LabelTables.BuildAction = CType(ActionKinds(pIndex), LabelTables.BuildAction)
             MenuEnabled = False
             Dim pCancel As Boolean = False
-            Dim pError As String = [Shared].Population.CheckBuildAction(pAction, SelectedArea, SelectedBlock)
+            Dim pError As String = [Shared].Population.GetActionBlockReason(pAction, SelectedArea, SelectedBlock)
             If pError = "" Then
                 Select Case pAction
                     Case LabelTables.BuildAction.Construct
@@ -183,19 +183,19 @@ Partial Public Class TownScreen
                     Case LabelTables.BuildAction.Shop
                         fShop.LoadShop(SelectedArea, SelectedBlock)
                     Case LabelTables.BuildAction.Demolish
-                        Dim pBlock As SkillBlock = [Shared].Population.GetBlockAt(SelectedArea, SelectedBlock)
+                        Dim pBlock As SkillBlock = [Shared].Population.FindBuildingAt(SelectedArea, SelectedBlock)
                         Dim pMessage As String = [Shared].Population.GetBuildingName(pBlock.Slot3) & " Lv" & pBlock.Slot5 & "を解体しますか?" & vbCrLf & "実行には命令書を一枚消費します"
                         If ShowDialogBox(pMessage, True, 0) = DialogResult.OK Then
-                            [Shared].Population.Demolish(SelectedArea, SelectedBlock, False)
+                            [Shared].Population.DemolishBuilding(SelectedArea, SelectedBlock, False)
                             DrawAreaMap()
                             ResetToTown()
                         Else
                             pCancel = True
                         End If
                     Case LabelTables.BuildAction.Develop
-                        Dim pMessage As String = [Shared].Population.GetDevelopMessage(SelectedArea, SelectedBlock)
+                        Dim pMessage As String = [Shared].Population.GetUpgradeConfirm(SelectedArea, SelectedBlock)
                         If ShowDialogBox(pMessage, True, 0) = DialogResult.OK Then
-                            [Shared].Population.Develop(SelectedArea, SelectedBlock)
+                            [Shared].Population.UpgradeBuilding(SelectedArea, SelectedBlock)
                             [Shared].Sounds.PlayTrack("建設")
                             DrawAreaMap()
                             ResetToTown()
@@ -203,14 +203,14 @@ Partial Public Class TownScreen
                             pCancel = True
                         End If
                     Case LabelTables.BuildAction.RaiseLevel
-                        Dim pBlock As SkillBlock = [Shared].Population.GetBlockAt(SelectedArea, SelectedBlock)
+                        Dim pBlock As SkillBlock = [Shared].Population.FindBuildingAt(SelectedArea, SelectedBlock)
                         Dim pGems As Integer = 0
                         Dim pMoney As Integer = 0
-                        [Shared].Population.GetUpgradeCost(pBlock, pGems, pMoney)
-                        [Shared].Population.AddZoneUpgradeCost(pBlock.Slot1, pBlock.Slot2, pGems, pMoney)
+                        [Shared].Population.GetRepairCost(pBlock, pGems, pMoney)
+                        [Shared].Population.GetEnhancementCost(pBlock.Slot1, pBlock.Slot2, pGems, pMoney)
                         Dim pMessage As String = "資金" & pMoney & "と宝珠" & pGems & "個を消費してブロックの最大レベルを上げますか?" & vbCrLf & "実行には命令書を一枚消費します" & vbCrLf & "(建物のレベルは上がりません)"
                         If ShowDialogBox(pMessage, True, 0) = DialogResult.OK Then
-                            [Shared].Population.RaiseMaxLevel(SelectedArea, SelectedBlock)
+                            [Shared].Population.AddEnhancement(SelectedArea, SelectedBlock)
                             [Shared].Player.SpendFunds(pMoney)
                             [Shared].Player.RemoveRenown(pGems)
                             [Shared].Player.AddTourists(1)

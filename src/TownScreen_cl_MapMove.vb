@@ -63,7 +63,7 @@ Partial Public Class TownScreen
                 SelectedArea = pP
                 HideActionButtons()
             End If
-            pFS = [Shared].Population.GetSectionType(SelectedArea)
+            pFS = [Shared].Population.GetTechBlock(SelectedArea)
             If pFS > 0 Then
                 Dim Bmp As Bitmap = [Shared].Images.Get("masksection" & pFS)
                 Dim pnx As Integer = e.X + MapX - AreaCenters(SelectedArea).X + 320
@@ -101,9 +101,9 @@ Partial Public Class TownScreen
     ''' </summary>
     Private Sub ShowActionButtons(pArea As Integer, pBlock As Integer)
         HideActionButtons()
-        Dim pActions As Collection = [Shared].Population.GetBuildActions(pArea, pBlock)
+        Dim pActions As Collection = [Shared].Population.GetBuildingOptions(pArea, pBlock)
         If pActions.Count > 0 AndAlso Not SaveLoadActive Then
-            Dim pSection As Integer = [Shared].Population.GetSectionType(pArea)
+            Dim pSection As Integer = [Shared].Population.GetTechBlock(pArea)
             Dim pUnit As Integer = [Shared].Population.GetAreaIndex(pArea)
             Dim pX As Integer = 0
             Dim pY As Integer = 0
@@ -111,7 +111,7 @@ Partial Public Class TownScreen
             For i As Integer = 0 To pActions.Count - 1
                 Dim pRow As FieldRow = CType(pActions(i + 1), FieldRow)
                 ActionKinds(i) = CInt(pRow.GetText(1))
-                Dim pPos As SaveStatus = [Shared].Population.GetBlockPosition(pSection, pBlock)
+                Dim pPos As SaveStatus = [Shared].Population.FindPlot(pSection, pBlock)
                 Dim dx As Integer = 240 + 20 * pPos.Speed - pPos.Defense * 20 + pX - 320 - MapX + 25 + i * 40
                 Dim dy As Integer = pPos.Speed * 10 + pPos.Defense * 10 + pY - 160 - MapY + 45
                 Using pGr As Graphics = Graphics.FromImage(ActionButtons(i).Image)

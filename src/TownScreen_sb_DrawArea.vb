@@ -96,12 +96,12 @@ Partial Public Class TownScreen
                 If [Shared].Population.IsDistrictBlock(i) Then
                     '各エリアの地区情報の描画
                     Dim iAreaID As Integer = [Shared].Population.GetAreaId(i)
-                    Dim iAreaNo As Integer = [Shared].Population.GetSectionType(iAreaID)
+                    Dim iAreaNo As Integer = [Shared].Population.GetTechBlock(iAreaID)
                     If iAreaNo > 0 Then
                         '各ブロックを描画する
-                        For iCounter As Integer = 1 To [Shared].Population.GetBlockCount(iAreaNo)
-                            Dim pDdata As SkillBlock = [Shared].Population.GetBlock(iAreaID, iCounter)
-                            Dim pAData As SaveStatus = [Shared].Population.GetBlockPosition(iAreaNo, pDdata.Slot2)
+                        For iCounter As Integer = 1 To [Shared].Population.CountBlockSlots(iAreaNo)
+                            Dim pDdata As SkillBlock = [Shared].Population.FindBuildingAt(iAreaID, iCounter)
+                            Dim pAData As SaveStatus = [Shared].Population.FindPlot(iAreaNo, pDdata.Slot2)
                             Dim dx As Integer = 240 + 20 * pAData.Speed - pAData.Defense * 20 + pX - 320
                             Dim dy As Integer = pAData.Speed * 10 + pAData.Defense * 10 + pY - 160
                             '描画位置の設定
@@ -138,7 +138,7 @@ Partial Public Class TownScreen
         If SelectedBlock > 0 AndAlso SelectedArea > 0 AndAlso MapMove = False Then
             Using pGr As Graphics = Graphics.FromImage(Me.Disp.Image)
                 MiscTools.DrawTintedRectangle(pGr, New Point(0, Me.Disp.Height - 200), New Size(240, 200), Color.Black, 50)
-                pLData = [Shared].Population.GetBlockAt(SelectedArea, SelectedBlock)
+                pLData = [Shared].Population.FindBuildingAt(SelectedArea, SelectedBlock)
                 pAData = [Shared].Events.FindItem(SelectedArea)
                 pColC = New Collection
                 With pLData
@@ -170,7 +170,7 @@ Partial Public Class TownScreen
                             pLevel = pLevel - 1
                         End If
                         sTitle = sTitle
-                        sLevel = "Lv" & pLevel & " /最大Lv" & [Shared].Population.GetMaxLevel(.Slot1, .Slot2)
+                        sLevel = "Lv" & pLevel & " /最大Lv" & [Shared].Population.GetPlotLevel(.Slot1, .Slot2)
                         '建設、もしくは改修中かチェック
                         If .Slot9 > 0 AndAlso .Slot5 = 1 Then
                             'レベルが１なら建築中
@@ -181,14 +181,14 @@ Partial Public Class TownScreen
                         End If
                         If pWCID.FlagB = True Then
                             sTitle = sTitle
-                            sExp = "経験値 " & .Slot4 & "/" & [Shared].Population.GetRequiredExp(CType(pWCID.SecondValue, LabelTables.BuildingCategory), .Slot5)
+                            sExp = "経験値 " & .Slot4 & "/" & [Shared].Population.GetFacilityCost(CType(pWCID.SecondValue, LabelTables.BuildingCategory), .Slot5)
                             '成長率
                             Dim iGrowth(5) As Integer
-                            [Shared].Population.GetGrowthRate(.Slot1, .Slot2)
+                            [Shared].Population.GetPlotStock(.Slot1, .Slot2)
                             sExp = sExp
-                            iGrowth(1) = [Shared].Population.GetGrowthRate(.Slot1, .Slot2)
+                            iGrowth(1) = [Shared].Population.GetPlotStock(.Slot1, .Slot2)
                             If pBID.Rank > 0 AndAlso pLevel > 0 Then
-                                Dim pSpec As SaveData = [Shared].Population.GetBuildingSpec(pType, pLevel)
+                                Dim pSpec As SaveData = [Shared].Population.FindBuildingSpec(pType, pLevel)
                                 If [Shared].Satisfaction.GetWorkers(.Slot0) = pSpec.Rank Then
                                     iGrowth(2) = 1
                                 End If
@@ -201,23 +201,23 @@ Partial Public Class TownScreen
                                     If [Shared].Player.HasDecree(LabelTables.CityPolicy.FarmTraining) = True Then
                                         iGrowth(3) = 1
                                     End If
-                                    If [Shared].Population.GetZone(.Slot1) = LabelTables.DistrictZone.Field Then
+                                    If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Field Then
                                         iGrowth(4) = 3
                                     End If
-                                    iGrowth(5) = [Shared].Population.GetProductBonus(LabelTables.BuildingType.Wheat)
+                                    iGrowth(5) = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Wheat)
                                 Case LabelTables.BuildingCategory.Ranch
                                     If [Shared].Player.HasDecree(LabelTables.CityPolicy.RanchTraining) = True Then
                                         iGrowth(3) = 1
                                     End If
-                                    If [Shared].Population.GetZone(.Slot1) = LabelTables.DistrictZone.Pasture Then
+                                    If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Pasture Then
                                         iGrowth(4) = 3
                                     End If
-                                    iGrowth(5) = [Shared].Population.GetProductBonus(LabelTables.BuildingType.Cloth)
+                                    iGrowth(5) = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Cloth)
                                 Case LabelTables.BuildingCategory.Ruins
                                     If [Shared].Player.HasDecree(LabelTables.CityPolicy.RuinsTraining) = True Then
                                         iGrowth(3) = 1
                                     End If
-                                    If [Shared].Population.GetZone(.Slot1) = LabelTables.DistrictZone.Ruins Then
+                                    If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Ruins Then
                                         iGrowth(4) = 2
                                     End If
                             End Select
@@ -225,7 +225,7 @@ Partial Public Class TownScreen
                                 iGrowth(3) += 3
                             End If
                             '平地ならプラス
-                            If [Shared].Population.GetZone(.Slot1) = LabelTables.DistrictZone.Plain Then
+                            If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Plain Then
                                 iGrowth(4) += 1
                             End If
                             For i = 1 To iGrowth.Count - 1
@@ -243,11 +243,11 @@ Partial Public Class TownScreen
                             Case LabelTables.BuildingCategory.Farm, LabelTables.BuildingCategory.Ruins
                                 sGuest = "客" & .Slot12 & "人"
                             Case LabelTables.BuildingCategory.Lodging
-                                sGuest = "宿泊客" & .Slot12 & "/" & [Shared].Population.GetLodgingCapacity(pType, pLevel) & "人"
+                                sGuest = "宿泊客" & .Slot12 & "/" & [Shared].Population.GetLodgingValue(pType, pLevel) & "人"
                         End Select
                         '居住者/労働者
                         If pBID.Rank > 0 AndAlso pLevel > 0 Then
-                            Dim pSpec2 As SaveData = [Shared].Population.GetBuildingSpec(pType, pLevel)
+                            Dim pSpec2 As SaveData = [Shared].Population.FindBuildingSpec(pType, pLevel)
                             Select Case pType
                                 Case LabelTables.BuildingType.House, LabelTables.BuildingType.Manor
                                     sResident = "居住者 " & [Shared].Satisfaction.GetResidents(.Slot0) & " / " & pSpec2.Rank & "人"
@@ -256,7 +256,7 @@ Partial Public Class TownScreen
                             End Select
                         End If
                         '観光値
-                        Dim iPoint As Integer = [Shared].Population.GetTourismValue(pType, pLevel)
+                        Dim iPoint As Integer = [Shared].Population.GetRatingBonus(pType, pLevel)
                         If iPoint > 0 Then
                             sTourism = "観光値" & iPoint
                         End If
@@ -336,19 +336,19 @@ Partial Public Class TownScreen
                         End If
                         '維持費
                         If pLevel > 0 Then
-                            Dim pUnitIDQ As SaveData = [Shared].Population.GetBuildingSpec(CType(pBID.Gold, LabelTables.BuildingType), pLevel)
+                            Dim pUnitIDQ As SaveData = [Shared].Population.FindBuildingSpec(CType(pBID.Gold, LabelTables.BuildingType), pLevel)
                             sOperatingCost = "維持費" & pUnitIDQ.Intellect
                         End If
                     ElseIf .Slot10 > 0 Then
                         sTitle = "造成中 あと" & .Slot10 & "turn"
-                        sLevel = "最大Lv" & [Shared].Population.GetMaxLevel(.Slot1, .Slot2)
+                        sLevel = "最大Lv" & [Shared].Population.GetPlotLevel(.Slot1, .Slot2)
                     Else
-                        sLevel = "最大Lv" & [Shared].Population.GetMaxLevel(.Slot1, .Slot2)
-                        Dim itmp As Integer = [Shared].Population.GetGrowthRate(.Slot1, .Slot2)
+                        sLevel = "最大Lv" & [Shared].Population.GetPlotLevel(.Slot1, .Slot2)
+                        Dim itmp As Integer = [Shared].Population.GetPlotStock(.Slot1, .Slot2)
                         sExp = sExp
                         sCounter = "成長率 " & itmp
                     End If
-                    sTitle = sTitle & "(" & [Shared].Catalog.GetDistrictZoneLabel([Shared].Population.GetZone(.Slot1)) & ")"
+                    sTitle = sTitle & "(" & [Shared].Catalog.GetDistrictZoneLabel([Shared].Population.GetPolicyOf(.Slot1)) & ")"
                     GraphicsHelpers.AddTextBlock(pColC, sTitle, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
                     GraphicsHelpers.AddTextBlock(pColC, "犯罪発生率" & .Slot11, -10000, "", "", 0, 0, 300, 20, StringAlignment.Near, Nothing, "")
                     If sLevel <> "" Then

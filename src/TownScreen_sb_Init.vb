@@ -137,9 +137,9 @@ Partial Public Class TownScreen
         [Shared].Military.RefreshFromMasterData()
         [Shared].Kingdom.Initialize([Shared].Player.Workers)
         [Shared].Stats.Reset()
-        [Shared].Population.Initialize()
+        [Shared].Population.InitializeNewGame()
         [Shared].Satisfaction.Initialize()
-        [Shared].Turns.Initialize()
+        [Shared].Turns.StartNewGame()
         CenterMap()
         MapPaint()
         MenuEnabled = True

@@ -25,7 +25,7 @@ Public Class TradeSellPanel
     ''' </summary>
     Private Function CarryLimit() As Integer
         If _horseId = 0 Then Return 0
-        Dim u As ControllerSettings = [Shared].Turns.GetWorker(_horseId)
+        Dim u As ControllerSettings = [Shared].Turns.FindHorse(_horseId)
         Return [Shared].Turns.GetCapacity(u.QuaternaryLevel) * u.TertiaryLevel
     End Function
 

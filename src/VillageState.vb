@@ -195,7 +195,8 @@ Public Class VillageState
             Dim c As Collection = FindCandidatePlots(tally.Value1, tally.Value2)
             For i As Integer = 1 To Math.Min(tally.Value3, c.Count)
                 Dim k As Integer = rnd.Next(1, c.Count + 1)
-                CType(c(k), PlayerStatus).Stat08 = tally.Value2
+                Dim ti As PlayerStatus = c(k)
+                ti.Stat08 = tally.Value2
                 c.Remove(k)
             Next
         Next
@@ -225,7 +226,7 @@ Public Class VillageState
         Dim minePlots As New Collection
 
         '収入
-        Dim ber As Integer = [Shared].Population.CountBuildings(BuildingType.AgricultureOffice)
+        Dim ber As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
 
         For Each tile As PlayerStatus In tiles
             Dim ti As PlayerStatus = tile
@@ -453,7 +454,7 @@ Public Class VillageState
         RecalculateIncome()
     End Sub
     Public Sub GetLevelRange(ByRef level As Integer, ByRef percent As Integer)
-        Dim ber As Integer = [Shared].Population.CountBuildings(BuildingType.AgricultureOffice)
+        Dim ber As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
         level = 0
         percent = 0
         If (ber > 0) Then
@@ -473,7 +474,7 @@ Public Class VillageState
     End Sub
     Public Sub RecalculateIncome()
         Dim food As Integer = 0
-        Dim ber As Integer = [Shared].Population.CountBuildings(BuildingType.AgricultureOffice)
+        Dim ber As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
         Dim rez, cut As Integer
         GetLevelRange(rez, cut)
 
@@ -495,7 +496,7 @@ Public Class VillageState
             End If
         Next
 
-        Income = food + [Shared].Population.GetBaseIncome()
+        Income = food + [Shared].Population.TotalLevelBonus()
     End Sub
 
     Public Function IsBuildableHere(ByVal tile As PlayerStatus) As Boolean
@@ -560,7 +561,7 @@ Public Class VillageState
             If (ca.Value4 > 0) Then
                 qa += Math.Abs(ca.Value4 - k.Stat11)
             End If
-            Select Case [Shared].Population.CountBuildings(BuildingType.AgricultureOffice)
+            Select Case [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
                 Case 1
                     ans = qa * 30
                 Case 2
@@ -2443,7 +2444,7 @@ next1:
     Private Function GetTransportCost(ByVal k As PlayerStatus, ByVal cropId As Integer) As Integer
         Dim ev As Integer = 0
 
-        Dim gr As Integer = [Shared].Population.CountBuildings(BuildingType.AgricultureOffice)
+        Dim gr As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
         Dim ddv As Integer = 0
         Dim pa As OctetRecord = [Shared].Events.FindSkill(cropId)
         Select Case gr

@@ -514,7 +514,7 @@ Partial Public Class WorkshopManager
         Dim itmA As Integer
 
         For Each igA In shopProducts
-            kan_zZ = [Shared].Population.GetPlot(igA.Stat5, igA.Stat4)
+            kan_zZ = [Shared].Population.FindBuildingAt(igA.Stat5, igA.Stat4)
             igtB = CType([Shared].Events.FindResearch(kan_zZ.Slot3).Gold, BuildingType)
 
             If igtB = BuildingType.Shop Then
@@ -1123,7 +1123,7 @@ Partial Public Class WorkshopManager
         '獲得経験値
         Dim keken As Integer = 0
         'レアアイテム算出用
-        Dim totuokA As Integer = [Shared].Population.CountBuildings(BuildingType.Shrine)
+        Dim totuokA As Integer = [Shared].Population.GetMaxLevel(BuildingType.Shrine)
 
         For Each tniA As EightCounterSet In dispatches
             If tniA.Counter5 = CargoKind.Passenger Then
@@ -1136,7 +1136,7 @@ Partial Public Class WorkshopManager
                 Dim kyoA As Integer = [Shared].Player.GetCityScore(tniA.Counter3)
                 Dim moto_otori As Integer = 65 - (mapB.Value3 * 5)
 
-                Dim kan As ControllerSettings = [Shared].Turns.GetWorker(tniA.Counter2)
+                Dim kan As ControllerSettings = [Shared].Turns.FindHorse(tniA.Counter2)
                 Dim itmA As Integer = GetSlotNumber(tniA.Counter6)
                 Dim orotiryou_ As ClassTier = CType(mapB.Value6, ClassTier)
 
@@ -1149,7 +1149,7 @@ Partial Public Class WorkshopManager
                 End If
 
                 moto_otori = CInt(moto_otori + (Math.Sqrt(kyoA) + (mapB.Value2 \ 50)))
-                moto_otori = moto_otori + [Shared].Population.SalesBonus
+                moto_otori = moto_otori + [Shared].Population.Points
                 'リストを検索(出している数)
                 Dim deka As Integer = 0
                 For Each item As FieldRow In hisU
@@ -1297,7 +1297,7 @@ Partial Public Class WorkshopManager
             If p_t.Stat2 > 0 Then
                 Dim tanA As New FieldRow(20, False)
                 Dim itmB As ItemRecord = [Shared].Events.FindFaction(p_t.Stat2)
-                Dim kang As SkillBlock = [Shared].Population.GetPlot(p_t.Stat5, p_t.Stat4)
+                Dim kang As SkillBlock = [Shared].Population.FindBuildingAt(p_t.Stat5, p_t.Stat4)
                 Dim uniA As GoodsCategory = CType(itmB.Value19, GoodsCategory)
                 Dim [suB] As Integer = 0
 
@@ -2118,7 +2118,7 @@ Partial Public Class WorkshopManager
 
             If harA > 0 Then
                 '積載できる量
-                Dim hegC As ControllerSettings = [Shared].Turns.GetWorker(harA)
+                Dim hegC As ControllerSettings = [Shared].Turns.FindHorse(harA)
                 mae = [Shared].Turns.GetCapacity(hegC.QuaternaryLevel) * hegC.TertiaryLevel
 
             End If
@@ -2547,7 +2547,7 @@ Partial Public Class WorkshopManager
     Public Function GetStorageCapacity() As Integer
         '所持上限
         Dim midA As Integer = [Shared].Events.ReadCounter10()
-        Dim kanC As Collection = [Shared].Population.GetPlotsOfType(BuildingType.Warehouse)
+        Dim kanC As Collection = [Shared].Population.GetBuildingsOfType(BuildingType.Warehouse)
         For Each kanA As SkillBlock In kanC
             Dim hancA As Integer = kanA.Slot5
             If kanA.Slot9 > 0 AndAlso hancA = 1 Then
@@ -2807,7 +2807,7 @@ Partial Public Class WorkshopManager
         Dim kanC As Collection = [Shared].Events.GetResearches()
 
         '燃料
-        Dim zyunA As Integer = [Shared].Population.GetFuelRate()
+        Dim zyunA As Integer = [Shared].Population.CalcTradeIncome()
 
         For Each episB As ItemRecord In kanC
 
@@ -2903,7 +2903,7 @@ Partial Public Class WorkshopManager
 
         Dim kanC As Collection = [Shared].Events.GetResearches()
 
-        Dim zyunA As Integer = [Shared].Population.GetFoodRate()
+        Dim zyunA As Integer = [Shared].Population.CalcMarketIncome()
 
         For Each episB As ItemRecord In kanC
 
@@ -3508,9 +3508,9 @@ Partial Public Class WorkshopManager
                 tanA.AppendText = "満杯時"
             End If
 
-            Dim niA As ControllerSettings = [Shared].Turns.GetWorker(tniA.Counter2)
-            tanA.AppendText = [Shared].Turns.GetWorkerName(tniA.Counter2)
-            tanA.AppendText = [Shared].Turns.GetRankName(niA.Level6) & " SP" & CStr(niA.SecondaryLevel) & " ST" & CStr(niA.TertiaryLevel) & " 力" & CStr(niA.QuaternaryLevel) & " " & [Shared].Catalog.GetHorseCoatLabel(CType(niA.Level8, LabelTables.HorseCoat)) & "(" & CStr(niA.Level8) & ") 引退" & CStr(niA.Range)
+            Dim niA As ControllerSettings = [Shared].Turns.FindHorse(tniA.Counter2)
+            tanA.AppendText = [Shared].Turns.GetHorseName(tniA.Counter2)
+            tanA.AppendText = [Shared].Turns.GetSexLabel(niA.Level6) & " SP" & CStr(niA.SecondaryLevel) & " ST" & CStr(niA.TertiaryLevel) & " 力" & CStr(niA.QuaternaryLevel) & " " & [Shared].Catalog.GetHorseCoatLabel(CType(niA.Level8, LabelTables.HorseCoat)) & "(" & CStr(niA.Level8) & ") 引退" & CStr(niA.Range)
 
             Select Case sisA
                 Case CargoKind.Freight
@@ -3558,9 +3558,9 @@ Partial Public Class WorkshopManager
                 tanA.AppendText = "満杯時"
             End If
 
-            Dim niA As ControllerSettings = [Shared].Turns.GetWorker(tniA.Counter2)
-            tanA.AppendText = [Shared].Turns.GetWorkerName(tniA.Counter2)
-            tanA.AppendText = [Shared].Turns.GetRankName(niA.Level6) & " SP" & CStr(niA.SecondaryLevel) & " ST" & CStr(niA.TertiaryLevel) & " 力" & CStr(niA.QuaternaryLevel) & " " & [Shared].Catalog.GetHorseCoatLabel(CType(niA.Level8, LabelTables.HorseCoat)) & "(" & CStr(niA.Level8) & ") 引退" & CStr(niA.Range)
+            Dim niA As ControllerSettings = [Shared].Turns.FindHorse(tniA.Counter2)
+            tanA.AppendText = [Shared].Turns.GetHorseName(tniA.Counter2)
+            tanA.AppendText = [Shared].Turns.GetSexLabel(niA.Level6) & " SP" & CStr(niA.SecondaryLevel) & " ST" & CStr(niA.TertiaryLevel) & " 力" & CStr(niA.QuaternaryLevel) & " " & [Shared].Catalog.GetHorseCoatLabel(CType(niA.Level8, LabelTables.HorseCoat)) & "(" & CStr(niA.Level8) & ") 引退" & CStr(niA.Range)
 
             Select Case sisA
                 Case CargoKind.Freight
@@ -3707,7 +3707,7 @@ Partial Public Class WorkshopManager
 
         Dim yaA As Integer = [Shared].Events.ReadCounter9()
 
-        Dim mitC As Collection = [Shared].Population.GetPlotsOfType(BuildingType.Lodge)
+        Dim mitC As Collection = [Shared].Population.GetBuildingsOfType(BuildingType.Lodge)
         For Each mamA As SkillBlock In mitC
             Dim abA As Integer = mamA.Slot5
             If mamA.Slot9 > 0 AndAlso abA = 1 Then
@@ -3880,6 +3880,22 @@ Partial Public Class WorkshopManager
             IP_ = Nothing
         Next IP_
 
+
+    End Sub
+
+    Private Sub CollectProductionTotals(ByVal itB As Collection, ByVal syuriN As Collection)
+        '総生産数 = 改善の生産数 + 工房と加工場の生産リストの個数(1セット = Value3個)
+        For Each Item As FieldRow In itB
+            GraphicsHelpers.AddOrIncrementCount(syuriN, CInt(Item.GetText(0)), CInt(Item.GetText(1)))
+        Next Item
+
+        For Each idT As SixCounterSet In urgentOrders
+            GraphicsHelpers.AddOrIncrementCount(syuriN, idT.Counter2, [Shared].Events.FindFaction(idT.Counter2).Value3 * idT.Counter5)
+        Next idT
+
+        For Each idT As SixCounterSet In processingOrders
+            GraphicsHelpers.AddOrIncrementCount(syuriN, idT.Counter2, [Shared].Events.FindFaction(idT.Counter2).Value3 * idT.Counter5)
+        Next idT
 
     End Sub
 

@@ -6,7 +6,7 @@ Private _selectedId As Integer
 Public Event OrdinanceSelected As OrdinanceHandler
 
 ''' <summary>
-''' Reserves is passed to eue to build the list. An empty result shows a message instead of the
+''' Reserves is passed to GetAvailableDecrees to build the list. An empty result shows a message instead of the
 ''' list.
 ''' </summary>
 Public Sub Start(ByVal Reserves() As Integer)
