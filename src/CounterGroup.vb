@@ -44,6 +44,10 @@ Public Class CounterGroup
     End Sub
 
 
+    Public Sub DecreaseValueC(ByVal value As Integer)
+        _valueC.Increment(value)
+    End Sub
+
     Public Property ValueD As Integer
         Get
             Return CInt(_valueD.GetValue())

@@ -26,7 +26,7 @@ Public Class TradeSellPanel
     Private Function CarryLimit() As Integer
         If _horseId = 0 Then Return 0
         Dim u As ControllerSettings = [Shared].Turns.FindHorse(_horseId)
-        Return [Shared].Turns.GetCapacity(u.QuaternaryLevel) * u.TertiaryLevel
+        Return [Shared].Turns.ScaleByTen(u.QuaternaryLevel) * u.TertiaryLevel
     End Function
 
     Private Function LoadedWeight() As Integer

@@ -126,7 +126,7 @@ Public Class VillageState
         Dim width As Integer = [Shared].Events.ReadCounter3
         Dim count As Integer = width * [Shared].Events.ReadCounter2
         Dim tileId As Integer = 0
-        For Each za As CharacterRecord In [Shared].Events.GetRegions
+        For Each za As CharacterRecord In [Shared].Events.GetUnits
             Dim pa As New PersistentSettings(ProductName)
             pa.Offset = za.Id
             pa.Visible = (za.Id = CurrentMapId)
@@ -191,7 +191,7 @@ Public Class VillageState
         Next
 
         '資源
-        For Each tally As QuadTally In [Shared].Events.GetResourceTallies
+        For Each tally As QuadTally In [Shared].Events.GetStages
             Dim c As Collection = FindCandidatePlots(tally.Value1, tally.Value2)
             For i As Integer = 1 To Math.Min(tally.Value3, c.Count)
                 Dim k As Integer = rnd.Next(1, c.Count + 1)

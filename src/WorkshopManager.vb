@@ -564,10 +564,10 @@ Partial Public Class WorkshopManager
                     '回数0
                     If ieA.Counter5 = CargoKind.Freight Then
                         RemoveIngredients(ieA.Counter1)
-                        qnmA += 1
+                        hikA += 1
 
                     Else
-                        hikA += 1
+                        qnmA += 1
 
                     End If
 
@@ -2119,7 +2119,7 @@ Partial Public Class WorkshopManager
             If harA > 0 Then
                 '積載できる量
                 Dim hegC As ControllerSettings = [Shared].Turns.FindHorse(harA)
-                mae = [Shared].Turns.GetCapacity(hegC.QuaternaryLevel) * hegC.TertiaryLevel
+                mae = [Shared].Turns.ScaleByTen(hegC.QuaternaryLevel) * hegC.TertiaryLevel
 
             End If
 
@@ -3514,7 +3514,7 @@ Partial Public Class WorkshopManager
 
             Select Case sisA
                 Case CargoKind.Freight
-                    tanA.AppendText = "重量 " & CStr(GetMaterialWeight(tniA.Counter1)) & " / " & CStr([Shared].Turns.GetCapacity(niA.QuaternaryLevel) * niA.TertiaryLevel)
+                    tanA.AppendText = "重量 " & CStr(GetMaterialWeight(tniA.Counter1)) & " / " & CStr([Shared].Turns.ScaleByTen(niA.QuaternaryLevel) * niA.TertiaryLevel)
 
                 Case CargoKind.Passenger
                     Dim pahC As ItemRecord = [Shared].Events.FindFaction(tniA.Counter6)
@@ -3564,7 +3564,7 @@ Partial Public Class WorkshopManager
 
             Select Case sisA
                 Case CargoKind.Freight
-                    tanA.AppendText = "重量 " & CStr(GetMaterialWeight(tniA.Counter1)) & " / " & CStr([Shared].Turns.GetCapacity(niA.QuaternaryLevel) * niA.TertiaryLevel)
+                    tanA.AppendText = "重量 " & CStr(GetMaterialWeight(tniA.Counter1)) & " / " & CStr([Shared].Turns.ScaleByTen(niA.QuaternaryLevel) * niA.TertiaryLevel)
 
                 Case CargoKind.Passenger
                     Dim pahC As ItemRecord = [Shared].Events.FindFaction(tniA.Counter6)
