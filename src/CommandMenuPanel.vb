@@ -50,11 +50,11 @@ Public Class CommandMenuPanel
                 ' same action. Slots with no case draw only their label.
                 Select Case i
                     Case 1
-                        detail = [Shared].Satisfaction.GetBonusCostText(LabelTables.Occupation.Farmer)
+                        detail = [Shared].Satisfaction.GetBonusDescription(LabelTables.Occupation.Farmer)
                     Case 2
-                        detail = [Shared].Satisfaction.GetBonusCostText(LabelTables.Occupation.Craftsman)
+                        detail = [Shared].Satisfaction.GetBonusDescription(LabelTables.Occupation.Craftsman)
                     Case 3
-                        detail = [Shared].Satisfaction.GetBonusCostText(LabelTables.Occupation.Merchant)
+                        detail = [Shared].Satisfaction.GetBonusDescription(LabelTables.Occupation.Merchant)
                     Case 4
                         detail = [Shared].Satisfaction.GetRecruitCostText(LabelTables.Occupation.Farmer)
                     Case 5
@@ -215,15 +215,15 @@ Public Class CommandMenuPanel
 
         ' An empty reason lets the action proceed. Any other text is shown instead, and
         ' nothing is charged.
-        Dim reason As String = [Shared].Satisfaction.GetBonusBlockReason(e)
+        Dim reason As String = [Shared].Satisfaction.GetBonusBlockReasons(e)
 
         If reason = "" Then
             ' The per-head figure is multiplied by 10 because the bonus lasts 10 turns.
-            Dim message As String = [Shared].Catalog.GetOccupationLabel(e) & "に10ターンの間、金" & [Shared].Satisfaction.GetBonusCost(e) & "(人数*" & [Shared].Satisfaction.GetBonusCostPerHead(e) * 10 & ")を払い、支持率を10上げます" & vbCrLf & "命令書を一枚消費します"
+            Dim message As String = [Shared].Catalog.GetOccupationLabel(e) & "に10ターンの間、金" & [Shared].Satisfaction.GetBonusPayment(e) & "(人数*" & [Shared].Satisfaction.GetBonusRate(e) * 10 & ")を払い、支持率を10上げます" & vbCrLf & "命令書を一枚消費します"
             If Me.ShowMessage(message, True, "はい", False) = DialogResult.OK Then
                 ' The bonus is applied before one order is consumed. The redraw after
                 ' RaiseBack then re-reads the updated cost texts from [Shared].
-                Call [Shared].Satisfaction.ApplyBonus(e)
+                Call [Shared].Satisfaction.ExtendRecruitmentTurns(e)
 
                 Call [Shared].Player.AddTourists(1)
 
@@ -238,7 +238,7 @@ Public Class CommandMenuPanel
 
     '募集-------------------------
     Private Sub Recruit(ByVal e As LabelTables.Occupation)
-        Dim reason As String = [Shared].Satisfaction.GetRecruitBlockReason(e)
+        Dim reason As String = [Shared].Satisfaction.GetRecruitBlockReasons(e)
 
         If reason = "" Then
             ' One order is consumed only after the player confirms.

@@ -675,8 +675,8 @@ Public Class KingdomState
 
     '食料の消費
     Public Sub ConsumeFood(ByRef messages As Collection)
-        If Food >= [Shared].Satisfaction.GetFoodConsumption() Then
-            RemoveFood([Shared].Satisfaction.GetFoodConsumption())
+        If Food >= [Shared].Satisfaction.GetTotalPopulationWeight() Then
+            RemoveFood([Shared].Satisfaction.GetTotalPopulationWeight())
             Discontent = 0
             Return
         End If
@@ -699,7 +699,7 @@ Public Class KingdomState
         If Population < bonuses.Count Then
             For i As Integer = Population + 1 To bonuses.Count
                 Dim bonus As SnapshotStats = CType(bonuses(i), SnapshotStats)
-                If bonus.ValueB <= [Shared].Satisfaction.GetTotalResidents() Then
+                If bonus.ValueB <= [Shared].Satisfaction.GetCitizenCount() Then
                     Dim text As String = "人口が" & CStr(bonus.ValueB) & "人を超えたので、"
                     With bonus
                         Select Case CType(.ValueC, LabelTables.BonusKind)
@@ -822,7 +822,7 @@ Public Class KingdomState
             End Select
         Next
 
-        If TurnOfSeason = 1 OrElse [Shared].Satisfaction.GetOccupationCount(LabelTables.Occupation.Noble) >= 20 Then
+        If TurnOfSeason = 1 OrElse [Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Noble) >= 20 Then
             AidUsed = False
         End If
 
@@ -860,7 +860,7 @@ Public Class KingdomState
 
     '毎ターンの維持費
     Public Function GetUpkeepCost() As Integer
-        Dim cost As Integer = [Shared].Military.GetReserved() + [Shared].Kingdom.GetTotalTransportCost() + GetDecreeCostTotal() + [Shared].Satisfaction.GetUpkeep() + [Shared].Turns.GetTotalValue() + [Shared].Stats.GetUpkeepCost()
+        Dim cost As Integer = [Shared].Military.GetReserved() + [Shared].Kingdom.GetTotalTransportCost() + GetDecreeCostTotal() + [Shared].Satisfaction.TotalBonusPayment() + [Shared].Turns.GetTotalValue() + [Shared].Stats.GetUpkeepCost()
         Return cost
     End Function
 
@@ -941,11 +941,11 @@ Public Class KingdomState
     Public Function BuildSaveSummary() As String
         Dim summary As String = Join(New String() {
             CStr(TurnCount),
-            CStr([Shared].Satisfaction.GetTotalResidents()),
-            CStr([Shared].Satisfaction.GetOccupationCount(LabelTables.Occupation.Noble)),
-            CStr([Shared].Satisfaction.GetOccupationCount(LabelTables.Occupation.Merchant)),
-            CStr([Shared].Satisfaction.GetOccupationCount(LabelTables.Occupation.Artisan)),
-            CStr([Shared].Satisfaction.GetOccupationCount(LabelTables.Occupation.Farmer)),
+            CStr([Shared].Satisfaction.GetCitizenCount()),
+            CStr([Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Noble)),
+            CStr([Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Merchant)),
+            CStr([Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Artisan)),
+            CStr([Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Farmer)),
             CStr(Funds),
             CStr([Shared].Population.CountResearched()),
             CStr(Food),
@@ -1042,13 +1042,13 @@ Public Class KingdomState
         For Each record As CounterArray In statRecords
             Dim scope As LabelTables.RecordScope = CType(record.ValueB, LabelTables.RecordScope)
             If scope = LabelTables.RecordScope.Total Then
-                record.AddValue(CInt(metric), amount)
+                record.IncreaseItem(CInt(metric), amount)
             ElseIf scope = LabelTables.RecordScope.Turn AndAlso record.ValueC = 0 Then
-                record.AddValue(CInt(metric), amount)
+                record.IncreaseItem(CInt(metric), amount)
             ElseIf scope = LabelTables.RecordScope.Season AndAlso record.ValueC = 0 Then
-                record.AddValue(CInt(metric), amount)
+                record.IncreaseItem(CInt(metric), amount)
             ElseIf scope = LabelTables.RecordScope.Year AndAlso record.ValueC = 0 Then
-                record.AddValue(CInt(metric), amount)
+                record.IncreaseItem(CInt(metric), amount)
             End If
         Next
     End Sub
@@ -1164,7 +1164,7 @@ Public Class KingdomState
     '強化を記録する
     Public Sub SetUpgrade(ByVal kind As LabelTables.RewardKind, Optional ByVal amount As Integer = 1)
         Dim found As Boolean = False
-        If [Shared].Satisfaction.GetOccupationCount(LabelTables.Occupation.Noble) > 0 Then
+        If [Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Noble) > 0 Then
             Select Case kind
                 Case LabelTables.RewardKind.FoodAid To LabelTables.RewardKind.MaterialAid
                     amount = 0
@@ -1454,7 +1454,7 @@ Public Class KingdomState
             Case LabelTables.CityPolicy.Holiday
                 cost = 0
             Case LabelTables.CityPolicy.Healthcare
-                cost = [Shared].Satisfaction.GetTotalResidents() * 4
+                cost = [Shared].Satisfaction.GetCitizenCount() * 4
             Case LabelTables.CityPolicy.NeighborhoodWatch
                 cost = [Shared].Population.CountBuildingsOfType(LabelTables.BuildingType.Housing, True) * 10
             Case LabelTables.CityPolicy.TourismPromotion
@@ -1470,7 +1470,7 @@ Public Class KingdomState
             Case LabelTables.CityPolicy.ResourceSurvey
                 cost = [Shared].Kingdom.CountWorkedPlots() * 2
             Case LabelTables.CityPolicy.GamblingBan
-                cost = [Shared].Satisfaction.GetTotalResidents() * 2
+                cost = [Shared].Satisfaction.GetCitizenCount() * 2
             Case LabelTables.CityPolicy.CommercePromotion
                 cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Commerce) * 10
             Case LabelTables.CityPolicy.IndustryPromotion
@@ -1480,7 +1480,7 @@ Public Class KingdomState
             Case LabelTables.CityPolicy.Foraging
                 cost = [Shared].Kingdom.GetSurveyBonus()
             Case LabelTables.CityPolicy.MilitaryTraining
-                cost = [Shared].Satisfaction.GetTotalResidents() * 1
+                cost = [Shared].Satisfaction.GetCitizenCount() * 1
             Case LabelTables.CityPolicy.MonsterHunt
                 cost = [Shared].Kingdom.GetUnfinishedValue()
             Case LabelTables.CityPolicy.GrandFestival
@@ -2046,7 +2046,7 @@ Public Class KingdomState
 
         Dim firstKind As Integer = [Shared].Catalog.GetSetting15()
         For kindIndex As Integer = firstKind To [Shared].Catalog.GetSetting16()
-            If [Shared].Satisfaction.GetOccupationGrowth(CType(kindIndex, LabelTables.Occupation)) > 0 Then
+            If [Shared].Satisfaction.GetRemainingRecruitTurns(CType(kindIndex, LabelTables.Occupation)) > 0 Then
                 Dim kind As LabelTables.Occupation = CType(kindIndex, LabelTables.Occupation)
                 For Each city As StatBlock In cities
                     If GetCityScore(city.Slot0) > 0 Then
@@ -2055,23 +2055,23 @@ Public Class KingdomState
                         Select Case kind
                             Case LabelTables.Occupation.Noble
                                 chance += cityInfo.Value7
-                                If [Shared].Satisfaction.GetSupport(LabelTables.Occupation.Noble) > 60 Then
-                                    chance += ([Shared].Satisfaction.GetSupport(LabelTables.Occupation.Noble) - 60)
+                                If [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Noble) > 60 Then
+                                    chance += ([Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Noble) - 60)
                                 End If
                             Case LabelTables.Occupation.Artisan
                                 chance += cityInfo.Value9
-                                If [Shared].Satisfaction.GetSupport(LabelTables.Occupation.Artisan) > 50 Then
-                                    chance += ([Shared].Satisfaction.GetSupport(LabelTables.Occupation.Artisan) - 50)
+                                If [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Artisan) > 50 Then
+                                    chance += ([Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Artisan) - 50)
                                 End If
                             Case LabelTables.Occupation.Farmer
                                 chance += cityInfo.Value10
-                                If [Shared].Satisfaction.GetSupport(LabelTables.Occupation.Farmer) > 40 Then
-                                    chance += ([Shared].Satisfaction.GetSupport(LabelTables.Occupation.Farmer) - 40)
+                                If [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Farmer) > 40 Then
+                                    chance += ([Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Farmer) - 40)
                                 End If
                             Case LabelTables.Occupation.Merchant
                                 chance += cityInfo.Value8
-                                If [Shared].Satisfaction.GetSupport(LabelTables.Occupation.Merchant) > 55 Then
-                                    chance += ([Shared].Satisfaction.GetSupport(LabelTables.Occupation.Merchant) - 55)
+                                If [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Merchant) > 55 Then
+                                    chance += ([Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Merchant) - 55)
                                 End If
                         End Select
                         Select Case CType(cityInfo.Value6, LabelTables.ClassTier)

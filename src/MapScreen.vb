@@ -153,7 +153,7 @@ Public Class MapScreen
                         ' block below needs its Value1 to be 7.
                         Dim taipu As SextetRecord = [Shared].Events.FindMap(.Stat05)
                         If taipu.Value3 > 0 Then
-                            Dim str As String = [Shared].Satisfaction.eoi(.Stat01) & "/" & taipu.Value3
+                            Dim str As String = [Shared].Satisfaction.CountFourthTypeInGroup(.Stat01) & "/" & taipu.Value3
                             MiscTools.DrawTextWithOutline(gr, str, UiFonts.UiFont14, 2, tilePositions(ctlcnt).X + 20, tilePositions(ctlcnt).Y + 56, 60, 25, Color.SlateBlue, Color.Yellow, StringAlignment.Near, StringAlignment.Near)
                             gr.DrawImage([Shared].Images.Get("農民"), tilePositions(ctlcnt).X + 2, tilePositions(ctlcnt).Y + 56, New Rectangle(0, 0, 18, 18), GraphicsUnit.Pixel)
                         End If

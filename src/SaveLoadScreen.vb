@@ -52,7 +52,7 @@ Public Class SaveLoadScreen
             [Shared].Kingdom.Deserialize(str(2))
             [Shared].Population.Deserialize(str(3))
             [Shared].Turns.Deserialize(str(4))
-            [Shared].Satisfaction.LoadState(str(5))
+            [Shared].Satisfaction.Deserialize(str(5))
             [Shared].Military.Deserialize(str(6))
             ' The play clock restarts and the achievement list is set up again only after all
             ' seven states are in place.
@@ -65,7 +65,7 @@ Public Class SaveLoadScreen
         Dim dpath As String = Application.StartupPath & "\Save\ieokp_" & IDstr & ".sav"
 
         Dim data() As Byte = System.Text.Encoding.Unicode.GetBytes([Shared].Player.BuildSaveSummary())
-        Dim strDATA As String = [Shared].Player.SerializeState() & "," & [Shared].Stats.Serialize() & "," & [Shared].Kingdom.Serialize() & "," & [Shared].Population.Serialize() & "," & [Shared].Turns.Serialize() & "," & [Shared].Satisfaction.SaveState() & "," & [Shared].Military.Serialize()
+        Dim strDATA As String = [Shared].Player.SerializeState() & "," & [Shared].Stats.Serialize() & "," & [Shared].Kingdom.Serialize() & "," & [Shared].Population.Serialize() & "," & [Shared].Turns.Serialize() & "," & [Shared].Satisfaction.Serialize() & "," & [Shared].Military.Serialize()
         Dim olddata() As Byte = System.Text.Encoding.Unicode.GetBytes(strDATA)
         Dim newdata() As Byte = MiscTools.ScrambleBytes(olddata, "僕は王国行政官プラス")
         ' The size is 480 plus newdata.Length bytes. For 100 scrambled bytes, UBound is 99 and the

@@ -207,11 +207,11 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         ' index 0.
         With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.ターン, 1), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
-                tvalu = .Item(RS(row))
+                tvalu = .Arms(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
                 ' The shown text is converted back to Integer and stored in the record, so a
                 ' non-numeric value throws here.
-                .Item(RS(row)) = CType(tvalu, Integer)
+                .Arms(RS(row)) = CType(tvalu, Integer)
             Next
         End With
 
@@ -222,9 +222,9 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
         Dim TB As CounterArray = CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.ターンベスト, 0), CounterArray)
         For row As Integer = 0 To [Shared].Catalog.GetSetting66()
-            tvalu = TB.Item(RS(row))
+            tvalu = TB.Arms(RS(row))
             MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-            TB.Item(RS(row)) = CType(tvalu, Integer)
+            TB.Arms(RS(row)) = CType(tvalu, Integer)
         Next
 
 
@@ -233,9 +233,9 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         MiscTools.DrawStringSmooth(g, "季節の売上", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
         With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.季節, 0), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
-                tvalu = .Item(RS(row))
+                tvalu = .Arms(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-                .Item(RS(row)) = CType(tvalu, Integer)
+                .Arms(RS(row)) = CType(tvalu, Integer)
             Next
         End With
 
@@ -244,9 +244,9 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         MiscTools.DrawStringSmooth(g, "季節ベスト", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
         With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.季節枠最高, 0), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
-                tvalu = .Item(RS(row))
+                tvalu = .Arms(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-                .Item(RS(row)) = CType(tvalu, Integer)
+                .Arms(RS(row)) = CType(tvalu, Integer)
             Next
         End With
 
@@ -256,9 +256,9 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         MiscTools.DrawStringSmooth(g, "総合計", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
         With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.総合計, 0), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
-                tvalu = .Item(RS(row))
+                tvalu = .Arms(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-                .Item(RS(row)) = CType(tvalu, Integer)
+                .Arms(RS(row)) = CType(tvalu, Integer)
             Next
         End With
 
@@ -374,9 +374,9 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
             With CType([Shared].Player.FindStatRecord(期間, ixnow), CounterArray)
                 For row As Integer = 0 To [Shared].Catalog.GetSetting66()
-                    tvalu = .Item(RS(row))
+                    tvalu = .Arms(RS(row))
                     MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * (ixnow - 1), Ynow + row * (Lso + TitleLs), TitleL, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-                    .Item(RS(row)) = CType(tvalu, Integer)
+                    .Arms(RS(row)) = CType(tvalu, Integer)
                 Next
             End With
 
@@ -400,9 +400,9 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
             With CType([Shared].Player.FindStatRecord(期間, ixnow), CounterArray)
                 For row As Integer = 0 To [Shared].Catalog.GetSetting66()
-                    tvalu = .Item(RS(row))
+                    tvalu = .Arms(RS(row))
                     MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * (ctr), 20 + ynext + row * (Lso + TitleLs), TitleL, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-                    .Item(RS(row)) = CType(tvalu, Integer)
+                    .Arms(RS(row)) = CType(tvalu, Integer)
                 Next
             End With
 

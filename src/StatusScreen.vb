@@ -26,11 +26,11 @@ Partial Public Class StatusScreen
         RecList(4) = [Shared].Kingdom.CountUnvisitedRegions()
         RecList(5) = [Shared].Population.CountResearched()
         RecList(6) = [Shared].Population.SumBuildingLevels()
-        RecList(7) = [Shared].Satisfaction.CountResidents()
-        RecList(8) = [Shared].Satisfaction.GetSupportRate(LabelTables.Occupation.Noble)
-        RecList(9) = [Shared].Satisfaction.GetSupportRate(LabelTables.Occupation.Merchant)
-        RecList(10) = [Shared].Satisfaction.GetSupportRate(LabelTables.Occupation.Craftsman)
-        RecList(11) = [Shared].Satisfaction.GetSupportRate(LabelTables.Occupation.Farmer)
+        RecList(7) = [Shared].Satisfaction.GetCitizenCount()
+        RecList(8) = [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Noble)
+        RecList(9) = [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Merchant)
+        RecList(10) = [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Craftsman)
+        RecList(11) = [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Farmer)
         RecList(12) = [Shared].Player.GetTotalScore()
 
         ' Xp is the top edge of the first row and Yp the row height, so row i spans Xp + i * Yp to

@@ -203,7 +203,7 @@ Public Class TownManager
 
             If levelSpec.Rank > 0 Then
                 Dim occupancy As Integer
-                occupancy = [Shared].Satisfaction.eoj(buildingId)
+                occupancy = [Shared].Satisfaction.CountSecondAndThirdTypeInGroup(buildingId)
 
                 score += Fix(occupancy / levelSpec.Rank * 50)
             End If
@@ -2222,7 +2222,7 @@ Public Class TownManager
                         capacity = GetCapacityByType(spec.Gold, level)
 
                         Dim occupancy As Integer
-                        occupancy = [Shared].Satisfaction.eod(.Slot0)
+                        occupancy = [Shared].Satisfaction.CountCitizensByGroup(.Slot0)
                         If capacity > occupancy Then
                             candidates.Add(building)
                         End If
@@ -2245,7 +2245,7 @@ Public Class TownManager
         For Each building In GetBuildingsByCategory(category)
             Dim level As Integer = building.Slot5
             If building.Slot9 > 0 Then level -= 1
-            If GetCapacityByType(GetBuildingKind(building.Slot3).FirstValue, level) > [Shared].Satisfaction.eoj(building.Slot0) Then
+            If GetCapacityByType(GetBuildingKind(building.Slot3).FirstValue, level) > [Shared].Satisfaction.CountSecondAndThirdTypeInGroup(building.Slot0) Then
                 candidates.Add(building)
             End If
         Next
@@ -2676,17 +2676,17 @@ Public Class TownManager
 
         Select Case typeValue
             Case Is = LabelTables.BuildingType.Residential
-                [Shared].Satisfaction.eol(building.Slot0)
+                [Shared].Satisfaction.ClearGroupSlot(building.Slot0)
             Case Is = LabelTables.BuildingType.NobleResidence
-                [Shared].Satisfaction.eol(building.Slot0)
+                [Shared].Satisfaction.ClearGroupSlot(building.Slot0)
             Case Else
                 If category = LabelTables.BuildingCategory.Commercial Then
                     If spec.Rank > 0 Then
-                        [Shared].Satisfaction.eok(LabelTables.Occupation.Merchant, building.Slot0)
+                        [Shared].Satisfaction.ClearAssignments(LabelTables.Occupation.Merchant, building.Slot0)
                     End If
                 ElseIf category = LabelTables.BuildingCategory.Industrial Then
                     If spec.Rank > 0 Then
-                        [Shared].Satisfaction.eok(LabelTables.Occupation.Artisan, building.Slot0)
+                        [Shared].Satisfaction.ClearAssignments(LabelTables.Occupation.Artisan, building.Slot0)
                     End If
                 End If
         End Select
@@ -2894,7 +2894,7 @@ Public Class TownManager
                     level = building.Slot5
                     If building.Slot9 > 0 Then level -= 1
 
-                    income += IncomeForLevel(level, [Shared].Satisfaction.eoj(building.Slot0))
+                    income += IncomeForLevel(level, [Shared].Satisfaction.CountSecondAndThirdTypeInGroup(building.Slot0))
                 End If
             End If
             building = Nothing
@@ -2923,7 +2923,7 @@ Public Class TownManager
                     level = building.Slot5
                     If building.Slot9 > 0 Then level -= 1
 
-                    income += IncomeForLevel(level, [Shared].Satisfaction.eoj(building.Slot0))
+                    income += IncomeForLevel(level, [Shared].Satisfaction.CountSecondAndThirdTypeInGroup(building.Slot0))
                 End If
             End If
             building = Nothing

@@ -32,7 +32,7 @@ Partial Public Class TownScreen
                 If [Shared].Config("alertimprovement") = "0" AndAlso [Shared].Kingdom.HasUnstaffedSite() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
-                If [Shared].Config("alertfood") = "0" AndAlso [Shared].Kingdom.Income + [Shared].Population.TotalLevelBonus() < [Shared].Satisfaction.GetFoodDemand() Then
+                If [Shared].Config("alertfood") = "0" AndAlso [Shared].Kingdom.Income + [Shared].Population.TotalLevelBonus() < [Shared].Satisfaction.GetTotalPopulationWeight() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
                 End If
                 If [Shared].Config("alertstore") = "0" AndAlso [Shared].Population.HasIdleBuilding() Then

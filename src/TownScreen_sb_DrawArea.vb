@@ -189,7 +189,7 @@ Partial Public Class TownScreen
                             iGrowth(1) = [Shared].Population.GetPlotStock(.Slot1, .Slot2)
                             If pBID.Rank > 0 AndAlso pLevel > 0 Then
                                 Dim pSpec As SaveData = [Shared].Population.FindBuildingSpec(pType, pLevel)
-                                If [Shared].Satisfaction.GetWorkers(.Slot0) = pSpec.Rank Then
+                                If [Shared].Satisfaction.CountSecondAndThirdTypeInGroup(.Slot0) = pSpec.Rank Then
                                     iGrowth(2) = 1
                                 End If
                             ElseIf pLevel > 0 Then
@@ -250,9 +250,9 @@ Partial Public Class TownScreen
                             Dim pSpec2 As SaveData = [Shared].Population.FindBuildingSpec(pType, pLevel)
                             Select Case pType
                                 Case LabelTables.BuildingType.House, LabelTables.BuildingType.Manor
-                                    sResident = "居住者 " & [Shared].Satisfaction.GetResidents(.Slot0) & " / " & pSpec2.Rank & "人"
+                                    sResident = "居住者 " & [Shared].Satisfaction.CountCitizensByGroup(.Slot0) & " / " & pSpec2.Rank & "人"
                                 Case Else
-                                    sResident = "労働者 " & [Shared].Satisfaction.GetWorkers(.Slot0) & " / " & pSpec2.Rank & "人"
+                                    sResident = "労働者 " & [Shared].Satisfaction.CountSecondAndThirdTypeInGroup(.Slot0) & " / " & pSpec2.Rank & "人"
                             End Select
                         End If
                         '観光値

@@ -138,7 +138,7 @@ Partial Public Class TownScreen
         [Shared].Kingdom.Initialize([Shared].Player.Workers)
         [Shared].Stats.Reset()
         [Shared].Population.InitializeNewGame()
-        [Shared].Satisfaction.Initialize()
+        [Shared].Satisfaction.InitializeDefaults()
         [Shared].Turns.StartNewGame()
         CenterMap()
         MapPaint()

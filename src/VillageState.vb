@@ -502,7 +502,7 @@ Public Class VillageState
     Public Function IsBuildableHere(ByVal tile As PlayerStatus) As Boolean
         Dim ans As Boolean = False
 
-        Dim gr As Integer = [Shared].Satisfaction.GetWorkerCount(tile.Stat01)
+        Dim gr As Integer = [Shared].Satisfaction.CountFourthTypeInGroup(tile.Stat01)
         If (tile.Stat05 > 0) Then
 
             With [Shared].Events.FindMap(tile.Stat05)
@@ -1148,7 +1148,7 @@ next1:
                 If (.Stat05 > 0) Then
                     Dim hm As SextetRecord = [Shared].Events.FindMap(.Stat05)
                     If (hm.Value3 > 0) Then
-                        Dim hn As Integer = [Shared].Satisfaction.GetWorkerCount(.Stat01)
+                        Dim hn As Integer = [Shared].Satisfaction.CountFourthTypeInGroup(.Stat01)
                         If (hm.Value3 > hn) Then
                             '腕力不足
                             If (.Stat22 = 0 AndAlso .Stat23 > 0) Then
@@ -2004,7 +2004,7 @@ next1:
             .Stat23 = 0
             .Stat20 = 0
             .Stat21 = 0
-            [Shared].Satisfaction.ReleaseWorkers(Occupation.Laborer, .Stat01)
+            [Shared].Satisfaction.ClearAssignments(Occupation.Laborer, .Stat01)
         End With
         [Shared].Player.AddTourists(1)
     End Sub
@@ -2382,7 +2382,7 @@ next1:
     Public Sub CollectOutputs(ByRef list As Collection)
         For Each tile As PlayerStatus In tiles
             If (tile.Stat05 > 0 AndAlso tile.Stat19 = 0 AndAlso tile.Stat21 = 0 AndAlso [Shared].Stats.HasTask(tile.Stat01) = False) Then
-                If ([Shared].Events.FindMap(tile.Stat05).Value3 = [Shared].Satisfaction.GetWorkerCount(tile.Stat01)) Then
+                If ([Shared].Events.FindMap(tile.Stat05).Value3 = [Shared].Satisfaction.CountFourthTypeInGroup(tile.Stat01)) Then
 
                     Select Case CType(tile.Stat05, MapSpotType)
                         Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Orchard
@@ -2406,7 +2406,7 @@ next1:
         Dim al As New ArrayList
         Dim em As New Collection
         For Each tile As PlayerStatus In tiles
-            If (tile.Stat05 > 0 AndAlso tile.Stat19 = 0 AndAlso tile.Stat21 = 0 AndAlso [Shared].Events.FindMap(tile.Stat05).Value3 = [Shared].Satisfaction.GetWorkerCount(tile.Stat01)) Then
+            If (tile.Stat05 > 0 AndAlso tile.Stat19 = 0 AndAlso tile.Stat21 = 0 AndAlso [Shared].Events.FindMap(tile.Stat05).Value3 = [Shared].Satisfaction.CountFourthTypeInGroup(tile.Stat01)) Then
                 '返却されるのは資源か、作っている物に限られる
                 Select Case CType(tile.Stat05, MapSpotType)
                     Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Orchard
