@@ -13,6 +13,12 @@ Partial Public Class BreedingPanel
     End Sub
 
 
+    '選択が変わったとき：牡馬と牝馬がそろったときだけ交配ボタンを押せるようにし、二頭を描き直す
+    Private Sub dfg()
+        OkButton.Enabled = (stallionId > 0 AndAlso mareId > 0)
+        Call DrawHorses(stallionId, mareId)
+    End Sub
+
     Public Sub ShowBreedingScreen()
         stallionId = 0
         mareId = 0

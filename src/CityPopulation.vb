@@ -288,7 +288,7 @@ Public Class CityPopulation
 
                         Dim ilw As Integer = 0
                         Dim ilag() As Integer = {0, 3, 7, 14, 26}
-                        ilw = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Prison)
+                        ilw = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.PrisonHouse)
                         revbad += ilag(ilw)
                         ilw = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Tannery)
                         revbad += ilag(ilw)

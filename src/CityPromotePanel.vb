@@ -33,7 +33,7 @@ Partial Public Class CityPromotePanel
     Private Sub ExecutePromote() Handles MyBase.OkClicked
 
         If [Shared].Player.HasSpareOrders() = False Then
-            Me.ShowAlert("命令書が足りません", False, "はい", False)
+            Me.ShowMessage("命令書が足りません", False, "はい", False)
 
             Return
         End If
@@ -84,12 +84,21 @@ Partial Public Class CityPromotePanel
             OkButton.Enabled = True
 
         End If
-        drawCMGC(0)
+        drawCMGC()
 
 
     End Sub
 
 #Region "描画"
+    ''' <summary>
+    ''' clickRow2 が数えた選択都市数 hid と宣伝費用 MP を所持金と並べて描く
+    ''' </summary>
+    Private Sub drawCMGC()
+        Using g As Graphics = CreateOverlayGraphics(True, 50)
+            MiscTools.DrawTextWithOutline(g, "選択" & hid & "都市 宣伝費用 " & MP & "エニス / 所持金 " & [Shared].Player.Funds & "エニス", UiFonts.UiFont14, 0, 20, 520, 500, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
+        End Using
+        Refresh()
+    End Sub
     Private Sub Panel_Activated() Handles MyBase.Activated
     End Sub
 #End Region
@@ -104,7 +113,7 @@ Partial Public Class CityPromotePanel
         MP = 0
         ResetList()
 
-        drawCMGC(0)
+        drawCMGC()
 
         Dim cities As ArrayList = [Shared].Player.GetCityRows()
 
@@ -116,7 +125,7 @@ Partial Public Class CityPromotePanel
             'ないとき
             GraphicsHelpers.AddTextBlock(_messages, "宣伝できる都市がありません", -10000, "", "", Me.OriginX, Me.OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
 
-            drawCMGC(0)
+            drawCMGC()
 
         End If
     End Sub

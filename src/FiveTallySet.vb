@@ -50,6 +50,14 @@ Partial Public Class FiveTallySet
         End Set
     End Property
 
+    Private Sub Initialize(ByRef context As String)
+        store1 = New BoundedCounter(context, 0, "")
+        store2 = New BoundedCounter(context, 0, "")
+        store3 = New BoundedCounter(context, 0, "")
+        store4 = New BoundedCounter(context, 0, "")
+        store5 = New BoundedCounter(context, 0, "")
+    End Sub
+
     Public Sub New(ByRef context As String)
         Initialize(context)
     End Sub

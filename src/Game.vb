@@ -155,8 +155,8 @@ Public Class ColumnComparer
             ' Equal cell text falls back to the Item values of the same column, parsed as
             ' integers.
             If result = 0 Then
-                result = Integer.Parse(leftRow.Item(column)) - _
-                            Integer.Parse(rightRow.Item(column))
+                result = Integer.Parse(leftRow.Numbers(column)) - _
+                            Integer.Parse(rightRow.Numbers(column))
             End If
             If result = 0 Then
                 CompareColumn(leftRow, rightRow, result, level + 1)
@@ -584,6 +584,14 @@ Public Class VersionTriple
     Public Function Format() As String
         ' No zero padding: 1, 2, 3 gives "1:2:3".
         Return hourPart & ":" & minutePart & ":" & secondPart
+    End Function
+    'プレイ時間に経過秒数を足し、足した後の「時:分:秒」を返す
+    Public Function FormatElapsed(ByVal seconds As Long) As String
+        Dim total As Long = hourPart * 3600L + minutePart * 60L + secondPart + seconds
+        hourPart = CInt(total \ 3600)
+        minutePart = CInt((total \ 60) Mod 60)
+        secondPart = CInt(total Mod 60)
+        Return Format()
     End Function
     Public Sub Reset()
         hourPart = 0

@@ -1055,7 +1055,7 @@ Partial Public Class HorseRanch
 
         ' HorseAppraisal gates detail: above 0 shows trait marks, growth and the pregnancy
         ' countdown, and above 1 also shows the maturity countdown and generation.
-        Dim mutMin As Integer = [Shared].Player(LabelTables.RewardKind.HorseAppraisal)
+        Dim mutMin As Integer = [Shared].Player(LabelTables.RewardKind.CarriageHorse)
         For Each sv As ControllerSettings In horses
             Dim flag As Boolean = False
 
@@ -1284,7 +1284,7 @@ Partial Public Class HorseRanch
                     ' The generation column is only added when opt > 0, so the index of every
                     ' later column depends on opt.
                     If opt > 0 Then
-                        If [Shared].Player(LabelTables.RewardKind.HorseAppraisal) > 1 Then
+                        If [Shared].Player(LabelTables.RewardKind.CarriageHorse) > 1 Then
                             row.AppendText = svp.Level7
                         Else
                             row.AppendText = "不明"
@@ -1367,7 +1367,7 @@ Partial Public Class HorseRanch
                         row.AppendText = GetTraitMarks(.PrimaryLevel, 2)
                         row.AppendText = GetTraitMarks(.PrimaryLevel, 3)
 
-                        If [Shared].Player(LabelTables.RewardKind.HorseAppraisal) > 1 Then
+                        If [Shared].Player(LabelTables.RewardKind.CarriageHorse) > 1 Then
                             row.AppendText = .Level7
                         Else
                             row.AppendText = "不明"
@@ -1412,7 +1412,7 @@ Partial Public Class HorseRanch
         Try
             ' Each of the five flags in group id (1 = D flags, 2 = B, 3 = C) becomes "o" or
             ' "-". Any other id gives "-----".
-            If [Shared].Player(LabelTables.RewardKind.HorseAppraisal) > 0 Then
+            If [Shared].Player(LabelTables.RewardKind.CarriageHorse) > 0 Then
                 Dim svc As ControllerSettings = FindHorse(idp)
                 Dim marks(4) As Boolean
 
@@ -1458,7 +1458,7 @@ Partial Public Class HorseRanch
     Private Function GetGrowthLabel(idp As Integer) As String
         GetGrowthLabel = ""
 
-        If [Shared].Player(LabelTables.RewardKind.HorseAppraisal) > 0 Then
+        If [Shared].Player(LabelTables.RewardKind.CarriageHorse) > 0 Then
             ' The labels follow the Level9 grade from 1 (slowest) to 5. Values outside 1 to 5
             ' give an empty string.
             Select Case idp

@@ -817,7 +817,7 @@ Public Class KingdomState
 
         For Each upgrade As CoordBlock In upgrades
             Select Case CType(upgrade.Slot1, LabelTables.RewardKind)
-                Case LabelTables.RewardKind.FoodAid To LabelTables.RewardKind.MaterialAid
+                Case LabelTables.RewardKind.Food To LabelTables.RewardKind.Resources
                     upgrade.Slot2 = 0
             End Select
         Next
@@ -1166,7 +1166,7 @@ Public Class KingdomState
         Dim found As Boolean = False
         If [Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Noble) > 0 Then
             Select Case kind
-                Case LabelTables.RewardKind.FoodAid To LabelTables.RewardKind.MaterialAid
+                Case LabelTables.RewardKind.Food To LabelTables.RewardKind.Resources
                     amount = 0
             End Select
         End If
@@ -1190,9 +1190,9 @@ Public Class KingdomState
     Public Function GetUpgradeCost(ByVal kind As LabelTables.RewardKind, ByVal level As Integer) As Integer
         Dim cost As Integer = 0
         Select Case kind
-            Case LabelTables.RewardKind.TradePermit
+            Case LabelTables.RewardKind.DistrictExpansion
                 cost = (level + 1) * 25
-            Case LabelTables.RewardKind.FoodAid
+            Case LabelTables.RewardKind.Food
                 If level = 0 Then
                     cost = 5
                 ElseIf level = 1 Then
@@ -1200,7 +1200,7 @@ Public Class KingdomState
                 Else
                     cost = 40
                 End If
-            Case LabelTables.RewardKind.HorseExpert
+            Case LabelTables.RewardKind.CarriageHorse
                 cost = (level + 1) * 30
             Case LabelTables.RewardKind.Rank2Formation
                 cost = 25
@@ -1210,7 +1210,7 @@ Public Class KingdomState
                 cost = 100
             Case LabelTables.RewardKind.Rank5Formation
                 cost = 200
-            Case LabelTables.RewardKind.MaterialAid
+            Case LabelTables.RewardKind.Resources
                 If level = 0 Then
                     cost = 5
                 ElseIf level = 1 Then
@@ -1218,7 +1218,7 @@ Public Class KingdomState
                 Else
                     cost = 40
                 End If
-            Case LabelTables.RewardKind.FundsAid
+            Case LabelTables.RewardKind.Funds
                 If level = 0 Then
                     cost = 5
                 ElseIf level = 1 Then
@@ -1226,19 +1226,19 @@ Public Class KingdomState
                 Else
                     cost = 40
                 End If
-            Case LabelTables.RewardKind.OrderSheet
+            Case LabelTables.RewardKind.Order
                 cost = (level + 1) * 20
-            Case LabelTables.RewardKind.OrdinanceSlot
+            Case LabelTables.RewardKind.Ordinance
                 cost = (level + 1) * 10
-            Case LabelTables.RewardKind.UnitSlot
+            Case LabelTables.RewardKind.UnitDeployCount
                 cost = (level + 1) * 15
-            Case LabelTables.RewardKind.OrbAid
+            Case LabelTables.RewardKind.Jewel
                 Dim orbCost As Integer = (level + 1) * 5
                 If orbCost > 100 Then
                     orbCost = 100
                 End If
                 cost = orbCost
-            Case LabelTables.RewardKind.FormationLimit
+            Case LabelTables.RewardKind.FormationLimitRelease
                 cost = CInt(Math.Pow(level * 2 + 2, 2) * 10)
             Case Else
                 MiscTools.LogValues(CStr(CInt(kind)), CStr(level), "", "", False, True)
@@ -1250,7 +1250,7 @@ Public Class KingdomState
     Public Function GetAidAmount(ByVal kind As LabelTables.RewardKind, ByVal level As Integer) As Integer
         Dim amount As Integer = 0
         Select Case kind
-            Case LabelTables.RewardKind.FoodAid
+            Case LabelTables.RewardKind.Food
                 If level = 0 Then
                     amount = 20
                 ElseIf level = 1 Then
@@ -1258,7 +1258,7 @@ Public Class KingdomState
                 Else
                     amount = 300
                 End If
-            Case LabelTables.RewardKind.MaterialAid
+            Case LabelTables.RewardKind.Resources
                 If level = 0 Then
                     amount = 40
                 ElseIf level = 1 Then
@@ -1266,7 +1266,7 @@ Public Class KingdomState
                 Else
                     amount = 600
                 End If
-            Case LabelTables.RewardKind.FundsAid
+            Case LabelTables.RewardKind.Funds
                 If level = 0 Then
                     amount = 1000
                 ElseIf level = 1 Then
@@ -1284,15 +1284,15 @@ Public Class KingdomState
     Public Function GetUpgradeLabel(ByVal kind As LabelTables.RewardKind, Optional ByVal level As Integer = 0) As String
         Dim label As String = ""
         Select Case kind
-            Case LabelTables.RewardKind.TradePermit
+            Case LabelTables.RewardKind.DistrictExpansion
                 label = [Shared].Catalog.GetRewardKindLabel(kind) & "の許可"
-            Case LabelTables.RewardKind.UnitSlot
+            Case LabelTables.RewardKind.UnitDeployCount
                 label = [Shared].Catalog.GetRewardKindLabel(kind) & "を1枠増加"
             Case LabelTables.RewardKind.Rank2Formation, LabelTables.RewardKind.Rank3Formation, LabelTables.RewardKind.Rank4Formation, LabelTables.RewardKind.Rank5Formation
                 label = [Shared].Catalog.GetRewardKindLabel(kind) & "の運用許可"
-            Case LabelTables.RewardKind.OrderSheet
+            Case LabelTables.RewardKind.Order
                 label = [Shared].Catalog.GetRewardKindLabel(kind) & "を1枚増加"
-            Case LabelTables.RewardKind.HorseExpert
+            Case LabelTables.RewardKind.CarriageHorse
                 If level = 0 Then
                     label = "馬車馬博士の派遣"
                 ElseIf level = 1 Then
@@ -1300,13 +1300,13 @@ Public Class KingdomState
                 Else
                     label = "馬車馬仙人の派遣"
                 End If
-            Case LabelTables.RewardKind.OrdinanceSlot
+            Case LabelTables.RewardKind.Ordinance
                 label = [Shared].Catalog.GetRewardKindLabel(kind) & "を1枠増加"
-            Case LabelTables.RewardKind.FoodAid, LabelTables.RewardKind.FundsAid, LabelTables.RewardKind.MaterialAid
+            Case LabelTables.RewardKind.Food, LabelTables.RewardKind.Funds, LabelTables.RewardKind.Resources
                 label = [Shared].Catalog.GetRewardKindLabel(kind) & CStr(GetAidAmount(kind, level)) & "の援助"
-            Case LabelTables.RewardKind.OrbAid
+            Case LabelTables.RewardKind.Jewel
                 label = [Shared].Catalog.GetRewardKindLabel(kind) & "を1個援助"
-            Case LabelTables.RewardKind.FormationLimit
+            Case LabelTables.RewardKind.FormationLimitRelease
                 label = "ランク" & CStr(level + 1) & "の陣形制限を解除"
         End Select
         Return label
@@ -1315,14 +1315,14 @@ Public Class KingdomState
     '選択できる強化の一覧を返す
     Public Function GetAvailableOptions() As ArrayList
         Dim options As New ArrayList()
-        If Me(LabelTables.RewardKind.TradePermit) < 12 Then
-            options.Add(CreateOptionRow(LabelTables.RewardKind.TradePermit, Me(LabelTables.RewardKind.TradePermit)))
+        If Me(LabelTables.RewardKind.DistrictExpansion) < 12 Then
+            options.Add(CreateOptionRow(LabelTables.RewardKind.DistrictExpansion, Me(LabelTables.RewardKind.DistrictExpansion)))
         End If
-        If Me(LabelTables.RewardKind.UnitSlot) < 5 Then
-            options.Add(CreateOptionRow(LabelTables.RewardKind.UnitSlot, Me(LabelTables.RewardKind.UnitSlot)))
+        If Me(LabelTables.RewardKind.UnitDeployCount) < 5 Then
+            options.Add(CreateOptionRow(LabelTables.RewardKind.UnitDeployCount, Me(LabelTables.RewardKind.UnitDeployCount)))
         End If
-        If Me(LabelTables.RewardKind.OrderSheet) < 5 Then
-            options.Add(CreateOptionRow(LabelTables.RewardKind.OrderSheet, Me(LabelTables.RewardKind.OrderSheet)))
+        If Me(LabelTables.RewardKind.Order) < 5 Then
+            options.Add(CreateOptionRow(LabelTables.RewardKind.Order, Me(LabelTables.RewardKind.Order)))
         End If
         If Me(LabelTables.RewardKind.Rank2Formation) < 1 Then
             options.Add(CreateOptionRow(LabelTables.RewardKind.Rank2Formation, 0))
@@ -1336,32 +1336,32 @@ Public Class KingdomState
         If Me(LabelTables.RewardKind.Rank5Formation) < 1 Then
             options.Add(CreateOptionRow(LabelTables.RewardKind.Rank5Formation, 0))
         End If
-        If Me(LabelTables.RewardKind.FormationLimit) < 5 Then
-            options.Add(CreateOptionRow(LabelTables.RewardKind.FormationLimit, Me(LabelTables.RewardKind.FormationLimit)))
+        If Me(LabelTables.RewardKind.FormationLimitRelease) < 5 Then
+            options.Add(CreateOptionRow(LabelTables.RewardKind.FormationLimitRelease, Me(LabelTables.RewardKind.FormationLimitRelease)))
         End If
-        If Me(LabelTables.RewardKind.HorseExpert) < 3 Then
-            options.Add(CreateOptionRow(LabelTables.RewardKind.HorseExpert, Me(LabelTables.RewardKind.HorseExpert)))
+        If Me(LabelTables.RewardKind.CarriageHorse) < 3 Then
+            options.Add(CreateOptionRow(LabelTables.RewardKind.CarriageHorse, Me(LabelTables.RewardKind.CarriageHorse)))
         End If
-        If Me(LabelTables.RewardKind.OrdinanceSlot) < 9 Then
-            options.Add(CreateOptionRow(LabelTables.RewardKind.OrdinanceSlot, Me(LabelTables.RewardKind.OrdinanceSlot)))
+        If Me(LabelTables.RewardKind.Ordinance) < 9 Then
+            options.Add(CreateOptionRow(LabelTables.RewardKind.Ordinance, Me(LabelTables.RewardKind.Ordinance)))
         End If
-        If Me(LabelTables.RewardKind.FoodAid) < 1 Then
+        If Me(LabelTables.RewardKind.Food) < 1 Then
             For i As Integer = 0 To 2
-                options.Add(CreateOptionRow(LabelTables.RewardKind.FoodAid, i))
+                options.Add(CreateOptionRow(LabelTables.RewardKind.Food, i))
             Next
         End If
-        If Me(LabelTables.RewardKind.MaterialAid) < 1 Then
+        If Me(LabelTables.RewardKind.Resources) < 1 Then
             For i As Integer = 0 To 2
-                options.Add(CreateOptionRow(LabelTables.RewardKind.MaterialAid, i))
+                options.Add(CreateOptionRow(LabelTables.RewardKind.Resources, i))
             Next
         End If
-        If Me(LabelTables.RewardKind.FundsAid) < 1 Then
+        If Me(LabelTables.RewardKind.Funds) < 1 Then
             For i As Integer = 0 To 2
-                options.Add(CreateOptionRow(LabelTables.RewardKind.FundsAid, i))
+                options.Add(CreateOptionRow(LabelTables.RewardKind.Funds, i))
             Next
         End If
         If Not AidUsed Then
-            options.Add(CreateOptionRow(LabelTables.RewardKind.OrbAid, Me(LabelTables.RewardKind.OrbAid)))
+            options.Add(CreateOptionRow(LabelTables.RewardKind.Jewel, Me(LabelTables.RewardKind.Jewel)))
         End If
         Return options
     End Function
@@ -1386,20 +1386,20 @@ Public Class KingdomState
     Public Sub PurchaseOption(ByVal kind As LabelTables.RewardKind, ByVal level As Integer)
         If GetUpgradeCost(kind, level) <= KingdomPoints Then
             Select Case kind
-                Case LabelTables.RewardKind.FoodAid
+                Case LabelTables.RewardKind.Food
                     AddFood(GetAidAmount(kind, level))
-                Case LabelTables.RewardKind.MaterialAid
+                Case LabelTables.RewardKind.Resources
                     AddMaterials(GetAidAmount(kind, level))
                     AddArtisans(GetAidAmount(kind, level))
-                Case LabelTables.RewardKind.FundsAid
+                Case LabelTables.RewardKind.Funds
                     AddFunds(GetAidAmount(kind, level))
-                Case LabelTables.RewardKind.OrderSheet
+                Case LabelTables.RewardKind.Order
                     AddOrders(1)
-                Case LabelTables.RewardKind.OrdinanceSlot
+                Case LabelTables.RewardKind.Ordinance
                     AddOrdinanceSlots(1)
-                Case LabelTables.RewardKind.UnitSlot
+                Case LabelTables.RewardKind.UnitDeployCount
                     AddUnitSlots(1)
-                Case LabelTables.RewardKind.OrbAid
+                Case LabelTables.RewardKind.Jewel
                     AddRenown(1)
                     AidUsed = True
             End Select
@@ -1456,7 +1456,7 @@ Public Class KingdomState
             Case LabelTables.CityPolicy.Healthcare
                 cost = [Shared].Satisfaction.GetCitizenCount() * 4
             Case LabelTables.CityPolicy.NeighborhoodWatch
-                cost = [Shared].Population.CountBuildingsOfType(LabelTables.BuildingType.Housing, True) * 10
+                cost = [Shared].Population.CountBuildingsOfType(LabelTables.BuildingType.GeneralResidence, True) * 10
             Case LabelTables.CityPolicy.TourismPromotion
                 cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Tourism) * 10
             Case LabelTables.CityPolicy.FreeMarket
@@ -1572,7 +1572,7 @@ Public Class KingdomState
                     available = False
                 End If
             Case LabelTables.CityPolicy.CityGuard
-                If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Guardhouse) < 3 Then
+                If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Gendarmerie) < 3 Then
                     available = False
                 End If
         End Select
@@ -2184,7 +2184,7 @@ Public Class KingdomState
                     Case "建物"
                         reached = True
                     Case "宝珠"
-                        If [Shared].Player.Renown > 0 OrElse Me(LabelTables.RewardKind.OrbAid) > 0 OrElse [Shared].Military.HasAnyExtraStat() Then
+                        If [Shared].Player.Renown > 0 OrElse Me(LabelTables.RewardKind.Jewel) > 0 OrElse [Shared].Military.HasAnyExtraStat() Then
                             reached = True
                         End If
                     Case "観光客"
@@ -2224,15 +2224,15 @@ Public Class KingdomState
                             reached = True
                         End If
                     Case "馬車馬2"
-                        If Me(LabelTables.RewardKind.HorseExpert) > 0 Then
+                        If Me(LabelTables.RewardKind.CarriageHorse) > 0 Then
                             reached = True
                         End If
                     Case "馬車馬3"
-                        If Me(LabelTables.RewardKind.HorseExpert) > 1 Then
+                        If Me(LabelTables.RewardKind.CarriageHorse) > 1 Then
                             reached = True
                         End If
                     Case "馬車馬4"
-                        If Me(LabelTables.RewardKind.HorseExpert) > 2 Then
+                        If Me(LabelTables.RewardKind.CarriageHorse) > 2 Then
                             reached = True
                         End If
                     Case "錬金釜制限"
@@ -2454,7 +2454,7 @@ Public Class KingdomState
     Public Sub ClearTemporaryUpgrades()
         For Each upgrade As CoordBlock In upgrades
             Select Case CType(upgrade.Slot1, LabelTables.RewardKind)
-                Case LabelTables.RewardKind.FoodAid To LabelTables.RewardKind.MaterialAid
+                Case LabelTables.RewardKind.Food To LabelTables.RewardKind.Resources
                     upgrade.Slot2 = 0
             End Select
         Next

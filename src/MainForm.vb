@@ -136,7 +136,7 @@ Public Class MainForm
         End If
         If aaa Then
             Call fTitle.SetProgress("画面構築")
-            Call [Shared].Achievements.Initialize()
+            Call [Shared].Player.ResetAchievements()
             Call ScenarioData.RegisterScenario()
             Call fTitle.SetStatus("メイン画面")
             ' cMain exists only when every step succeeded, and its events connect through

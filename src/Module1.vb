@@ -81,7 +81,7 @@ Public Module [Shared]
         GraphicsHelpers.AddTextBlock(items, Military.CountDeployedUnits() & " / " & Military.CountActiveUnits() & " / " & Player.UnitSlots, -10000, "", "", 1140, 0, 140, 20, StringAlignment.Center, Nothing, "")
         ' & binds looser than +, so the level is added first. For example, 4 researched at
         ' lord level 2 gives "4 / 3".
-        GraphicsHelpers.AddTextBlock(items, Population.CountResearched() & " / " & Player(LabelTables.RewardKind.LordLevel) + 1, -10000, "", "", 200, 20, 80, 20, StringAlignment.Center, Nothing, "")
+        GraphicsHelpers.AddTextBlock(items, Population.CountResearched() & " / " & Player(LabelTables.RewardKind.DistrictExpansion) + 1, -10000, "", "", 200, 20, 80, 20, StringAlignment.Center, Nothing, "")
         Dim populationText As String = ""
         Dim populationWeight As Integer = Satisfaction.GetTotalPopulationWeight()
         ' The population limit is income plus the level bonus. Weight above it is shown in

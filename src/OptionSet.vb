@@ -29,6 +29,31 @@ Partial Public Class OptionSet
     Private _flag14 As BoundedCounter
     Private _flag15 As BoundedCounter
 
+    Private Sub fzl(ByRef key As String)
+        _intValue1 = New BoundedCounter(key, 0, "")
+        _intValue2 = New BoundedCounter(key, 0, "")
+        _intValue3 = New BoundedCounter(key, 0, "")
+        _intValue4 = New BoundedCounter(key, 0, "")
+        _intValue5 = New BoundedCounter(key, 0, "")
+        _intValue6 = New BoundedCounter(key, 0, "")
+        _intValue7 = New BoundedCounter(key, 0, "")
+        _flag1 = New BoundedCounter(key, 0, "")
+        _flag2 = New BoundedCounter(key, 0, "")
+        _flag3 = New BoundedCounter(key, 0, "")
+        _flag4 = New BoundedCounter(key, 0, "")
+        _flag5 = New BoundedCounter(key, 0, "")
+        _flag6 = New BoundedCounter(key, 0, "")
+        _flag7 = New BoundedCounter(key, 0, "")
+        _flag8 = New BoundedCounter(key, 0, "")
+        _flag9 = New BoundedCounter(key, 0, "")
+        _flag10 = New BoundedCounter(key, 0, "")
+        _flag11 = New BoundedCounter(key, 0, "")
+        _flag12 = New BoundedCounter(key, 0, "")
+        _flag13 = New BoundedCounter(key, 0, "")
+        _flag14 = New BoundedCounter(key, 0, "")
+        _flag15 = New BoundedCounter(key, 0, "")
+    End Sub
+
     ''' <summary>
     ''' Loads one row of seven numbers followed by fifteen flag columns, in the field order declared
     ''' above.

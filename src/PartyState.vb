@@ -155,7 +155,7 @@ Public Class PartyState
         ' the twenty stat counters in 10 to 29 and the extra stats in 30.
         Dim parts(30) As String
         For Each unit As SettingsRecord In Me.units
-            parts(0) = parts(0) & unit.ToSaveString() & ":"
+            parts(0) = parts(0) & unit.ToDelimitedString() & ":"
         Next
         parts(0) = MiscTools.RemoveLastChar(parts(0))
         For Each formation As ThreeCounterSet In Me.lines
@@ -697,10 +697,10 @@ Public Class PartyState
                     Case LabelTables.Skill.Focus
                         ' One building type with a count of two or more is enough. The three
                         ' types are alternatives, not a sum.
-                        If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.SignalTower) >= 2 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Lighthouse) >= 2 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.RuinFinder) >= 2 Then granted = True
+                        If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.SwordDojo) >= 2 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.SpearDojo) >= 2 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.ArcheryRange) >= 2 Then granted = True
                     Case LabelTables.Skill.MentalUnity
                         If Me.GetSkillCount(LabelTables.Skill.Focus) >= 50 Then
-                            If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.SignalTower) >= 4 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Lighthouse) >= 4 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.RuinFinder) >= 4 Then
+                            If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.SwordDojo) >= 4 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.SpearDojo) >= 4 OrElse [Shared].Population.GetMaxLevel(LabelTables.BuildingType.ArcheryRange) >= 4 Then
                                 granted = True
                             End If
                         End If
@@ -1212,7 +1212,7 @@ Public Class PartyState
                         row.AppendText = CStr(person.ScoreValue1)
                         ' A person already fielding a unit is hidden only while the commander
                         ' level is below its rank.
-                        If Me.IsLineIdFree(person.ScoreValue1) = False AndAlso [Shared].Player(LabelTables.RewardKind.CommanderLevel) < person.ScoreValue18 Then
+                        If Me.IsLineIdFree(person.ScoreValue1) = False AndAlso [Shared].Player(LabelTables.RewardKind.FormationLimitRelease) < person.ScoreValue18 Then
                             isVisible = False
                         End If
                     ElseIf mode = 1 Then

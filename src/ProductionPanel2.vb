@@ -64,7 +64,7 @@ Public Class ProductionPanel2
         _listTitle = [Shared].Catalog.GetBuildingTypeLabel(typ1) & "リスト"
 
         ' Only the shop type uses the quantity slider. Every other type hides it and submits 0.
-        If typ1 = LabelTables.BuildingType.cm_tenpo Then
+        If typ1 = LabelTables.BuildingType.Shop Then
             ' 数量設定
 
             cSlider.Visible = True
@@ -88,7 +88,7 @@ Public Class ProductionPanel2
             cSlider.Visible = False
             lStorage.Shown = False
             ' Dining hall recipes get a note that they do not draw ingredients from the warehouse.
-            If typ1 = LabelTables.BuildingType.cm_syokudou Then
+            If typ1 = LabelTables.BuildingType.Canteen Then
 
                 GraphicsHelpers.AddTextBlock(_messages, "食堂の料理は倉庫から原料を消費しません", -10000, "", "", 20, 580, 300, 20, StringAlignment.Near, UiFonts.UiFont14Bold, "")
             End If
@@ -156,7 +156,7 @@ Public Class ProductionPanel2
         ' Stays 0 for every type but cm_tenpo, so the handler receives 0 when no quantity applies.
         Dim slider1 As Integer = 0
         Select Case typ1
-            Case LabelTables.BuildingType.cm_tenpo
+            Case LabelTables.BuildingType.Shop
                 slider1 = cSlider(False)
         End Select
         RaiseEvent SelectionConfirmed(id1, slider1)
@@ -186,7 +186,7 @@ Public Class ProductionPanel2
         ' For these three types the cursor moves to OK on every hover, even when no row was
         ' accepted.
         Select Case typ1
-            Case LabelTables.BuildingType.cm_tenpo, LabelTables.BuildingType.cm_syokudou, LabelTables.BuildingType.cm_strage_syokuhin
+            Case LabelTables.BuildingType.Shop, LabelTables.BuildingType.Canteen, LabelTables.BuildingType.Warehouse
                 CenterCursorOnOk()
         End Select
 

@@ -5,6 +5,13 @@ Partial Public Class ReadonlyStats
     Private _valueC As BoundedCounter
     Private _valueD As BoundedCounter
 
+    Private Sub fxs(ByRef key As String)
+        _valueA = New BoundedCounter(key, 0, "")
+        _valueB = New BoundedCounter(key, 0, "")
+        _valueC = New BoundedCounter(key, 0, "")
+        _valueD = New BoundedCounter(key, 0, "")
+    End Sub
+
     Public Sub LoadCsv(ByVal line As String)
         Dim key As String = "体験版　僕は王国行政官プラス"
         ' fxs receives the same constant key the other loaders use. The counters are written right

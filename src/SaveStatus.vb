@@ -12,6 +12,17 @@ Partial Public Class SaveStatus
     Public Sub New()
 
     End Sub
+    Private Sub InitializeCounters(ByRef line As String)
+        mHp = New BoundedCounter(line, 0, "")
+        mMp = New BoundedCounter(line, 0, "")
+        mAttack = New BoundedCounter(line, 0, "")
+        mDefense = New BoundedCounter(line, 0, "")
+        mSpeed = New BoundedCounter(line, 0, "")
+        mLuck = New BoundedCounter(line, 0, "")
+        mIntellect = New BoundedCounter(line, 0, "")
+        mCharm = New BoundedCounter(line, 0, "")
+        mGold = New BoundedCounter(line, 0, "")
+    End Sub
     ''' <summary>
     ''' Needs at least 9 comma-separated integer fields. Fewer throws IndexOutOfRangeException, and
     ''' a non-numeric field throws InvalidCastException.

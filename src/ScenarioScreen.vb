@@ -66,11 +66,11 @@ Public Class ScenarioScreen
         ' Ids of zero or less draw no portrait, and the speaker name overlays the bottom 30 pixels
         ' of the portrait box.
         If Faceid > 0 Then
-            dc.DrawImage([Shared].Images.Get([Shared].Missions.GetFaceImageName(Faceid)), _
+            dc.DrawImage([Shared].Images.Get([Shared].Missions.GetDescription(Faceid)), _
                         DistitilePos.Left + DistitileFacepicPos.Left, DistitilePos.Top + DistitileFacepicPos.Top, _
                         New Rectangle(0, 0, DistitileFacepicPos.Width, DistitileFacepicPos.Height), GraphicsUnit.Pixel)
 
-            MiscTools.DrawTextWithOutline(dc, [Shared].Missions.GetSpeakerName(Faceid), DistitleFont, 1, _
+            MiscTools.DrawTextWithOutline(dc, [Shared].Missions.GetName(Faceid), DistitleFont, 1, _
                         DistitilePos.Left + DistitileFacepicPos.Left, DistitilePos.Top + DistitileFacepicPos.Top + DistitileFacepicPos.Height - 30, _
                         DistitileFacepicPos.Width, 30, _
                         Color.White, Color.Black, StringAlignment.Center, StringAlignment.Center)
@@ -108,7 +108,7 @@ Public Class ScenarioScreen
 
         NowSceneID = SceneID
         Using g = Graphics.FromImage(Disp.Image)
-            g.DrawImage([Shared].Images.Get([Shared].Missions.GetBackgroundName(SceneID)), 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
+            g.DrawImage([Shared].Images.Get([Shared].Missions.GetLabel(SceneID)), 0, 0, New Rectangle(0, 0, Disp.Width, Disp.Height), GraphicsUnit.Pixel)
         End Using
 
         With Disp
@@ -120,14 +120,14 @@ Public Class ScenarioScreen
         End With
 
         Using g = Graphics.FromImage(Disp.Image)
-            Dim MsgMax = [Shared].Missions.GetMessageCount(SceneID)
-            Dim NowBack As String = [Shared].Missions.GetBackgroundName(SceneID)
+            Dim MsgMax = [Shared].Missions.CountLots(SceneID)
+            Dim NowBack As String = [Shared].Missions.GetLabel(SceneID)
 
             ' Messages are numbered from 1, and a scene with zero messages hides and ends
             ' immediately.
             For i = 1 To MsgMax
                 Doing = True
-                Dim rec = [Shared].Missions.GetMessage(NowSceneID, i)
+                Dim rec = [Shared].Missions.FindLot(NowSceneID, i)
 
                 Dim false_flg As Boolean = True
                 ' A line with no speaker and a slash in its caption is a command, not dialogue.
@@ -142,7 +142,7 @@ Public Class ScenarioScreen
                             false_flg = False
                             GetImageFlg = False
                             If _s(1) = "init" Then
-                                NowBack = [Shared].Missions.GetBackgroundName(SceneID)
+                                NowBack = [Shared].Missions.GetLabel(SceneID)
                             Else
                                 NowBack = _s(1)
                             End If

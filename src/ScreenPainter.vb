@@ -407,7 +407,7 @@ Module ScreenPainter
         '
         ' ステータス(世代)
         '
-        Dim 引退系統の能力 As Integer = [Shared].Player(LabelTables.RewardKind.PedigreeInsight)
+        Dim 引退系統の能力 As Integer = [Shared].Player(LabelTables.RewardKind.CarriageHorse)
         Dim Msg As String = "世代"
         If 引退系統の能力 > 1 Then
             Msg &= 世代.Level7

@@ -34,21 +34,21 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
                 If v.Stat2 <= 0 Then Continue For
                 Dim dat As ItemRecord = [Shared].Events.FindFaction(v.Stat2)
                 Select Case dSellRace
-                    Case LabelTables.BuildingType.dedigoods
+                    Case LabelTables.BuildingType.Stable
                         If v.Stat2 <= 0 Then Continue For
                         shoppingNum += 1
                         shoppingCost += [Shared].Stats.GetProductionCost(v.Stat2, True)
-                    Case LabelTables.BuildingType.realEstate
+                    Case LabelTables.BuildingType.Workshop
                         shoppingNum += dat.Value18
                         shoppingCost += [Shared].Stats.GetProductionCost(v.Stat2)
-                    Case LabelTables.BuildingType.goods
+                    Case LabelTables.BuildingType.Shop
                         shoppingNum += dat.Value17 * v.Stat3
                         shoppingCost += [Shared].Stats.GetProductionCost(v.Stat2, True) * v.Stat3
                 End Select
             Next
             text = "コスト　" & CStr(shoppingNum) & "/" & CStr(formL)
             MiscTools.DrawTextWithOutline(grp, text, UiFonts.UiFont14, 0, messX, messY, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
-            If dSellRace = LabelTables.BuildingType.realEstate Then
+            If dSellRace = LabelTables.BuildingType.Workshop Then
                 MiscTools.DrawTextWithOutline(grp, "原料費 " & CStr(shoppingCost), UiFonts.UiFont14, 0, messX + 200, messY, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
             Else
                 MiscTools.DrawTextWithOutline(grp, "仕入費 " & CStr(shoppingCost), UiFonts.UiFont14, 0, messX + 200, messY, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
@@ -92,7 +92,7 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
         GraphicsHelpers.AddTextBlock(_messages, [Shared].Catalog.GetBuildingTypeLabel(dSellRace), -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
 
         Using grp As Graphics = CreateOverlayGraphics(True, 50)
-            If dSellRace <> LabelTables.BuildingType.realEstate Then
+            If dSellRace <> LabelTables.BuildingType.Workshop Then
                 GraphicsHelpers.AddTextBlock(_messages, "商品を登録するには売却数１以上が必要です", -10000, "", "", cPanel.Left, 560, 300, 20, StringAlignment.Near, UiFonts.UiFont14Bold, "")
             End If
         End Using
@@ -184,12 +184,12 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
             If v.Stat2 > 0 AndAlso v.Stat6 <> index Then
                 Dim dat As ItemRecord = [Shared].Events.FindFaction(v.Stat2)
                 Select Case dSellRace
-                    Case LabelTables.BuildingType.dedigoods
+                    Case LabelTables.BuildingType.Stable
                         If v.Stat2 <= 0 Then Continue For
                         shoppingNum += 1
-                    Case LabelTables.BuildingType.realEstate
+                    Case LabelTables.BuildingType.Workshop
                         shoppingNum += dat.Value18
-                    Case LabelTables.BuildingType.goods
+                    Case LabelTables.BuildingType.Shop
                         shoppingNum += dat.Value17 * v.Stat3
                 End Select
             End If

@@ -27,6 +27,9 @@ Public Class StatBlock
             _slot1.SetValue(value)
         End Set
     End Property
+    Public Sub IncrementSlot1(ByVal amount As Integer)
+        _slot1.Increment(amount)
+    End Sub
     Public Sub DecrementSlot1(ByVal amount As Integer)
         _slot1.Decrement(amount)
     End Sub

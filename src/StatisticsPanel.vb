@@ -103,11 +103,11 @@ Public Class StatisticsPanel : Inherits ListPanelBase
                             ' Only weapon goods and horse goods get an extra stats line; other
                             ' categories show just the icon.
                             Select Case CType(.Value19, LabelTables.GoodsCategory)
-                                Case LabelTables.GoodsCategory.武具
+                                Case LabelTables.GoodsCategory.Cannon
                                     Dim というか As QuadStatRecord = [Shared].Events.FindEquipment(.Id)
                                     Dim str As String = "威力" & というか.Value2 & " 距離" & というか.Value3 & " 弾" & というか.Value4
                                     MiscTools.DrawTextWithOutline(g, str, UiFonts.UiFont14, 0, lbx + 60, lby, 250, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
-                                Case LabelTables.GoodsCategory.馬
+                                Case LabelTables.GoodsCategory.Carriage
                                     Dim str As String = "席" & [Shared].Stats.GetSeatsForType(.Id)
                                     MiscTools.DrawTextWithOutline(g, str, UiFonts.UiFont14, 0, lbx + 60, lby, 250, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Center)
                             End Select

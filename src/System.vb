@@ -469,6 +469,9 @@ Module GraphicsHelpers
         Public Sub SetFont(ByRef newFont As Font)
             _font = newFont
         End Sub
+        Public Function GetFont() As Font
+            Return _font
+        End Function
 
         Public Property Text() As String
             Set(ByVal value As String)

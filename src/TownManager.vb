@@ -117,7 +117,7 @@ Public Class TownManager
     Public Sub ApplyPrisonBonus(ByRef messages As Collection)
         If [Shared].Player.TurnOfSeason = 1 Then
             Dim level As Integer
-            level = GetMaxLevel(LabelTables.BuildingType.Prison)
+            level = GetMaxLevel(LabelTables.BuildingType.PrisonHouse)
             [Shared].Player.AddKingdomPoints(level * 10)
             [Shared].AddTextEntry(messages, "prisonbonus", level * 10, "刑務所があるため" & level * 10 & "王国ポイントをもらいました", False, 0, "ffff00")
         End If
@@ -311,11 +311,11 @@ Public Class TownManager
                 If building.Slot9 > 0 Then level -= 1
                 Select Case typeValue
                     Case LabelTables.BuildingType.Plant, LabelTables.BuildingType.Bathhouse
-                    Case LabelTables.BuildingType.Watchtower
+                    Case LabelTables.BuildingType.SwordDojo
                         districtScores(building.Slot1) -= level * 1
-                    Case LabelTables.BuildingType.Guardhouse
+                    Case LabelTables.BuildingType.SpearDojo
                         districtScores(building.Slot1) -= level * 1
-                    Case LabelTables.BuildingType.Fort
+                    Case LabelTables.BuildingType.ArcheryRange
                         districtScores(building.Slot1) -= level * 1
                     Case LabelTables.BuildingType.Casino
                         districtScores(building.Slot1) += 3 + level
@@ -323,7 +323,7 @@ Public Class TownManager
                         For i = 1 To districtScores.Count - 1
                             districtScores(i) += 2
                         Next
-                    Case LabelTables.BuildingType.Barracks
+                    Case LabelTables.BuildingType.Gendarmerie
                         Dim i As Integer
                         For i = 1 To districtScores.Count - 1
                             districtScores(i) -= 2 * level
@@ -720,7 +720,7 @@ Public Class TownManager
         End If
 
         If mode = 0 Then
-            If CountResearched() >= [Shared].Player(LabelTables.RewardKind.DistrictLimit) + 1 Then
+            If CountResearched() >= [Shared].Player(LabelTables.RewardKind.DistrictExpansion) + 1 Then
                 reasons = MiscTools.JoinWithNewLine(reasons, "")
             End If
         End If
@@ -1231,10 +1231,10 @@ Public Class TownManager
                 Case LabelTables.BuildAction.Demolish
                     Dim typeValue As LabelTables.BuildingType
                     typeValue = [Shared].Events.FindResearch(building.Slot3).Gold
-                    If typeValue = LabelTables.BuildingType.Government Then
+                    If typeValue = LabelTables.BuildingType.GovernmentOffice Then
                         reason = "行政府は解体できません"
-                    ElseIf typeValue = LabelTables.BuildingType.Residential Then
-                        If CountBuildingsOfType(LabelTables.BuildingType.Residential, False) = 1 Then
+                    ElseIf typeValue = LabelTables.BuildingType.GeneralResidence Then
+                        If CountBuildingsOfType(LabelTables.BuildingType.GeneralResidence, False) = 1 Then
                             reason = "一般住宅地は最低一つ必要です"
                         End If
                     Else
@@ -1555,7 +1555,7 @@ Public Class TownManager
             If building.Slot3 > 0 Then
                 If building.Slot5 > 1 OrElse building.Slot9 = 0 Then
                     Dim typeValue As LabelTables.BuildingType = [Shared].Events.FindResearch(building.Slot3).Gold
-                    If typeValue = LabelTables.BuildingType.Casino OrElse (typeValue >= LabelTables.BuildingType.Shop AndAlso typeValue <= LabelTables.BuildingType.Gallery) _
+                    If typeValue = LabelTables.BuildingType.Casino OrElse (typeValue >= LabelTables.BuildingType.Shop AndAlso typeValue <= LabelTables.BuildingType.Tower) _
                         OrElse (typeValue >= LabelTables.BuildingType.Inn AndAlso typeValue <= LabelTables.BuildingType.Hotel) Then
 
                         Dim district As PlayerRecord
@@ -1661,7 +1661,7 @@ Public Class TownManager
     End Function
     Public Function GetTier1Cost() As Integer
         Dim cost As Integer
-        Dim level As Integer = GetMaxLevel(LabelTables.BuildingType.Government)
+        Dim level As Integer = GetMaxLevel(LabelTables.BuildingType.GovernmentOffice)
 
         cost = 0
         Select Case level
@@ -1679,7 +1679,7 @@ Public Class TownManager
     End Function
     Public Function GetTier2Cost() As Integer
         Dim cost As Integer
-        Dim level As Integer = GetMaxLevel(LabelTables.BuildingType.Government)
+        Dim level As Integer = GetMaxLevel(LabelTables.BuildingType.GovernmentOffice)
 
         cost = 0
         Select Case level
@@ -1957,7 +1957,7 @@ Public Class TownManager
             If building.Slot3 > 0 Then
                 If building.Slot9 = 0 OrElse building.Slot5 > 1 Then
                     Dim typeValue As LabelTables.BuildingType = [Shared].Events.FindResearch(building.Slot3).Gold
-                    If typeValue = LabelTables.BuildingType.Casino OrElse (typeValue >= LabelTables.BuildingType.Museum AndAlso typeValue <= LabelTables.BuildingType.Gallery) OrElse (typeValue >= LabelTables.BuildingType.Inn AndAlso typeValue <= LabelTables.BuildingType.Hotel) Then
+                    If typeValue = LabelTables.BuildingType.Casino OrElse (typeValue >= LabelTables.BuildingType.Museum AndAlso typeValue <= LabelTables.BuildingType.Tower) OrElse (typeValue >= LabelTables.BuildingType.Inn AndAlso typeValue <= LabelTables.BuildingType.Hotel) Then
                         count += 1
                     End If
                 End If
@@ -2006,29 +2006,29 @@ Public Class TownManager
         Dim bonus As Integer = 0
 
         Select Case typeValue
-            Case LabelTables.BuildingType.Statue, LabelTables.BuildingType.Fountain, LabelTables.BuildingType.Monument, LabelTables.BuildingType.Obelisk
+            Case LabelTables.BuildingType.DanceHall, LabelTables.BuildingType.GuestHouse, LabelTables.BuildingType.Greenhouse, LabelTables.BuildingType.Church
                 bonus = level * 3
-            Case LabelTables.BuildingType.Workshop, LabelTables.BuildingType.FoodProcessor, LabelTables.BuildingType.AlchemyCauldron
+            Case LabelTables.BuildingType.Workshop, LabelTables.BuildingType.FoodProcessingPlant, LabelTables.BuildingType.AlchemyCauldron
                 If level = 4 Then bonus = 1
-            Case LabelTables.BuildingType.Shop, LabelTables.BuildingType.Diner, LabelTables.BuildingType.Tavern
+            Case LabelTables.BuildingType.Shop, LabelTables.BuildingType.Canteen, LabelTables.BuildingType.Tavern
                 If level = 3 Then
                     bonus = 1
                 ElseIf level = 4 Then
                     bonus = 2
                 End If
-            Case LabelTables.BuildingType.Watchtower, LabelTables.BuildingType.Guardhouse, LabelTables.BuildingType.Fort
+            Case LabelTables.BuildingType.SwordDojo, LabelTables.BuildingType.SpearDojo, LabelTables.BuildingType.ArcheryRange
                 If level >= 3 Then bonus = 2
-            Case LabelTables.BuildingType.FarmGuild, LabelTables.BuildingType.IndustryGuild, LabelTables.BuildingType.CommerceGuild
+            Case LabelTables.BuildingType.AgriculturalSchool, LabelTables.BuildingType.IndustrialSchool, LabelTables.BuildingType.CommercialSchool
                 If level >= 2 Then bonus = 1
 
 
             Case LabelTables.BuildingType.Casino _
-                , LabelTables.BuildingType.Theater
+                , LabelTables.BuildingType.AmusementPark
                 bonus = level * 4
             Case LabelTables.BuildingType.Museum _
                 , LabelTables.BuildingType.Garden
                 bonus = level * 1
-            Case LabelTables.BuildingType.Gallery
+            Case LabelTables.BuildingType.Tower
                 bonus = level * 3
             Case LabelTables.BuildingType.Inn
                 If level > 2 Then bonus = level - 2
@@ -2077,9 +2077,9 @@ Public Class TownManager
                 cost = 18 * level
             Case LabelTables.BuildingType.Casino
                 cost = MiscTools.NextRandom(4, 96) * level
-            Case LabelTables.BuildingType.Theater
+            Case LabelTables.BuildingType.AmusementPark
                 cost = 32 * level
-            Case LabelTables.BuildingType.Gallery
+            Case LabelTables.BuildingType.Tower
                 cost = 14 * level
             Case LabelTables.BuildingType.Garden
                 cost = 8 * level
@@ -2089,11 +2089,11 @@ Public Class TownManager
                 cost = MiscTools.NextRandom(10, 128) * level
             Case LabelTables.BuildingType.Bathhouse
                 cost = 22 * level
-            Case LabelTables.BuildingType.Prison
+            Case LabelTables.BuildingType.PrisonHouse
 
             Case LabelTables.BuildingType.Shop
 
-            Case LabelTables.BuildingType.Diner
+            Case LabelTables.BuildingType.Canteen
 
             Case LabelTables.BuildingType.Tavern
 
@@ -2103,7 +2103,7 @@ Public Class TownManager
         End Select
 
         Dim guildLevel As Integer
-        guildLevel = GetMaxLevel(LabelTables.BuildingType.CommerceGuild)
+        guildLevel = GetMaxLevel(LabelTables.BuildingType.CommercialSchool)
         Dim multiplier As Double = 1
         Select Case guildLevel
             Case Is = 1
@@ -2146,7 +2146,7 @@ Public Class TownManager
                 cost = 18 + (level - 1) * 4
         End Select
         Dim guildLevel As Integer
-        guildLevel = GetMaxLevel(LabelTables.BuildingType.CommerceGuild)
+        guildLevel = GetMaxLevel(LabelTables.BuildingType.CommercialSchool)
         Dim multiplier As Double = 1
         Select Case guildLevel
             Case Is = 1
@@ -2210,7 +2210,7 @@ Public Class TownManager
                     Dim matches As Boolean = False
                     If job = LabelTables.Occupation.Noble AndAlso typeValue = LabelTables.BuildingType.NobleResidence Then
                         matches = True
-                    ElseIf job <> LabelTables.Occupation.Noble AndAlso typeValue = LabelTables.BuildingType.Residential Then
+                    ElseIf job <> LabelTables.Occupation.Noble AndAlso typeValue = LabelTables.BuildingType.GeneralResidence Then
                         matches = True
                     End If
                     If matches = True Then
@@ -2422,7 +2422,7 @@ Public Class TownManager
                             If [Shared].Player.IsAchievementUnlocked("商店制限") = False Then
                                 visible = False
                             End If
-                        Case Is = LabelTables.BuildingType.Diner
+                        Case Is = LabelTables.BuildingType.Canteen
                             If [Shared].Player.IsAchievementUnlocked("食堂制限") = False Then
                                 visible = False
                             End If
@@ -2435,7 +2435,7 @@ Public Class TownManager
                             If [Shared].Player.IsAchievementUnlocked("工房制限") = False Then
                                 visible = False
                             End If
-                        Case Is = LabelTables.BuildingType.FoodProcessor
+                        Case Is = LabelTables.BuildingType.FoodProcessingPlant
                             If [Shared].Player.IsAchievementUnlocked("食品加工場制限") = False Then
                                 visible = False
                             End If
@@ -2450,7 +2450,7 @@ Public Class TownManager
                             End If
                         Case Is = LabelTables.BuildingType.Casino
 
-                        Case Is = LabelTables.BuildingType.Prison
+                        Case Is = LabelTables.BuildingType.PrisonHouse
 
                     End Select
 
@@ -2675,7 +2675,7 @@ Public Class TownManager
         category = [Shared].Events.FindDialog(spec.Gold).SecondValue
 
         Select Case typeValue
-            Case Is = LabelTables.BuildingType.Residential
+            Case Is = LabelTables.BuildingType.GeneralResidence
                 [Shared].Satisfaction.ClearGroupSlot(building.Slot0)
             Case Is = LabelTables.BuildingType.NobleResidence
                 [Shared].Satisfaction.ClearGroupSlot(building.Slot0)
@@ -2797,59 +2797,59 @@ Public Class TownManager
     Public Function GetBuildingDescription(ByVal typeValue As LabelTables.BuildingType) As String
         Dim result As String = ""
         Select Case typeValue
-            Case Is = LabelTables.BuildingType.Government
+            Case Is = LabelTables.BuildingType.GovernmentOffice
                 result = "都市の中心。食料と資源の保管場所"
             Case Is = LabelTables.BuildingType.Warehouse
                 result = "商品保管数アップ"
             Case Is = LabelTables.BuildingType.Workshop
                 result = "工房の生産力アップ"
-            Case Is = LabelTables.BuildingType.FoodProcessor
+            Case Is = LabelTables.BuildingType.FoodProcessingPlant
                 result = "食品加工場の生産力アップ"
             Case Is = LabelTables.BuildingType.AlchemyCauldron
                 result = "毎ターン、食料を製造"
             Case Is = LabelTables.BuildingType.Casino
                 result = "観光客が遊ぶ場所。犯罪発生率アップ。建設すると条例『ギャンブル禁止』不可"
-            Case Is = LabelTables.BuildingType.Prison
+            Case Is = LabelTables.BuildingType.PrisonHouse
                 result = "季節ごとに王国ポイント付与、住民の支持ダウン"
             Case Is = LabelTables.BuildingType.Shop
                 result = "観光客が商品を購入する場所"
-            Case Is = LabelTables.BuildingType.Diner
+            Case Is = LabelTables.BuildingType.Canteen
                 result = "観光客が食事をする場所"
             Case Is = LabelTables.BuildingType.Tavern
                 result = "観光客がお酒を飲む場所"
             Case Is = LabelTables.BuildingType.Museum
                 result = "観光客が訪れる場所。観光値アップ"
-            Case Is = LabelTables.BuildingType.Theater
+            Case Is = LabelTables.BuildingType.AmusementPark
                 result = "観光客が遊ぶ場所。観光値アップ"
             Case Is = LabelTables.BuildingType.Garden
                 result = "観光客が訪れる場所。観光値アップ"
-            Case Is = LabelTables.BuildingType.Gallery
+            Case Is = LabelTables.BuildingType.Tower
                 result = "観光客が訪れる場所。観光値アップ"
             Case Is = LabelTables.BuildingType.Hospital
                 result = "全住民の支持率アップ、条例『無料診断』選択可能"
-            Case Is = LabelTables.BuildingType.TradingPost
+            Case Is = LabelTables.BuildingType.BusStop
                 result = "商品売却、観光客運搬の交易路増加"
             Case Is = LabelTables.BuildingType.Stable
                 result = "飼育できる馬車馬数アップ"
-            Case Is = LabelTables.BuildingType.Residential
+            Case Is = LabelTables.BuildingType.GeneralResidence
                 result = "農民、商人、職人用住居"
             Case Is = LabelTables.BuildingType.NobleResidence
                 result = "貴族用住居 貴族は食料を2消費"
-            Case Is = LabelTables.BuildingType.Barracks
+            Case Is = LabelTables.BuildingType.Gendarmerie
                 result = "都市の犯罪発生率ダウン Lv3以上で条例『兵士巡回』選択可能"
-            Case Is = LabelTables.BuildingType.Watchtower
+            Case Is = LabelTables.BuildingType.SwordDojo
                 result = "設置した地区の犯罪発生率ダウン"
-            Case Is = LabelTables.BuildingType.Guardhouse
+            Case Is = LabelTables.BuildingType.SpearDojo
                 result = "設置した地区の犯罪発生率ダウン"
-            Case Is = LabelTables.BuildingType.Fort
+            Case Is = LabelTables.BuildingType.ArcheryRange
                 result = "設置した地区の犯罪発生率ダウン"
-            Case Is = LabelTables.BuildingType.Statue
+            Case Is = LabelTables.BuildingType.DanceHall
                 result = "貴族支持率アップ、観光値アップ"
-            Case Is = LabelTables.BuildingType.Fountain
+            Case Is = LabelTables.BuildingType.GuestHouse
                 result = "貴族支持率アップ、観光値アップ"
-            Case Is = LabelTables.BuildingType.Monument
+            Case Is = LabelTables.BuildingType.Greenhouse
                 result = "貴族支持率アップ、観光値アップ"
-            Case Is = LabelTables.BuildingType.Obelisk
+            Case Is = LabelTables.BuildingType.Church
                 result = "貴族支持率アップ、観光値アップ"
             Case Is = LabelTables.BuildingType.Inn
                 result = "下流、中流用観光客宿泊施設"
@@ -2857,11 +2857,11 @@ Public Class TownManager
                 result = "中流、上流用観光客宿泊施設"
             Case Is = LabelTables.BuildingType.Bank
                 result = "観光客の購買力アップ"
-            Case Is = LabelTables.BuildingType.FarmGuild
+            Case Is = LabelTables.BuildingType.AgriculturalSchool
                 result = "改善の生産物適用外費用の低下、食料を生産する農場、牧場、果樹園に食料増加"
-            Case Is = LabelTables.BuildingType.IndustryGuild
+            Case Is = LabelTables.BuildingType.IndustrialSchool
                 result = "工業系建物の経験値アップ、工房と加工場の生産力アップ"
-            Case Is = LabelTables.BuildingType.CommerceGuild
+            Case Is = LabelTables.BuildingType.CommercialSchool
                 result = "商業系建物の経験値アップ、観光施設と宿泊施設の値段アップ"
             Case Is = LabelTables.BuildingType.Plant
                 result = "毎ターン資源を製造"
@@ -2879,7 +2879,7 @@ Public Class TownManager
     End Function
 
     Public Function CalcMarketIncome() As Integer
-        [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Government)
+        [Shared].Population.GetMaxLevel(LabelTables.BuildingType.GovernmentOffice)
 
         Dim income As Integer
         income = [Shared].Events.ReadCounter8()
@@ -2887,7 +2887,7 @@ Public Class TownManager
         Dim building As SkillBlock
         For Each building In buildings
             If building.Slot3 > 0 Then
-                If [Shared].Events.FindResearch(building.Slot3).Gold = LabelTables.BuildingType.FoodProcessor Then
+                If [Shared].Events.FindResearch(building.Slot3).Gold = LabelTables.BuildingType.FoodProcessingPlant Then
 
 
                     Dim level As Integer
@@ -2908,7 +2908,7 @@ Public Class TownManager
         Return income
     End Function
     Public Function CalcTradeIncome() As Integer
-        [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Government)
+        [Shared].Population.GetMaxLevel(LabelTables.BuildingType.GovernmentOffice)
 
         Dim income As Integer
         income = [Shared].Events.ReadCounter8()
@@ -2957,7 +2957,7 @@ Public Class TownManager
         Dim multiplier As Double
         multiplier = 1
 
-        Select Case GetMaxLevel(LabelTables.BuildingType.IndustryGuild)
+        Select Case GetMaxLevel(LabelTables.BuildingType.IndustrialSchool)
             Case Is = 1
                 multiplier += 0.2
             Case Is = 2

@@ -204,7 +204,7 @@ Partial Public Class TownScreen
                                     If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Field Then
                                         iGrowth(4) = 3
                                     End If
-                                    iGrowth(5) = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Wheat)
+                                    iGrowth(5) = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.CommercialSchool)
                                 Case LabelTables.BuildingCategory.Ranch
                                     If [Shared].Player.HasDecree(LabelTables.CityPolicy.RanchTraining) = True Then
                                         iGrowth(3) = 1
@@ -212,7 +212,7 @@ Partial Public Class TownScreen
                                     If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Pasture Then
                                         iGrowth(4) = 3
                                     End If
-                                    iGrowth(5) = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Cloth)
+                                    iGrowth(5) = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.IndustrialSchool)
                                 Case LabelTables.BuildingCategory.Ruins
                                     If [Shared].Player.HasDecree(LabelTables.CityPolicy.RuinsTraining) = True Then
                                         iGrowth(3) = 1
@@ -249,7 +249,7 @@ Partial Public Class TownScreen
                         If pBID.Rank > 0 AndAlso pLevel > 0 Then
                             Dim pSpec2 As SaveData = [Shared].Population.FindBuildingSpec(pType, pLevel)
                             Select Case pType
-                                Case LabelTables.BuildingType.House, LabelTables.BuildingType.Manor
+                                Case LabelTables.BuildingType.GeneralResidence, LabelTables.BuildingType.NobleResidence
                                     sResident = "居住者 " & [Shared].Satisfaction.CountCitizensByGroup(.Slot0) & " / " & pSpec2.Rank & "人"
                                 Case Else
                                     sResident = "労働者 " & [Shared].Satisfaction.CountSecondAndThirdTypeInGroup(.Slot0) & " / " & pSpec2.Rank & "人"
@@ -265,7 +265,7 @@ Partial Public Class TownScreen
                         If pLevel > 0 Then
                             '商品一覧の枠
                             Select Case pType
-                                Case LabelTables.BuildingType.Shop, LabelTables.BuildingType.Workshop, LabelTables.BuildingType.Market
+                                Case LabelTables.BuildingType.Shop, LabelTables.BuildingType.Workshop, LabelTables.BuildingType.Stable
                                     For i = 1 To 1 + (pLevel - 1) \ 2
                                         MiscTools.DrawTintedRectangle(pGr, New Point(240 + (i - 1) * dx, 720 - dy), New Size(dx, dy), Color.Black, 50)
                                     Next
@@ -273,7 +273,7 @@ Partial Public Class TownScreen
                             Dim dx2, dy2 As Integer
                             dx2 = 0 : dy2 = 0
                             Select Case pType
-                                Case LabelTables.BuildingType.Shop, LabelTables.BuildingType.Workshop, LabelTables.BuildingType.Market
+                                Case LabelTables.BuildingType.Shop, LabelTables.BuildingType.Workshop, LabelTables.BuildingType.Stable
                                     sSales = "売上" & .Slot13
                                     '原料費
                                     Dim iGenryou As Integer
@@ -291,7 +291,7 @@ Partial Public Class TownScreen
                                             Dim sKakaku As String = CStr(pSyouhinName.Value4)
                                             Dim iInitV As Integer = pSyouhin.Stat3
                                             Select Case pType
-                                                Case LabelTables.BuildingType.Market
+                                                Case LabelTables.BuildingType.Stable
                                                     '商品単価の文字列
                                                     sKakaku = CStr([Shared].Stats.GetSeatCount(pSyouhinName.Value4, CType(pSyouhinName.Value5, LabelTables.ClassTier)))
                                                     sKakaku = sKakaku & "/仕入値" & [Shared].Stats.GetProductionCost(pSyouhinName.Id, True)

@@ -23,6 +23,9 @@ Public Class TwoCounterSet
             store2.SetValue(value)
         End Set
     End Property
+    Public Sub IncreaseCounter2(ByVal pls As Integer)
+        store2.Increment(pls)
+    End Sub
     Public Sub DecreaseCounter2(ByVal mns As Integer)
         store2.Decrement(mns)
     End Sub

@@ -22,4 +22,11 @@ Module UiFonts
     Public UiFont24Bold As Font = New Font("MS UI Gothic", 24, FontStyle.Bold)
     Public UiFont26 As Font = New Font("MS UI Gothic", 26)
     Public UiFont26Bold As Font = New Font("MS UI Gothic", 26, FontStyle.Bold)
+
+    '終了時にすべてのフォントを破棄する(この後はどのフォントも使えない)
+    Public Sub ReleaseAll()
+        For Each f As Font In New Font() {UiFont9, UiFont10, UiFont11, UiFont12, UiFont13, UiFont14, UiFont14Bold, UiFont16, UiFont16Bold, UiFont18, UiFont18Bold, UiFont20, UiFont20Bold, UiFont22, UiFont22Bold, UiFont24, UiFont24Bold, UiFont26, UiFont26Bold}
+            f.Dispose()
+        Next
+    End Sub
 End Module

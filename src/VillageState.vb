@@ -226,7 +226,7 @@ Public Class VillageState
         Dim minePlots As New Collection
 
         '収入
-        Dim ber As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
+        Dim ber As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgriculturalSchool)
 
         For Each tile As PlayerStatus In tiles
             Dim ti As PlayerStatus = tile
@@ -454,7 +454,7 @@ Public Class VillageState
         RecalculateIncome()
     End Sub
     Public Sub GetLevelRange(ByRef level As Integer, ByRef percent As Integer)
-        Dim ber As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
+        Dim ber As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgriculturalSchool)
         level = 0
         percent = 0
         If (ber > 0) Then
@@ -474,7 +474,7 @@ Public Class VillageState
     End Sub
     Public Sub RecalculateIncome()
         Dim food As Integer = 0
-        Dim ber As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
+        Dim ber As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgriculturalSchool)
         Dim rez, cut As Integer
         GetLevelRange(rez, cut)
 
@@ -561,7 +561,7 @@ Public Class VillageState
             If (ca.Value4 > 0) Then
                 qa += Math.Abs(ca.Value4 - k.Stat11)
             End If
-            Select Case [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
+            Select Case [Shared].Population.GetMaxLevel(BuildingType.AgriculturalSchool)
                 Case 1
                     ans = qa * 30
                 Case 2
@@ -2444,7 +2444,7 @@ next1:
     Private Function GetTransportCost(ByVal k As PlayerStatus, ByVal cropId As Integer) As Integer
         Dim ev As Integer = 0
 
-        Dim gr As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgricultureOffice)
+        Dim gr As Integer = [Shared].Population.GetMaxLevel(BuildingType.AgriculturalSchool)
         Dim ddv As Integer = 0
         Dim pa As OctetRecord = [Shared].Events.FindSkill(cropId)
         Select Case gr

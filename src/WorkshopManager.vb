@@ -324,7 +324,7 @@ Partial Public Class WorkshopManager
         'ユニットごとの得意不得意
         If tmp.Value2 < 400 Then
             Select Case itmUnitZ
-                Case GoodsCategory.Gem, GoodsCategory.Grain, GoodsCategory.Furniture
+                Case GoodsCategory.Jewelry, GoodsCategory.FreshFood, GoodsCategory.Decor
                     oddsA += 10
 
                 Case GoodsCategory.Clothing, GoodsCategory.Medicine
@@ -333,16 +333,16 @@ Partial Public Class WorkshopManager
             End Select
         ElseIf tmp.Value2 <= 600 Then
             Select Case itmUnitZ
-                Case GoodsCategory.Ore, GoodsCategory.Sundries, GoodsCategory.Potion
+                Case GoodsCategory.Mineral, GoodsCategory.DailyGoods, GoodsCategory.Potion
                     oddsA += 10
 
-                Case GoodsCategory.Timber
+                Case GoodsCategory.Material
                     oddsA -= 10
 
             End Select
         ElseIf tmp.Value2 <= 900 Then
             Select Case itmUnitZ
-                Case GoodsCategory.Ore
+                Case GoodsCategory.Mineral
                     oddsA -= 10
 
                 Case GoodsCategory.Cannon
@@ -354,10 +354,10 @@ Partial Public Class WorkshopManager
                 Case GoodsCategory.Potion, GoodsCategory.Clothing, GoodsCategory.Cannon
                     '変化なし
 
-                Case GoodsCategory.Cuisine, GoodsCategory.Medicine, GoodsCategory.Pet
+                Case GoodsCategory.Dish, GoodsCategory.Medicine, GoodsCategory.Pet
                     oddsA += 10
 
-                Case GoodsCategory.Timber, GoodsCategory.Furniture
+                Case GoodsCategory.Material, GoodsCategory.Decor
                     oddsA -= 10
 
             End Select
@@ -381,7 +381,7 @@ Partial Public Class WorkshopManager
 
         '建物適性
         Select Case itmUnitZ
-            Case GoodsCategory.Ore
+            Case GoodsCategory.Mineral
                 '敏捷補正
                 If tmp.Value10 <= 30 Then
                     oddsA += (40 - tmp.Value10)
@@ -396,7 +396,7 @@ Partial Public Class WorkshopManager
                     oddsA += (tmp.Value9 - 25) \ 2
                 End If
 
-            Case GoodsCategory.Gem
+            Case GoodsCategory.Jewelry
                 '体力補正
                 If tmp.Value9 > 20 Then
                     oddsA += (tmp.Value9 - 20)
@@ -407,7 +407,7 @@ Partial Public Class WorkshopManager
                     oddsA += tmp.Value8 - 25
                 End If
 
-            Case GoodsCategory.Timber
+            Case GoodsCategory.Material
                 '器用補正
                 If tmp.Value9 < 30 Then
                     oddsA -= (25 - tmp.Value9)
@@ -422,7 +422,7 @@ Partial Public Class WorkshopManager
                     oddsA += (tmp.Value8 - 25) \ 2
                 End If
 
-            Case GoodsCategory.Grain, GoodsCategory.Sundries, GoodsCategory.Furniture, GoodsCategory.Clothing
+            Case GoodsCategory.FreshFood, GoodsCategory.DailyGoods, GoodsCategory.Decor, GoodsCategory.Clothing
                 '魔力補正
                 If tmp.Value8 < 30 Then
                     oddsA -= (25 - tmp.Value8)
@@ -430,14 +430,14 @@ Partial Public Class WorkshopManager
                     oddsA += (tmp.Value8 - 25)
                 End If
 
-                If itmUnitZ = GoodsCategory.Grain Then
+                If itmUnitZ = GoodsCategory.FreshFood Then
                     '敏捷補正
                     If tmp.Value10 <= 30 Then
                         oddsA += (40 - tmp.Value10) \ 2
                     ElseIf 30 < tmp.Value10 Then
                         oddsA -= (tmp.Value10 - 35) \ 2
                     End If
-                ElseIf itmUnitZ = GoodsCategory.Furniture Then
+                ElseIf itmUnitZ = GoodsCategory.Decor Then
                     '器用補正
                     If tmp.Value9 < 30 Then
                         oddsA -= (25 - tmp.Value9) \ 2
@@ -446,14 +446,14 @@ Partial Public Class WorkshopManager
                     End If
                 End If
 
-            Case GoodsCategory.Cuisine, GoodsCategory.Medicine, GoodsCategory.Pet
+            Case GoodsCategory.Dish, GoodsCategory.Medicine, GoodsCategory.Pet
                 '愛想補正
                 If tmp.Value7 < 30 Then
                     oddsA -= (25 - tmp.Value7)
                 ElseIf 30 <= tmp.Value7 Then
                     oddsA += (tmp.Value7 - 20)
                 End If
-                If itmUnitZ = GoodsCategory.Cuisine Then
+                If itmUnitZ = GoodsCategory.Dish Then
                     '体力補正
                     If tmp.Value8 < 30 Then
                         oddsA -= (25 - tmp.Value8) \ 2
@@ -536,7 +536,7 @@ Partial Public Class WorkshopManager
                     SetCount(igA.Stat2, igA.Stat7)
 
                 End If
-            ElseIf igtB = BuildingType.Armory Then
+            ElseIf igtB = BuildingType.Workshop Then
                 If 0 < igA.Stat2 Then
                     '在庫補充
                     SetCount(igA.Stat2, igA.Stat7)
@@ -725,7 +725,7 @@ Partial Public Class WorkshopManager
             natA = 0
 
             Dim unmA As GoodsCategory = CType([Shared].Events.FindFaction(itm_id_).Value19, GoodsCategory)
-            If unmA = GoodsCategory.Weapon OrElse unmA = GoodsCategory.Armor Then
+            If unmA = GoodsCategory.Cannon OrElse unmA = GoodsCategory.Armor Then
                 Dim zoku_idT As Integer = 0
                 Dim count As Integer = 0
                 Dim zoku_in As Integer = 1
@@ -907,13 +907,13 @@ Partial Public Class WorkshopManager
             Case GoodsCategory.Medicine
                 uletA += 2
 
-            Case GoodsCategory.Clothing, GoodsCategory.Cuisine
+            Case GoodsCategory.Clothing, GoodsCategory.Dish
                 uletA += 1
 
-            Case GoodsCategory.Sundries, GoodsCategory.Furniture
+            Case GoodsCategory.DailyGoods, GoodsCategory.Decor
                 uletA -= 1
 
-            Case GoodsCategory.Ore, GoodsCategory.Timber, GoodsCategory.Gem
+            Case GoodsCategory.Mineral, GoodsCategory.Material, GoodsCategory.Jewelry
                 uletA -= 3
 
             Case Else
@@ -1074,13 +1074,13 @@ Partial Public Class WorkshopManager
                 tuika_.Value2 = .Value18 * 2
                 [Shared].Events.FindFaction(.Value20)
                 Select Case unitU
-                    Case GoodsCategory.Weapon, GoodsCategory.Armor, GoodsCategory.Carriage
+                    Case GoodsCategory.Cannon, GoodsCategory.Armor, GoodsCategory.Carriage
                         tuika_.Value2 = 200 + .Value18 * 4
 
                     Case GoodsCategory.Cannon, GoodsCategory.Pet
                         tuika_.Value2 = 10
 
-                    Case GoodsCategory.Sundries
+                    Case GoodsCategory.DailyGoods
                         tuika_.Value2 = .Value18 \ 2
 
                 End Select
@@ -1123,7 +1123,7 @@ Partial Public Class WorkshopManager
         '獲得経験値
         Dim keken As Integer = 0
         'レアアイテム算出用
-        Dim totuokA As Integer = [Shared].Population.GetMaxLevel(BuildingType.Shrine)
+        Dim totuokA As Integer = [Shared].Population.GetMaxLevel(BuildingType.Church)
 
         For Each tniA As EightCounterSet In dispatches
             If tniA.Counter5 = CargoKind.Passenger Then
@@ -1304,7 +1304,7 @@ Partial Public Class WorkshopManager
                 tanA.AppendText = itmB.Title
                 tanA.AppendText = [Shared].Catalog.GetGoodsCategoryLabel(CType(itmB.Value19, GoodsCategory))
 
-                If uniA = GoodsCategory.Weapon OrElse uniA = GoodsCategory.Armor Then
+                If uniA = GoodsCategory.Cannon OrElse uniA = GoodsCategory.Armor Then
                     [suB] = itmB.Value4
 
                 ElseIf uniA = GoodsCategory.Carriage Then
@@ -1437,7 +1437,7 @@ Partial Public Class WorkshopManager
         Dim sueA As Integer = 0
 
         Select Case kamA
-            Case BuildingType.Armory
+            Case BuildingType.Workshop
                 sueA = supA * 2
 
             Case BuildingType.Shop
@@ -1458,7 +1458,7 @@ Partial Public Class WorkshopManager
         Dim ruenA As Integer = 0
 
         Select Case kamA
-            Case BuildingType.Armory
+            Case BuildingType.Workshop
                 ruenA = supA * 60
 
             Case BuildingType.Shop
@@ -1509,7 +1509,7 @@ Partial Public Class WorkshopManager
             Select Case kamA
                 Case BuildingType.Shop
                     '商い
-                    If itmunitZ <> GoodsCategory.Weapon _
+                    If itmunitZ <> GoodsCategory.Cannon _
                         AndAlso itmunitZ <> GoodsCategory.Armor Then
 
                         If ibA.Counter4 >= 1 Then
@@ -1519,9 +1519,9 @@ Partial Public Class WorkshopManager
 
                     End If
 
-                Case BuildingType.Armory
+                Case BuildingType.Workshop
                     '備品
-                    If itmunitZ = GoodsCategory.Weapon _
+                    If itmunitZ = GoodsCategory.Cannon _
                         OrElse itmunitZ = GoodsCategory.Armor Then
 
                         If ibA.Flag = True Then
@@ -1973,7 +1973,7 @@ Partial Public Class WorkshopManager
                     '生産できる商品であるか
                     Dim out As Boolean = True
                     Dim itmunitZ As GoodsCategory = CType(episB.Value19, GoodsCategory)
-                    If itmunitZ = GoodsCategory.Weapon _
+                    If itmunitZ = GoodsCategory.Cannon _
                         OrElse itmunitZ = GoodsCategory.Armor Then
                         out = False
                     End If
@@ -2301,7 +2301,7 @@ Partial Public Class WorkshopManager
                             Else
                                 Select Case CType(itm_.Value19, GoodsCategory)
 
-                                    Case GoodsCategory.Grain, GoodsCategory.Carriage, GoodsCategory.Potion, GoodsCategory.Clothing, GoodsCategory.Cuisine, GoodsCategory.Medicine
+                                    Case GoodsCategory.FreshFood, GoodsCategory.Carriage, GoodsCategory.Potion, GoodsCategory.Clothing, GoodsCategory.Dish, GoodsCategory.Medicine
                                         natC.Add(item)
 
                                     Case Else
@@ -2814,8 +2814,8 @@ Partial Public Class WorkshopManager
             With episB
                 Dim uniA As GoodsCategory = CType(.Value19, GoodsCategory)
                 Dim out As Boolean = False
-                If uniA = GoodsCategory.Timber OrElse uniA = GoodsCategory.Gem OrElse
-                    (GoodsCategory.Sundries <= uniA AndAlso uniA <= GoodsCategory.Pet) Then
+                If uniA = GoodsCategory.Material OrElse uniA = GoodsCategory.Jewelry OrElse
+                    (GoodsCategory.DailyGoods <= uniA AndAlso uniA <= GoodsCategory.Pet) Then
                     If .Value18 > 0 Then
                         out = True
                     End If
@@ -2910,7 +2910,7 @@ Partial Public Class WorkshopManager
             With episB
                 Dim uniA As GoodsCategory = CType(.Value19, GoodsCategory)
                 Dim out As Boolean = False
-                If uniA = GoodsCategory.Grain OrElse uniA = GoodsCategory.Carriage Then
+                If uniA = GoodsCategory.FreshFood OrElse uniA = GoodsCategory.Carriage Then
                     If .Value18 > 0 Then
                         out = True
                     End If
@@ -3707,7 +3707,7 @@ Partial Public Class WorkshopManager
 
         Dim yaA As Integer = [Shared].Events.ReadCounter9()
 
-        Dim mitC As Collection = [Shared].Population.GetBuildingsOfType(BuildingType.Lodge)
+        Dim mitC As Collection = [Shared].Population.GetBuildingsOfType(BuildingType.BusStop)
         For Each mamA As SkillBlock In mitC
             Dim abA As Integer = mamA.Slot5
             If mamA.Slot9 > 0 AndAlso abA = 1 Then
@@ -3929,7 +3929,7 @@ Partial Public Class WorkshopManager
                 Dim unine As GoodsCategory = CType(itmB.Value19, GoodsCategory)
 
                 '条件
-                If unine = GoodsCategory.Weapon OrElse unine = GoodsCategory.Armor Then
+                If unine = GoodsCategory.Cannon OrElse unine = GoodsCategory.Armor Then
                     ikeB = False
 
                 End If
@@ -4203,7 +4203,7 @@ Partial Public Class WorkshopManager
                     Dim tem() As Integer = MiscTools.CreateRandomSelection(20, 1, 5, hegA)
 
                     Dim bairituA As Double = 0.6 + (tem(0) / 50)
-                    If sheA = GoodsCategory.Ore Then
+                    If sheA = GoodsCategory.Mineral Then
                         Dim enX As Integer = episB.Value10
                         If enX <= 20 Then
                             bairituA += 0.15
@@ -4212,7 +4212,7 @@ Partial Public Class WorkshopManager
 
                         End If
 
-                    ElseIf sheA = GoodsCategory.Gem Then
+                    ElseIf sheA = GoodsCategory.Jewelry Then
                         Dim huzI As Integer = episB.Value9
                         If huzI >= 50 Then
                             bairituA += 0.15
@@ -4407,7 +4407,7 @@ Partial Public Class WorkshopManager
         For Each ibA As FourCounterSet In stockRecords
 
             Dim koyu As GoodsCategory = CType([Shared].Events.FindFaction(ibA.Counter1).Value19, GoodsCategory)
-            If koyu <> GoodsCategory.Weapon AndAlso
+            If koyu <> GoodsCategory.Cannon AndAlso
                 koyu <> GoodsCategory.Armor Then
                 kosuZ += 1
             End If
@@ -4427,7 +4427,7 @@ Partial Public Class WorkshopManager
 
                     If ibA.Flag = True Then
                         Dim koyu2 As GoodsCategory = CType([Shared].Events.FindFaction(ibA.Counter1).Value19, GoodsCategory)
-                        If koyu2 <> GoodsCategory.Weapon AndAlso
+                        If koyu2 <> GoodsCategory.Cannon AndAlso
                             koyu2 <> GoodsCategory.Armor Then
                             If kosu_j = tayoA Then
                                 nanamaA = ibA.Counter1

@@ -2,6 +2,11 @@ Partial Public Class Position2
 	Private xValue As BoundedCounter
 	Private yValue As BoundedCounter
 
+	Private Sub initialize(ByRef key As String)
+		xValue = New BoundedCounter(key, 0, "")
+		yValue = New BoundedCounter(key, 0, "")
+	End Sub
+
 	Public Sub New()
 
 

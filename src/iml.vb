@@ -36,10 +36,10 @@ Private Sub pShowDetailList(Optional ByVal TradeID As Integer = 0)
 		Next
 		Dim info As String = ""
 		Select Case category
-			Case LabelTables.GoodsCategory.Weapon
+			Case LabelTables.GoodsCategory.Cannon
 				Dim stat As QuadStatRecord = [Shared].Events.FindEquipment(goods.Id)
 				info = "威力" & CStr(stat.Value2) & " 距離" & CStr(stat.Value3) & " 弾" & CStr(stat.Value4)
-			Case LabelTables.GoodsCategory.Vehicle
+			Case LabelTables.GoodsCategory.Carriage
 				info = "席" & CStr([Shared].Stats.GetSeatsForType(goods.Id))
 		End Select
 		' The stats line goes on the row after the last material, e.g. y = 560 after three
