@@ -175,6 +175,22 @@ Partial Public Class CarriageDispatchPanel
     End Sub
 
 
+    ''' <summary>
+    ''' 右側の一覧に目的地(都市)を出し直す。選んだ都市に印が付き、選んだ馬車馬の SP や毛色で
+    ''' 行けない都市は赤字になる。
+    ''' </summary>
+    Private Sub UpdateDestinations()
+        Dim SP1 = 0
+        Dim coat = 0
+        If Me._horseId > 0 Then
+            Dim h = [Shared].Turns.FindHorse(Me._horseId)
+            SP1 = h.SecondaryLevel
+            coat = h.Level8
+        End If
+        Dim rows As ArrayList = [Shared].Player.GetRegionRows(Me._cityId, SP1, coat)
+        If rows.Count > 0 Then ShowList(rows, [Shared].Texts.GetColumnLayout("都市リスト"))
+    End Sub
+
     Public Sub New(e As PictureBox)
         MyBase.New(e, "", "")
         _listTitle = "客車リスト"

@@ -301,37 +301,37 @@ Public Class CityPopulation
                     Case LabelTables.Occupation.Craftsman
                         revbase = 10
 
-                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.CraftsmanGuild) Then revadd += 4
-                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.CraftsmanSubsidy) Then revadd += 8
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.TrafficControl) Then revadd += 4
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.IndustrySubsidy) Then revadd += 8
 
                         revbad += CInt([Shared].Stats.GetCrimeRate / 11)
                         revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.CraftsmanSupportUp)
                     Case LabelTables.Occupation.Farmer
                         revbase = 6
 
-                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.FarmerSubsidy) Then revadd += 8
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.ImprovementSubsidy) Then revadd += 8
                         If [Shared].Player.HasDecree(LabelTables.CityPolicy.HerbicideSpray) Then revadd += 4
-                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.IrrigationWork) Then revadd += 4
-                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.HeavyLevy) Then revadd -= 6
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.SafetyFirst) Then revadd += 4
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.Checkpoint) Then revadd -= 6
 
                         revbad += [Shared].Population.GetOvercrowding \ 3
                         revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.FarmerSupportUp)
                     Case LabelTables.Occupation.Merchant
                         revbase = 15
 
-                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.MarketDay) Then revadd += 3
-                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.TradeTariff) Then revadd -= 5
-                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.MerchantSubsidy) Then revadd += 8
-                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.HeavyLevy) Then revadd -= 6
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.RoadMaintenance) Then revadd += 3
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.NightCurfew) Then revadd -= 5
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.CommerceSubsidy) Then revadd += 8
+                        If [Shared].Player.HasDecree(LabelTables.CityPolicy.Checkpoint) Then revadd -= 6
 
                         revbad += CInt(Math.Sqrt([Shared].Player.GetUpkeepCost() \ 3))
                         revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.MerchantSupportUp)
                 End Select
 
-                If [Shared].Player.HasDecree(LabelTables.CityPolicy.Curfew) Then revadd -= 3
+                If [Shared].Player.HasDecree(LabelTables.CityPolicy.WasteSorting) Then revadd -= 3
 
-                If [Shared].Player.HasDecree(LabelTables.CityPolicy.ChurchSupport) Then revadd += [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Church) * 2
-                If [Shared].Player.HasDecree(LabelTables.CityPolicy.MartialLaw) Then revadd -= 6
+                If [Shared].Player.HasDecree(LabelTables.CityPolicy.FreeClinic) Then revadd += [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Hospital) * 2
+                If [Shared].Player.HasDecree(LabelTables.CityPolicy.MilitaryTraining) Then revadd -= 6
 
                 If Me.GetRemainingBonusTurns(id) > 0 Then
                     revbad += 10

@@ -134,9 +134,9 @@ Public Class DeploymentPanel : Inherits ListPanelBase
         End If
         If shutsujin_spot > 0 Then
             Dim kousei As Integer = [Shared].Military.GetLineLevel(shutsujin_spot)
-            Dim skill_kiso As Integer = [Shared].Military.CalcPersonStat(shutsujin_spot, LabelTables.SkillCategory.Training, kousei)
+            Dim skill_kiso As Integer = [Shared].Military.CalcPersonStat(shutsujin_spot, LabelTables.SkillCategory.Food, kousei)
             Dim kosei_by As Integer = [Shared].Military.GetPersonCost(shutsujin_spot)
-            Dim Kosei_limit As Integer = [Shared].Military.CalcPersonStat(shutsujin_spot, LabelTables.SkillCategory.CostLimit, kousei)
+            Dim Kosei_limit As Integer = [Shared].Military.CalcPersonStat(shutsujin_spot, LabelTables.SkillCategory.SkillCost, kousei)
             Dim IL2 As NamedScoreRecord
             IL2 = [Shared].Events.FindWeapon(shutsujin_spot)
             kousei_sum = "スキル" & supportcount & "/" & IL2.ScoreValue19 & " スキルコスト" & supportsum & "/" & Kosei_limit

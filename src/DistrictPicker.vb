@@ -19,6 +19,17 @@ Partial Public Class DistrictPicker
         MyBase.Refresh()
     End Sub
 
+    ''' <summary>
+    ''' 指している区画(0 でなし)の名前と、必要な人口・今の人口をリストの下に描く
+    ''' </summary>
+    Private Sub subDraw選択中の場所の描画(ByRef g As Graphics, ByVal idTT As Integer)
+        If idTT <= 0 Then Exit Sub
+        Dim 区画 As PlayerRecord = [Shared].Events.FindItem(idTT)
+        Dim 文字色 As Color = Color.White
+        If 区画.ThirdValue > [Shared].Player.Population Then 文字色 = Color.Red
+        MiscTools.DrawTextWithOutline(g, 区画.Label & "　必要人口 " & 区画.ThirdValue & " / 人口 " & [Shared].Player.Population, UiFonts.UiFont14, 0, 20, 520, 500, 20, 文字色, Color.Black, StringAlignment.Near, StringAlignment.Center)
+    End Sub
+
     '区画リストをセットする
     Public Sub ShowDistricts()
         'リストを更新

@@ -730,7 +730,7 @@ Public Class KingdomState
 
         'ターンベスト
         Dim turnValues(30) As Integer
-        Dim turnRecord As CounterArray = FindStatRecord(LabelTables.RecordScope.Turn, 0)
+        Dim turnRecord As CounterArray = FindStatRecord(LabelTables.RecordScope.TurnLog, 0)
         For i As Integer = 0 To [Shared].Catalog.GetSetting66()
             turnValues(i) = turnRecord(i)
         Next
@@ -802,7 +802,7 @@ Public Class KingdomState
             Next
             seasonRecord = Nothing
             Dim seasonBestCount As Integer = 0
-            Dim seasonBest As CounterArray = FindStatRecord(LabelTables.RecordScope.SeasonBest, 0)
+            Dim seasonBest As CounterArray = FindStatRecord(LabelTables.RecordScope.SeasonalEach, 0)
             For i As Integer = 0 To [Shared].Catalog.GetSetting66()
                 If seasonBest(i) < seasonValues(i) Then
                     seasonBest(i) = seasonValues(i)
@@ -1001,16 +1001,16 @@ Public Class KingdomState
         Next
 
         AddStatRecord(LabelTables.RecordScope.TurnBest, 0)
-        AddStatRecord(LabelTables.RecordScope.SeasonBest, 0)
+        AddStatRecord(LabelTables.RecordScope.SeasonalEach, 0)
         AddStatRecord(LabelTables.RecordScope.Total, 0)
         For i As Integer = 0 To 12
             AddStatRecord(LabelTables.RecordScope.Season, i)
         Next
         For i As Integer = 0 To 12
-            AddStatRecord(LabelTables.RecordScope.Turn, i)
+            AddStatRecord(LabelTables.RecordScope.TurnLog, i)
         Next
         For i As Integer = 0 To 12
-            AddStatRecord(LabelTables.RecordScope.Year, i)
+            AddStatRecord(LabelTables.RecordScope.YearLog, i)
         Next
 
         InitAchievements()
@@ -1043,11 +1043,11 @@ Public Class KingdomState
             Dim scope As LabelTables.RecordScope = CType(record.ValueB, LabelTables.RecordScope)
             If scope = LabelTables.RecordScope.Total Then
                 record.IncreaseItem(CInt(metric), amount)
-            ElseIf scope = LabelTables.RecordScope.Turn AndAlso record.ValueC = 0 Then
+            ElseIf scope = LabelTables.RecordScope.TurnLog AndAlso record.ValueC = 0 Then
                 record.IncreaseItem(CInt(metric), amount)
             ElseIf scope = LabelTables.RecordScope.Season AndAlso record.ValueC = 0 Then
                 record.IncreaseItem(CInt(metric), amount)
-            ElseIf scope = LabelTables.RecordScope.Year AndAlso record.ValueC = 0 Then
+            ElseIf scope = LabelTables.RecordScope.YearLog AndAlso record.ValueC = 0 Then
                 record.IncreaseItem(CInt(metric), amount)
             End If
         Next
@@ -1058,7 +1058,7 @@ Public Class KingdomState
         For level As Integer = 11 To 0 Step -1
             Dim values(30) As Integer
             For Each record As CounterArray In statRecords
-                If record.ValueB = LabelTables.RecordScope.Turn AndAlso record.ValueC = level Then
+                If record.ValueB = LabelTables.RecordScope.TurnLog AndAlso record.ValueC = level Then
                     For i As Integer = 0 To [Shared].Catalog.GetSetting66()
                         values(i) = record(i)
                         If level = 0 Then
@@ -1069,7 +1069,7 @@ Public Class KingdomState
                 End If
             Next
             For Each record As CounterArray In statRecords
-                If record.ValueB = LabelTables.RecordScope.Turn AndAlso record.ValueC = level + 1 Then
+                If record.ValueB = LabelTables.RecordScope.TurnLog AndAlso record.ValueC = level + 1 Then
                     For i As Integer = 0 To [Shared].Catalog.GetSetting66()
                         record(i) = values(i)
                     Next
@@ -1110,7 +1110,7 @@ Public Class KingdomState
         For level As Integer = 11 To 0 Step -1
             Dim values(30) As Integer
             For Each record As CounterArray In statRecords
-                If record.ValueB = LabelTables.RecordScope.Year AndAlso record.ValueC = level Then
+                If record.ValueB = LabelTables.RecordScope.YearLog AndAlso record.ValueC = level Then
                     For i As Integer = 0 To [Shared].Catalog.GetSetting66()
                         values(i) = record(i)
                         If level = 0 Then
@@ -1121,7 +1121,7 @@ Public Class KingdomState
                 End If
             Next
             For Each record As CounterArray In statRecords
-                If record.ValueB = LabelTables.RecordScope.Year AndAlso record.ValueC = level + 1 Then
+                If record.ValueB = LabelTables.RecordScope.YearLog AndAlso record.ValueC = level + 1 Then
                     For i As Integer = 0 To [Shared].Catalog.GetSetting66()
                         record(i) = values(i)
                     Next
@@ -1451,49 +1451,49 @@ Public Class KingdomState
     Public Function GetDecreeCost(ByVal policy As LabelTables.CityPolicy) As Integer
         Dim cost As Integer = 0
         Select Case policy
-            Case LabelTables.CityPolicy.Holiday
+            Case LabelTables.CityPolicy.WasteSorting
                 cost = 0
-            Case LabelTables.CityPolicy.Healthcare
+            Case LabelTables.CityPolicy.FreeClinic
                 cost = [Shared].Satisfaction.GetCitizenCount() * 4
-            Case LabelTables.CityPolicy.NeighborhoodWatch
+            Case LabelTables.CityPolicy.MilitiaSubsidy
                 cost = [Shared].Population.CountBuildingsOfType(LabelTables.BuildingType.GeneralResidence, True) * 10
             Case LabelTables.CityPolicy.TourismPromotion
                 cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Tourism) * 10
-            Case LabelTables.CityPolicy.FreeMarket
+            Case LabelTables.CityPolicy.RoadMaintenance
                 cost = 100
-            Case LabelTables.CityPolicy.Patrol
+            Case LabelTables.CityPolicy.NightCurfew
                 cost = [Shared].Population.CountResearched() * 15
-            Case LabelTables.CityPolicy.CraftSupport
+            Case LabelTables.CityPolicy.TrafficControl
                 cost = [Shared].Population.CountActiveBuildings() * 5
             Case LabelTables.CityPolicy.NobleFavor
-                cost = [Shared].Population.CountPolicy(LabelTables.DistrictZone.Noble) * 500
-            Case LabelTables.CityPolicy.ResourceSurvey
+                cost = [Shared].Population.CountPolicy(LabelTables.DistrictZone.NobleZone) * 500
+            Case LabelTables.CityPolicy.ResourceBuyback
                 cost = [Shared].Kingdom.CountWorkedPlots() * 2
             Case LabelTables.CityPolicy.GamblingBan
                 cost = [Shared].Satisfaction.GetCitizenCount() * 2
-            Case LabelTables.CityPolicy.CommercePromotion
-                cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Commerce) * 10
-            Case LabelTables.CityPolicy.IndustryPromotion
-                cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Industry) * 10
-            Case LabelTables.CityPolicy.FarmSupport
+            Case LabelTables.CityPolicy.CommerceSubsidy
+                cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Commercial) * 10
+            Case LabelTables.CityPolicy.IndustrySubsidy
+                cost = [Shared].Population.CountCategory(LabelTables.BuildingCategory.Industrial) * 10
+            Case LabelTables.CityPolicy.ImprovementSubsidy
                 cost = [Shared].Kingdom.CountWorkedPlots() * 2
-            Case LabelTables.CityPolicy.Foraging
+            Case LabelTables.CityPolicy.ForestManagement
                 cost = [Shared].Kingdom.GetSurveyBonus()
             Case LabelTables.CityPolicy.MilitaryTraining
                 cost = [Shared].Satisfaction.GetCitizenCount() * 1
-            Case LabelTables.CityPolicy.MonsterHunt
+            Case LabelTables.CityPolicy.BorderPatrol
                 cost = [Shared].Kingdom.GetUnfinishedValue()
-            Case LabelTables.CityPolicy.GrandFestival
+            Case LabelTables.CityPolicy.ShuttleCarriage
                 cost = CInt(Math.Pow([Shared].Population.CountResearched(), 2) * 20)
-            Case LabelTables.CityPolicy.ConstructionRush
+            Case LabelTables.CityPolicy.BuilderPriority
                 cost = [Shared].Population.CountUpgrading() * 30
             Case LabelTables.CityPolicy.HerbicideSpray
                 cost = ([Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Farm) + [Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Ranch) + [Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Orchard)) * 4
-            Case LabelTables.CityPolicy.MineSafety
+            Case LabelTables.CityPolicy.SafetyFirst
                 cost = [Shared].Kingdom.CountBuildingsOfKind(LabelTables.MapSpotType.Mine) * 4
-            Case LabelTables.CityPolicy.Curfew
+            Case LabelTables.CityPolicy.Checkpoint
                 cost = [Shared].Population.CountResearched() * 20
-            Case LabelTables.CityPolicy.CityGuard
+            Case LabelTables.CityPolicy.SoldierPatrol
                 cost = CInt(Math.Pow([Shared].Population.CountResearched(), 2) * 40)
         End Select
         Return cost
@@ -1503,49 +1503,49 @@ Public Class KingdomState
     Public Function GetDecreeDescription(ByVal policy As LabelTables.CityPolicy) As String
         Dim text As String = ""
         Select Case policy
-            Case LabelTables.CityPolicy.Holiday
+            Case LabelTables.CityPolicy.WasteSorting
                 text = "費用　なし　全職種支持-3　観光+2"
-            Case LabelTables.CityPolicy.Healthcare
+            Case LabelTables.CityPolicy.FreeClinic
                 text = "費用　住民*4　全職種支持+病院Lv*2"
-            Case LabelTables.CityPolicy.NeighborhoodWatch
+            Case LabelTables.CityPolicy.MilitiaSubsidy
                 text = "費用　一般住宅地*10　犯罪発生率低下"
             Case LabelTables.CityPolicy.TourismPromotion
                 text = "費用　観光施設*10　観光施設に経験値+1"
-            Case LabelTables.CityPolicy.FreeMarket
+            Case LabelTables.CityPolicy.RoadMaintenance
                 text = "費用　100(固定)　商人支持+3　観光+1"
-            Case LabelTables.CityPolicy.Patrol
+            Case LabelTables.CityPolicy.NightCurfew
                 text = "費用　地区*15　犯罪発生率低下　商人支持-5"
-            Case LabelTables.CityPolicy.CraftSupport
+            Case LabelTables.CityPolicy.TrafficControl
                 text = "費用　建物*5　職人支持+4"
             Case LabelTables.CityPolicy.NobleFavor
                 text = "費用　貴族特区*500　貴族支持+10"
-            Case LabelTables.CityPolicy.ResourceSurvey
+            Case LabelTables.CityPolicy.ResourceBuyback
                 text = "費用　改善*2　資源を得ることがある"
             Case LabelTables.CityPolicy.GamblingBan
                 text = "費用　住民*2　犯罪発生率低下　カジノ設置禁止"
-            Case LabelTables.CityPolicy.CommercePromotion
+            Case LabelTables.CityPolicy.CommerceSubsidy
                 text = "費用　商業施設*10　商人支持+8　商業施設に経験値+1"
-            Case LabelTables.CityPolicy.IndustryPromotion
+            Case LabelTables.CityPolicy.IndustrySubsidy
                 text = "費用　工業施設*10　職人支持+8　工業施設に経験値+1"
-            Case LabelTables.CityPolicy.FarmSupport
+            Case LabelTables.CityPolicy.ImprovementSubsidy
                 text = "費用　改善*2　農民支持+8"
-            Case LabelTables.CityPolicy.Foraging
+            Case LabelTables.CityPolicy.ForestManagement
                 text = "費用　発見エリアの難易度*5　食料を得ることがある"
             Case LabelTables.CityPolicy.MilitaryTraining
                 text = "費用　住民*1　全職種支持-6 陣形編成時、戦闘アップ"
-            Case LabelTables.CityPolicy.MonsterHunt
+            Case LabelTables.CityPolicy.BorderPatrol
                 text = "費用　発見エリアの難易度*10　探索時モンスター出現率低下"
-            Case LabelTables.CityPolicy.GrandFestival
+            Case LabelTables.CityPolicy.ShuttleCarriage
                 text = "費用　地区の二乗*20　観光+2 全ての施設に経験値+3"
-            Case LabelTables.CityPolicy.ConstructionRush
+            Case LabelTables.CityPolicy.BuilderPriority
                 text = "費用　建設、改修数*30　都市の建設、改修が早くなる"
             Case LabelTables.CityPolicy.HerbicideSpray
                 text = "費用　農場、牧場、果樹園*4　農場で虫の被害発生率低減　農民支持+4"
-            Case LabelTables.CityPolicy.MineSafety
+            Case LabelTables.CityPolicy.SafetyFirst
                 text = "費用　鉱山*4　鉱山の事故発生率低減　農民支持+4"
-            Case LabelTables.CityPolicy.Curfew
+            Case LabelTables.CityPolicy.Checkpoint
                 text = "費用　地区*20　犯罪発生率低下　商人、農民支持-6"
-            Case LabelTables.CityPolicy.CityGuard
+            Case LabelTables.CityPolicy.SoldierPatrol
                 text = "費用　地区の二乗*40　都市の犯罪率低下"
         End Select
         Return text
@@ -1556,22 +1556,22 @@ Public Class KingdomState
         Dim available As Boolean = True
         Select Case policy
             Case LabelTables.CityPolicy.NobleFavor
-                If [Shared].Population.CountPolicy(LabelTables.DistrictZone.Noble) = 0 Then
+                If [Shared].Population.CountPolicy(LabelTables.DistrictZone.NobleZone) = 0 Then
                     available = False
                 End If
             Case LabelTables.CityPolicy.GamblingBan
                 If [Shared].Population.CountBuildingsOfType(LabelTables.BuildingType.Casino, True) > 0 Then
                     available = False
                 End If
-            Case LabelTables.CityPolicy.GrandFestival
+            Case LabelTables.CityPolicy.ShuttleCarriage
                 If [Shared].Population.CountResearched() = 1 Then
                     available = False
                 End If
-            Case LabelTables.CityPolicy.Healthcare
+            Case LabelTables.CityPolicy.FreeClinic
                 If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Hospital) < 1 Then
                     available = False
                 End If
-            Case LabelTables.CityPolicy.CityGuard
+            Case LabelTables.CityPolicy.SoldierPatrol
                 If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Gendarmerie) < 3 Then
                     available = False
                 End If

@@ -803,7 +803,7 @@ Partial Public Class LabelTables
       Case StatKey.WipeoutCount : g = "全滅回数"
       Case StatKey.Hunger : g = "空腹"
       Case StatKey.BlockSneakAttack : g = "ブロック不意打ち"
-      Case StatKey.RecruitedAttack : g = "雇用時攻撃力"
+      Case StatKey.RecruitedExploration : g = "雇用時探索"
       Case StatKey.CriticalHits : g = "必殺"
     End Select
     Return g

@@ -76,7 +76,7 @@ Partial Public Class LabelTables
     WipeoutCount = 15
     Hunger = 16
     BlockSneakAttack = 17
-    RecruitedAttack = 18 '雇用時攻撃力
+    RecruitedExploration = 18 '雇用時探索
     CriticalHits = 19 '必殺
   End Enum
 End Class

@@ -910,9 +910,9 @@ Public Class MapScreen
         ' GetCommandWarning returns an empty string when the action may go ahead, and a message otherwise.
         If iwashi = "" Then
             Select Case tt
-                Case LabelTables.UnitAction.Improve
+                Case LabelTables.UnitAction.Construct
                     fImprovement.LoadArea([Shared].Kingdom.CurrentMapId, selectedTile)
-                Case LabelTables.UnitAction.Produce
+                Case LabelTables.UnitAction.Modify
                     Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     ' On tiles with Stat05 = 7, Produce sets the dungeon's capture policy. When no
                     ' dungeon is found, the coordinates are logged and nothing changes.
@@ -956,7 +956,7 @@ Public Class MapScreen
                     Else
                         Exit Select
                     End If
-                Case LabelTables.UnitAction.Demolish
+                Case LabelTables.UnitAction.Dismantle
                     Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     ' A tile under a long-term contract has its contract released instead of being
                     ' demolished.
@@ -1011,7 +1011,7 @@ Public Class MapScreen
                     Else
                         Exit Select
                     End If
-                Case LabelTables.UnitAction.ReturnHome
+                Case LabelTables.UnitAction.[Return]
                     Dim bb As Boolean = False
                     If [Shared].Config("checkreturn") = "0" Then
                         Select Case ShowMessage("帰還させます", True)
@@ -1040,7 +1040,7 @@ Public Class MapScreen
                     End If
                     isBusy = False
                     bubun = True
-                Case LabelTables.UnitAction.ExploreTwice
+                Case LabelTables.UnitAction.GreatExplore
                     Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     isBusy = True
                     If ConfirmNoFood(map.Stat12) Then
@@ -1048,7 +1048,7 @@ Public Class MapScreen
                     End If
                     isBusy = False
                     bubun = True
-                Case LabelTables.UnitAction.Cannon
+                Case LabelTables.UnitAction.Bombard
                     ' When FindFarmColumn returns this tile, the click opens the cannon panel instead of
                     ' firing.
                     If [Shared].Kingdom.FindFarmColumn([Shared].Kingdom.CurrentMapId, False) = click Then
@@ -1061,7 +1061,7 @@ Public Class MapScreen
                 Case LabelTables.UnitAction.Deploy
                     fStarting.ShowDeployment([Shared].Kingdom.CurrentMapId)
                     Exit Select
-                Case LabelTables.UnitAction.ExploreDungeon
+                Case LabelTables.UnitAction.Expedition
                     isBusy = True
                     Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     If ConfirmNoFood(map.Stat12) Then
@@ -1069,7 +1069,7 @@ Public Class MapScreen
                     End If
                     isBusy = False
                     bubun = True
-                Case LabelTables.UnitAction.ExploreDungeonTwice
+                Case LabelTables.UnitAction.GreatExpedition
                     isBusy = True
                     Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
                     If ConfirmNoFood(map.Stat12) Then
@@ -1322,13 +1322,13 @@ Public Class MapScreen
             Dim names As String = ""
             Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, selectedTile)
             Select Case tt
-                Case LabelTables.UnitAction.ExploreDungeon
+                Case LabelTables.UnitAction.Expedition
                     names = "迷宮を探検します" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, 0, 0, map.Stat02)
-                Case LabelTables.UnitAction.ExploreDungeonTwice
+                Case LabelTables.UnitAction.GreatExpedition
                     names = "迷宮を探検します" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, 0, 0, map.Stat02)
-                Case LabelTables.UnitAction.Improve
+                Case LabelTables.UnitAction.Construct
                     names = "改善を設置します"
-                Case LabelTables.UnitAction.Produce
+                Case LabelTables.UnitAction.Modify
                     If [Shared].Kingdom.IsNotMaze(selectedTile) = True Then
                         names = "生産する商品を変更します"
                     Else
@@ -1336,7 +1336,7 @@ Public Class MapScreen
                     End If
                 Case LabelTables.UnitAction.Logging
                     names = "森林を伐採します"
-                Case LabelTables.UnitAction.Demolish
+                Case LabelTables.UnitAction.Dismantle
                     If [Shared].Stats.HasTask(map.Stat01) = False Then
                         names = "改善を解体します"
                     Else
@@ -1348,13 +1348,13 @@ Public Class MapScreen
                     names = "改善を修理します（修理するまで生産できません）"
                 Case LabelTables.UnitAction.Rest
                     names = "ユニットを休息させます　行動力が多いほど体力が回復します"
-                Case LabelTables.UnitAction.ReturnHome
+                Case LabelTables.UnitAction.[Return]
                     names = "ユニットを帰還させます" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, 0, 0, map.Stat02)
                 Case LabelTables.UnitAction.Explore
                     names = "タイルを探索します" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, map.Stat07, map.Stat17, map.Stat02)
-                Case LabelTables.UnitAction.ExploreTwice
+                Case LabelTables.UnitAction.GreatExplore
                     names = "タイルを探索します" & " 消費行動力" & [Shared].Military.CalcSkillPower(tt, map.Stat07, map.Stat17, map.Stat02)
-                Case LabelTables.UnitAction.Cannon
+                Case LabelTables.UnitAction.Bombard
                     If [Shared].Kingdom.IsSettlement(selectedTile) = True Then
                         names = "大砲を配備します"
                     Else

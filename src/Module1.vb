@@ -135,17 +135,17 @@ Public Module [Shared]
     Public Function ToLegacyKind(ByVal spotType As LabelTables.MapSpotType) As LabelTables.FacilityKind
         Dim kind As LabelTables.FacilityKind = Nothing
         Select Case spotType
-            Case LabelTables.MapSpotType.Farmland
+            Case LabelTables.MapSpotType.Farm
                 kind = LabelTables.FacilityKind.Farm
-            Case LabelTables.MapSpotType.Grassland
-                kind = LabelTables.FacilityKind.Stable
-            Case LabelTables.MapSpotType.River
-                kind = LabelTables.FacilityKind.Fishery
-            Case LabelTables.MapSpotType.Forest
+            Case LabelTables.MapSpotType.Orchard
+                kind = LabelTables.FacilityKind.Orchard
+            Case LabelTables.MapSpotType.GatheringHut
+                kind = LabelTables.FacilityKind.GatheringHut
+            Case LabelTables.MapSpotType.Lumberyard
                 kind = LabelTables.FacilityKind.Sawmill
-            Case LabelTables.MapSpotType.Pasture
+            Case LabelTables.MapSpotType.Ranch
                 kind = LabelTables.FacilityKind.Ranch
-            Case LabelTables.MapSpotType.Mountain
+            Case LabelTables.MapSpotType.Mine
                 kind = LabelTables.FacilityKind.Mine
         End Select
         Return kind
@@ -154,17 +154,17 @@ Public Module [Shared]
         Dim spotType As LabelTables.MapSpotType = Nothing
         Select Case kind
             Case LabelTables.FacilityKind.Sawmill
-                spotType = LabelTables.MapSpotType.Forest
-            Case LabelTables.FacilityKind.Fishery
-                spotType = LabelTables.MapSpotType.River
+                spotType = LabelTables.MapSpotType.Lumberyard
+            Case LabelTables.FacilityKind.GatheringHut
+                spotType = LabelTables.MapSpotType.GatheringHut
             Case LabelTables.FacilityKind.Farm
-                spotType = LabelTables.MapSpotType.Farmland
-            Case LabelTables.FacilityKind.Stable
-                spotType = LabelTables.MapSpotType.Grassland
+                spotType = LabelTables.MapSpotType.Farm
+            Case LabelTables.FacilityKind.Orchard
+                spotType = LabelTables.MapSpotType.Orchard
             Case LabelTables.FacilityKind.Ranch
-                spotType = LabelTables.MapSpotType.Pasture
+                spotType = LabelTables.MapSpotType.Ranch
             Case LabelTables.FacilityKind.Mine
-                spotType = LabelTables.MapSpotType.Mountain
+                spotType = LabelTables.MapSpotType.Mine
         End Select
         Return spotType
     End Function

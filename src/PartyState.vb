@@ -567,9 +567,9 @@ Public Class PartyState
                     Case LabelTables.Skill.Dash
                         If Me.GetParameter(LabelTables.StatKey.TotalMoveActionPoints) >= 500 Then granted = True
                     Case LabelTables.Skill.Concealment
-                        If Me.GetParameter(LabelTables.StatKey.RecruitedAttack) >= 500 Then granted = True
+                        If Me.GetParameter(LabelTables.StatKey.RecruitedExploration) >= 500 Then granted = True
                     Case LabelTables.Skill.PresenceCut
-                        If Me.GetSkillCount(LabelTables.Skill.Concealment) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.RecruitedAttack) >= 4000 Then
+                        If Me.GetSkillCount(LabelTables.Skill.Concealment) >= 50 AndAlso Me.GetParameter(LabelTables.StatKey.RecruitedExploration) >= 4000 Then
                             granted = True
                         End If
                     Case LabelTables.Skill.Vigilance
@@ -803,17 +803,17 @@ Public Class PartyState
             .Channel0 = Me.FindFreeUnitId()
             .Channel1 = personId
             .Channel18 = level
-            .Channel5 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Supply)
+            .Channel5 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Food, level) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Food)
             .Channel9 = .Channel5
             [Shared].Player.RemoveFood(.Channel9)
-            .Channel4 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Mobility, level) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Mobility)
+            .Channel4 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Action, level) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Action)
             .Channel8 = .Channel4
             ' Melee includes the AttackBonus from completed treasure combos. It is fixed at
             ' recruit time, so combos completed later do not change an existing unit.
-            .Channel6 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Melee, level) + Me.SumTreasureBonus(LabelTables.PolicyBonus.AttackBonus) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Melee)
-            .Channel7 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.MeleeDefense, level) + Me.GetExtraStat(personId, LabelTables.SkillCategory.MeleeDefense)
+            .Channel6 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Exploration, level) + Me.SumTreasureBonus(LabelTables.PolicyBonus.AttackBonus) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Exploration)
+            .Channel7 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Stealth, level) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Stealth)
             .Channel11 = 1
-            Me.AddParameter(LabelTables.StatKey.RecruitedAttack, .Channel6)
+            Me.AddParameter(LabelTables.StatKey.RecruitedExploration, .Channel6)
         End With
         ' Creates one equipment per ScoreValue2, with slots numbered from 1. Each gets its
         ' grid position from the formation layout.
@@ -912,7 +912,7 @@ Public Class PartyState
         Dim equipment As New ExtendedRecord("体験版　僕は王国行政官プラス")
         Dim level As Integer = Me.GetLineLevel(personId)
         Dim person As NamedScoreRecord = [Shared].Events.FindWeapon(personId)
-        Dim strength As Integer = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Strength, level) + [Shared].Player.GetProgressLevel() + Me.GetExtraStat(personId, LabelTables.SkillCategory.Strength)
+        Dim strength As Integer = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Combat, level) + [Shared].Player.GetProgressLevel() + Me.GetExtraStat(personId, LabelTables.SkillCategory.Combat)
         Dim effectList As Collection = [Shared].Events.GetEnemies()
         Dim layoutList As Collection = [Shared].Events.GetSpells()
         With equipment
@@ -1122,13 +1122,13 @@ Public Class PartyState
             areaLevel = [Shared].Events.FindUnit(areaId).Health
         End If
         Select Case action
-            Case LabelTables.UnitAction.Sorcery
+            Case LabelTables.UnitAction.Expedition
                 power = 5 + (areaLevel \ 2)
-            Case LabelTables.UnitAction.Scouting
+            Case LabelTables.UnitAction.GreatExpedition
                 power = 10 + ((areaLevel \ 2) * 2)
-            Case LabelTables.UnitAction.Survey
+            Case LabelTables.UnitAction.[Return]
                 power = 3
-            Case LabelTables.UnitAction.Manufacture
+            Case LabelTables.UnitAction.Explore
                 power = 4 + (areaLevel \ 2)
                 ' Woods and Grassland take precedence. The Mountain habitat bonus counts only
                 ' when the land form is neither.
@@ -1139,7 +1139,7 @@ Public Class PartyState
                 ElseIf habitat = LabelTables.Habitat.Mountain Then
                     power += 2
                 End If
-            Case LabelTables.UnitAction.Reinforce
+            Case LabelTables.UnitAction.GreatExplore
                 power = 8 + ((areaLevel \ 2) * 2)
                 If landForm = LabelTables.LandForm.Woods Then
                     power += 2
@@ -1191,19 +1191,19 @@ Public Class PartyState
                         If person.ScoreValue11 > [Shared].Player.Funds Then row.AltText = "ff0000"
                         row.AppendText = CStr(person.ScoreValue11)
                         row.AppendText = CStr(Me.GetLineLevel(person.ScoreValue1))
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Mobility, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Mobility) & "(" & person.ScoreValue6 & ")"
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Strength, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Strength) & "(" & person.ScoreValue8 & ")"
-                        If Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Supply) > [Shared].Player.Food Then
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Action, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Action) & "(" & person.ScoreValue6 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Combat, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Combat) & "(" & person.ScoreValue8 & ")"
+                        If Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Food, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Food) > [Shared].Player.Food Then
                             row.AltText = "ff0000"
                         End If
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Supply) & "(" & person.ScoreValue7 & ")"
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Melee, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Melee) & "(" & person.ScoreValue9 & ")"
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.MeleeDefense, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.MeleeDefense) & "(" & person.ScoreValue10 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Food, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Food) & "(" & person.ScoreValue7 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Exploration, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Exploration) & "(" & person.ScoreValue9 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Stealth, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Stealth) & "(" & person.ScoreValue10 & ")"
                         ' Turns of supply are supply over ScoreValue2 + 1, the base food need
                         ' in ApplyTurnEnd before skills. Supply 12 with ScoreValue2 3 shows 3.
-                        row.AppendText = CStr(Fix((Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Supply)) / (person.ScoreValue2 + 1)))
+                        row.AppendText = CStr(Fix((Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Food, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Food)) / (person.ScoreValue2 + 1)))
                         row.AppendText = CStr(person.ScoreValue19)
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Magic, level) & "(" & person.ScoreValue20 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.SkillCost, level) & "(" & person.ScoreValue20 & ")"
                         If person.ScoreValue17 > 0 Then
                             row.AppendText = [Shared].Catalog.GetBuildingTypeLabel(person.ScoreValue17) & "のLv*" & person.ScoreValue18
                         Else
@@ -1220,14 +1220,14 @@ Public Class PartyState
                         row.AppendText = CStr(person.ScoreValue2)
                         row.AppendText = CStr(person.ScoreValue11)
                         row.AppendText = CStr(Me.GetLineLevel(person.ScoreValue1))
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Mobility, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Mobility) & "(" & person.ScoreValue6 & ")"
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Strength, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Strength) & "(" & person.ScoreValue8 & ")"
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Supply) & "(" & person.ScoreValue7 & ")"
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Melee, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Melee) & "(" & person.ScoreValue9 & ")"
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.MeleeDefense, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.MeleeDefense) & "(" & person.ScoreValue10 & ")"
-                        row.AppendText = CStr(Fix((Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Supply, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Supply)) / (person.ScoreValue2 + 1)))
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Action, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Action) & "(" & person.ScoreValue6 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Combat, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Combat) & "(" & person.ScoreValue8 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Food, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Food) & "(" & person.ScoreValue7 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Exploration, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Exploration) & "(" & person.ScoreValue9 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Stealth, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Stealth) & "(" & person.ScoreValue10 & ")"
+                        row.AppendText = CStr(Fix((Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Food, level) + Me.GetExtraStat(person.ScoreValue1, LabelTables.SkillCategory.Food)) / (person.ScoreValue2 + 1)))
                         row.AppendText = CStr(person.ScoreValue19)
-                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Magic, level) & "(" & person.ScoreValue20 & ")"
+                        row.AppendText = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.SkillCost, level) & "(" & person.ScoreValue20 & ")"
                         If person.ScoreValue17 > 0 Then
                             row.AppendText = [Shared].Catalog.GetBuildingTypeLabel(person.ScoreValue17) & "のLv*" & person.ScoreValue18
                         Else
@@ -1351,22 +1351,22 @@ Public Class PartyState
         person = [Shared].Events.FindWeapon(personId)
         Dim divisor As Integer = 4
         Select Case category
-            Case LabelTables.SkillCategory.Strength
+            Case LabelTables.SkillCategory.Combat
                 value = person.ScoreValue8 + (person.ScoreValue14 * level) \ divisor
                 ' Strength also grows by the count of the linked building type times the
                 ' person's rank.
                 If person.ScoreValue17 > 0 Then
                     value += [Shared].Population.GetMaxLevel(person.ScoreValue17) * person.ScoreValue18
                 End If
-            Case LabelTables.SkillCategory.Supply
+            Case LabelTables.SkillCategory.Food
                 value = person.ScoreValue7 + (person.ScoreValue13 * level) \ divisor
-            Case LabelTables.SkillCategory.Mobility
+            Case LabelTables.SkillCategory.Action
                 value = person.ScoreValue6 + (person.ScoreValue12 * level) \ divisor
-            Case LabelTables.SkillCategory.Melee
+            Case LabelTables.SkillCategory.Exploration
                 value = person.ScoreValue9 + (person.ScoreValue15 * level) \ divisor
-            Case LabelTables.SkillCategory.MeleeDefense
+            Case LabelTables.SkillCategory.Stealth
                 value = person.ScoreValue10 + (person.ScoreValue16 * level) \ divisor
-            Case LabelTables.SkillCategory.Magic
+            Case LabelTables.SkillCategory.SkillCost
                 value = person.ScoreValue20 + (person.ScoreValue21 * level) \ 10
         End Select
         Return value
@@ -2506,15 +2506,15 @@ Public Class PartyState
             End Select
             '補正
             Select Case category
-                Case LabelTables.SkillCategory.Strength
+                Case LabelTables.SkillCategory.Combat
                     threshold += 6
-                Case LabelTables.SkillCategory.Supply
+                Case LabelTables.SkillCategory.Food
                     threshold -= 6
-                Case LabelTables.SkillCategory.Mobility
+                Case LabelTables.SkillCategory.Action
                     threshold -= 2
-                Case LabelTables.SkillCategory.Melee
+                Case LabelTables.SkillCategory.Exploration
                     threshold += 3
-                Case LabelTables.SkillCategory.MeleeDefense
+                Case LabelTables.SkillCategory.Stealth
                     threshold -= 4
             End Select
             '終了判定
@@ -2621,7 +2621,7 @@ Public Class PartyState
                         If counter = 3 Then text &= vbCrLf
                     Next
                     Dim maxTurns As Integer = maxStats(2) \ (person.ScoreValue2 + 1)
-                    Dim minTurns As Integer = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Supply, 0) \ (person.ScoreValue2 + 1)
+                    Dim minTurns As Integer = Me.CalcPersonStat(person.ScoreValue1, LabelTables.SkillCategory.Food, 0) \ (person.ScoreValue2 + 1)
                     report &= text & vbCrLf & "Turn Max = " & maxTurns & " Min = " & minTurns & vbCrLf
                     ' "/" divides as Double even with integer operands, so a zero turn count
                     ' gives infinity rather than an exception.

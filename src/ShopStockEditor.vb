@@ -158,6 +158,23 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
         AddHandler cPanel.CellPainting, AddressOf cPanel_CellPainting
     End Sub
 
+    ''' <summary>
+    ''' 枠 ID の商品(空きなら何も描かない)のアイコンと名前、店なら個数を枠の中に描く
+    ''' </summary>
+    Private Sub cPanel_CellPainting(ByRef g As Graphics, ByVal Index As Int32, ByVal ID As Int32, ByVal Selected As Boolean, ByVal Left As Int32, ByVal Top As Int32, ByVal Width As Int32, ByVal Height As Int32)
+        For Each v As StatsRecord In gSellList
+            If v.Stat6 = ID Then
+                If v.Stat2 > 0 Then
+                    g.DrawImage([Shared].Images.Get("t" & v.Stat2.ToString("000")), Left + (Width - 50) \ 2, Top + 2, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                    Dim caption As String = [Shared].Stats.GetItemName(v.Stat2)
+                    If dSellRace = LabelTables.BuildingType.Shop Then caption &= " ×" & v.Stat3
+                    MiscTools.DrawTextWithOutline(g, caption, UiFonts.UiFont10, 0, Left, Top + Height - 16, Width, 16, Color.White, Color.Black, StringAlignment.Center, StringAlignment.Center)
+                End If
+                Exit For
+            End If
+        Next
+    End Sub
+
     '値を変更した
     Private Sub fShopList_changedValue(index As Integer, value As Integer) Handles fShopList.SelectionConfirmed
         '位置番号から情報を読み込む
@@ -214,7 +231,7 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
             End If
         Next
         If _choices.Count > 0 Then
-            If messageLibrary(_choices, True, "はい") = DialogResult.OK Then
+            If ShowMessage(_choices, True, "はい") = DialogResult.OK Then
                 For Each v As StatsRecord In gSellList
                     If v.Stat6 = index Then
                         v.Stat2 = 0

@@ -49,11 +49,11 @@ Public Class StatisticsPanel : Inherits ListPanelBase
                 Case "統計"
                     DrawStatistics(g)
                 Case "過去の統計1"
-                    DrawHistory(g, 0, LabelTables.RecordScope.ターン)
+                    DrawHistory(g, 0, LabelTables.RecordScope.TurnLog)
                 Case "過去の統計2"
-                    DrawHistory(g, 1, LabelTables.RecordScope.季節)
+                    DrawHistory(g, 1, LabelTables.RecordScope.Season)
                 Case "過去の統計3"
-                    DrawHistory(g, 2, LabelTables.RecordScope.年間)
+                    DrawHistory(g, 2, LabelTables.RecordScope.YearLog)
                 Case "建物"
                     ' lby is moved up from 500 to 460 so the 240-pixel-high block fits; the name
                     ' sits on its bottom row at y=680.
@@ -205,7 +205,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
         ' This scope is read at index 1, while the best, season and total scopes below are read at
         ' index 0.
-        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.ターン, 1), CounterArray)
+        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.TurnLog, 1), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                 tvalu = .Arms(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -220,7 +220,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         ' Each Xlast step moves one 140-pixel column to the right: x = 320, 460, 600, 740, 880.
         MiscTools.DrawStringSmooth(g, "ターンベスト", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
 
-        Dim TB As CounterArray = CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.ターンベスト, 0), CounterArray)
+        Dim TB As CounterArray = CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.TurnBest, 0), CounterArray)
         For row As Integer = 0 To [Shared].Catalog.GetSetting66()
             tvalu = TB.Arms(RS(row))
             MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -231,7 +231,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         ''季節
         Xlast += 1
         MiscTools.DrawStringSmooth(g, "季節の売上", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.季節, 0), CounterArray)
+        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.Season, 0), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                 tvalu = .Arms(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -242,7 +242,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         ''季節最高
         Xlast += 1
         MiscTools.DrawStringSmooth(g, "季節ベスト", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.季節枠最高, 0), CounterArray)
+        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.SeasonalEach, 0), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                 tvalu = .Arms(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -254,7 +254,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
         Xlast += 1
         MiscTools.DrawStringSmooth(g, "総合計", UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, ynext, Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)
-        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.総合計, 0), CounterArray)
+        With CType([Shared].Player.FindStatRecord(LabelTables.RecordScope.Total, 0), CounterArray)
             For row As Integer = 0 To [Shared].Catalog.GetSetting66()
                 tvalu = .Arms(RS(row))
                 MiscTools.DrawStringSmooth(g, tvalu, UiFonts.UiFont12, New RectangleF(Xnow + Lsi + TitleL * Xlast, 20 + ynext + row * (Lso + TitleLs), Lsi, Lso), Color.White, StringAlignment.Far, StringAlignment.Center, False)

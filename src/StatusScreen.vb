@@ -100,6 +100,13 @@ Partial Public Class StatusScreen
         AddHandler MyBase.OkClicked, AddressOf OnOkClicked
     End Sub
 
+    ''' <summary>
+    ''' 「タイトルへ」：画面を閉じる。町の画面は Dismissed を受けてタイトルへ戻る。
+    ''' </summary>
+    Private Sub OnOkClicked()
+        Dismiss()
+    End Sub
+
     Public Delegate Sub ChangedHandler()
 
 End Class

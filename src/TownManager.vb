@@ -292,11 +292,11 @@ Public Class TownManager
 
         Dim reduction As Integer
         reduction = 0
-        If [Shared].Player.HasDecree(LabelTables.CityPolicy.StreetLighting) = True Then reduction += 2
-        If [Shared].Player.HasDecree(LabelTables.CityPolicy.NeighborhoodWatch) = True Then reduction += 4
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.GamblingBan) = True Then reduction += 2
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.MilitiaSubsidy) = True Then reduction += 4
         If [Shared].Player.HasDecree(LabelTables.CityPolicy.NightCurfew) = True Then reduction += 3
-        If [Shared].Player.HasDecree(LabelTables.CityPolicy.WeaponBan) = True Then reduction += 5
-        If [Shared].Player.HasDecree(LabelTables.CityPolicy.MartialLaw) = True Then reduction += 8
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.Checkpoint) = True Then reduction += 5
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.SoldierPatrol) = True Then reduction += 8
 
         Dim index As Integer
         For index = 1 To districtScores.Count - 1
@@ -929,13 +929,13 @@ Public Class TownManager
         Select Case zone
             Case LabelTables.DistrictZone.General
                 result = "全ての建物に経験値+1"
-            Case LabelTables.DistrictZone.Noble
+            Case LabelTables.DistrictZone.NobleZone
                 result = "貴族系建物を建設すると、貴族支持アップ"
-            Case LabelTables.DistrictZone.Commercial
+            Case LabelTables.DistrictZone.CommercialZone
                 result = "商業系建物を建設すると、商業系建物経験値+3"
-            Case LabelTables.DistrictZone.Industrial
+            Case LabelTables.DistrictZone.IndustrialZone
                 result = "工業系建物を建設すると、工業系建物経験値+3"
-            Case LabelTables.DistrictZone.Tourism
+            Case LabelTables.DistrictZone.TourismZone
                 result = "観光系建物を建設すると、観光系建物経験値+2"
         End Select
 
@@ -970,20 +970,20 @@ Public Class TownManager
         For zone = first To [Shared].Catalog.GetSetting54()
             Dim visible As Boolean = True
             Select Case zone
-                Case Is = LabelTables.DistrictZone.Noble
+                Case Is = LabelTables.DistrictZone.NobleZone
                     If [Shared].Player.IsAchievementUnlocked("貴族施設制限") = False Then
                         visible = False
                     End If
                     visible = False
-                Case Is = LabelTables.DistrictZone.Tourism
+                Case Is = LabelTables.DistrictZone.TourismZone
                     If [Shared].Player.IsAchievementUnlocked("観光施設制限") = False Then
                         visible = False
                     End If
-                Case Is = LabelTables.DistrictZone.Industrial
+                Case Is = LabelTables.DistrictZone.IndustrialZone
                     If [Shared].Player.IsAchievementUnlocked("工房制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("食品加工場制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("錬金釜制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("プラント制限") = False Then
                         visible = False
                     End If
-                Case Is = LabelTables.DistrictZone.Commercial
+                Case Is = LabelTables.DistrictZone.CommercialZone
                     If [Shared].Player.IsAchievementUnlocked("商店制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("食堂制限") = False AndAlso [Shared].Player.IsAchievementUnlocked("酒場制限") = False Then
                         visible = False
                     End If
@@ -1156,14 +1156,14 @@ Public Class TownManager
             If .Slot10 = 0 Then
 
                 If .Slot3 = 0 Then
-                    AddAction(options, LabelTables.BuildAction.Build)
+                    AddAction(options, LabelTables.BuildAction.Construct)
                 ElseIf .Slot9 = 0 Then
-                    AddAction(options, LabelTables.BuildAction.Demolish)
+                    AddAction(options, LabelTables.BuildAction.Dismantle)
                 End If
                 If .Slot3 > 0 Then
                     If .Slot5 > 1 OrElse .Slot9 = 0 Then
                         If IsCategoryUnlocked(.Slot3) = True Then
-                            AddAction(options, LabelTables.BuildAction.Operate)
+                            AddAction(options, LabelTables.BuildAction.Modify)
                         End If
                     End If
                 End If
@@ -1178,7 +1178,7 @@ Public Class TownManager
                 If [Shared].Player.IsAchievementUnlocked("宝珠") = True Then
                     If GetPlotLevel(.Slot1, .Slot2) < 4 Then
                         If CanBlockUpgrade(.Slot1) = True Then
-                            AddAction(options, LabelTables.BuildAction.BlockUpgrade)
+                            AddAction(options, LabelTables.BuildAction.Repair)
                         End If
 
                     End If
@@ -1219,16 +1219,16 @@ Public Class TownManager
             building = FindBuildingAt(key, slot)
 
             Select Case action
-                Case LabelTables.BuildAction.Operate
+                Case LabelTables.BuildAction.Modify
 
-                Case LabelTables.BuildAction.Build
+                Case LabelTables.BuildAction.Construct
                     If [Shared].Stats.GetStorageCapacity() >= [Shared].Stats.GetTotalQuantity() Then
 
                     Else
                         reason = "商品が道路をふさいでいるため、建設できません"
                     End If
 
-                Case LabelTables.BuildAction.Demolish
+                Case LabelTables.BuildAction.Dismantle
                     Dim typeValue As LabelTables.BuildingType
                     typeValue = [Shared].Events.FindResearch(building.Slot3).Gold
                     If typeValue = LabelTables.BuildingType.GovernmentOffice Then
@@ -1290,7 +1290,7 @@ Public Class TownManager
                         End If
                     End If
 
-                Case LabelTables.BuildAction.BlockUpgrade
+                Case LabelTables.BuildAction.Repair
                     Dim funds As Integer = 0
                     Dim orbs As Integer = 0
                     GetEnhancementCost(building.Slot1, building.Slot2, orbs, funds)
@@ -1973,7 +1973,7 @@ Public Class TownManager
         If [Shared].Player.HasDecree(LabelTables.CityPolicy.GamblingBan) = True Then 'ギャンブル禁止
             rating += 2
         End If
-        If [Shared].Player.HasDecree(LabelTables.CityPolicy.FreeDiagnosis) = True Then '無料診断
+        If [Shared].Player.HasDecree(LabelTables.CityPolicy.FreeClinic) = True Then '無料診断
             rating += 1
         End If
         If [Shared].Player.HasDecree(LabelTables.CityPolicy.SoldierPatrol) = True Then '兵士巡回

@@ -180,9 +180,9 @@ Partial Public Class TownScreen
                 Select Case pAction
                     Case LabelTables.BuildAction.Construct
                         fConstruct.ShowBuildings(SelectedArea, SelectedBlock)
-                    Case LabelTables.BuildAction.Shop
+                    Case LabelTables.BuildAction.Modify
                         fShop.LoadShop(SelectedArea, SelectedBlock)
-                    Case LabelTables.BuildAction.Demolish
+                    Case LabelTables.BuildAction.Dismantle
                         Dim pBlock As SkillBlock = [Shared].Population.FindBuildingAt(SelectedArea, SelectedBlock)
                         Dim pMessage As String = [Shared].Population.GetBuildingName(pBlock.Slot3) & " Lv" & pBlock.Slot5 & "を解体しますか?" & vbCrLf & "実行には命令書を一枚消費します"
                         If ShowDialogBox(pMessage, True, 0) = DialogResult.OK Then
@@ -192,7 +192,7 @@ Partial Public Class TownScreen
                         Else
                             pCancel = True
                         End If
-                    Case LabelTables.BuildAction.Develop
+                    Case LabelTables.BuildAction.Renovate
                         Dim pMessage As String = [Shared].Population.GetUpgradeConfirm(SelectedArea, SelectedBlock)
                         If ShowDialogBox(pMessage, True, 0) = DialogResult.OK Then
                             [Shared].Population.UpgradeBuilding(SelectedArea, SelectedBlock)
@@ -202,7 +202,7 @@ Partial Public Class TownScreen
                         Else
                             pCancel = True
                         End If
-                    Case LabelTables.BuildAction.RaiseLevel
+                    Case LabelTables.BuildAction.Repair
                         Dim pBlock As SkillBlock = [Shared].Population.FindBuildingAt(SelectedArea, SelectedBlock)
                         Dim pGems As Integer = 0
                         Dim pMoney As Integer = 0

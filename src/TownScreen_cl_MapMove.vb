@@ -16,6 +16,12 @@ Partial Public Class TownScreen
             ShowArea(0, 0)
         End If
     End Sub
+    ''' <summary>
+    ''' PictureBoxのマウスアップ：MouseDown で始めたマップのドラッグを終える
+    ''' </summary>
+    Private Sub Disp_MouseUp(sender As Object, e As MouseEventArgs)
+        If e.Button = MouseButtons.Left Then MapMove = False
+    End Sub
     '全画面マウス移動処理
     Private Sub Disp_MouseMove(sender As Object, e As MouseEventArgs) Handles Disp.MouseMove
         'クリックされているならマップを移動

@@ -197,35 +197,35 @@ Partial Public Class TownScreen
                             End If
                             '種類別処理
                             Select Case pCID
-                                Case LabelTables.BuildingCategory.Farm
-                                    If [Shared].Player.HasDecree(LabelTables.CityPolicy.FarmTraining) = True Then
+                                Case LabelTables.BuildingCategory.Commercial
+                                    If [Shared].Player.HasDecree(LabelTables.CityPolicy.CommerceSubsidy) = True Then
                                         iGrowth(3) = 1
                                     End If
-                                    If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Field Then
+                                    If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.CommercialZone Then
                                         iGrowth(4) = 3
                                     End If
                                     iGrowth(5) = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.CommercialSchool)
-                                Case LabelTables.BuildingCategory.Ranch
-                                    If [Shared].Player.HasDecree(LabelTables.CityPolicy.RanchTraining) = True Then
+                                Case LabelTables.BuildingCategory.Industrial
+                                    If [Shared].Player.HasDecree(LabelTables.CityPolicy.IndustrySubsidy) = True Then
                                         iGrowth(3) = 1
                                     End If
-                                    If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Pasture Then
+                                    If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.IndustrialZone Then
                                         iGrowth(4) = 3
                                     End If
                                     iGrowth(5) = [Shared].Population.GetMaxLevel(LabelTables.BuildingType.IndustrialSchool)
-                                Case LabelTables.BuildingCategory.Ruins
-                                    If [Shared].Player.HasDecree(LabelTables.CityPolicy.RuinsTraining) = True Then
+                                Case LabelTables.BuildingCategory.Tourism
+                                    If [Shared].Player.HasDecree(LabelTables.CityPolicy.TourismPromotion) = True Then
                                         iGrowth(3) = 1
                                     End If
-                                    If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Ruins Then
+                                    If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.TourismZone Then
                                         iGrowth(4) = 2
                                     End If
                             End Select
-                            If [Shared].Player.HasDecree(LabelTables.CityPolicy.GeneralsBonfire) = True Then
+                            If [Shared].Player.HasDecree(LabelTables.CityPolicy.ShuttleCarriage) = True Then
                                 iGrowth(3) += 3
                             End If
                             '平地ならプラス
-                            If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.Plain Then
+                            If [Shared].Population.GetPolicyOf(.Slot1) = LabelTables.DistrictZone.General Then
                                 iGrowth(4) += 1
                             End If
                             For i = 1 To iGrowth.Count - 1
@@ -240,7 +240,7 @@ Partial Public Class TownScreen
                         End If
                         '客
                         Select Case pCID
-                            Case LabelTables.BuildingCategory.Farm, LabelTables.BuildingCategory.Ruins
+                            Case LabelTables.BuildingCategory.Commercial, LabelTables.BuildingCategory.Tourism
                                 sGuest = "客" & .Slot12 & "人"
                             Case LabelTables.BuildingCategory.Lodging
                                 sGuest = "宿泊客" & .Slot12 & "/" & [Shared].Population.GetLodgingValue(pType, pLevel) & "人"
@@ -330,7 +330,7 @@ Partial Public Class TownScreen
                                     End If
                             End Select
                             Select Case pCID
-                                Case LabelTables.BuildingCategory.Ruins, LabelTables.BuildingCategory.Lodging
+                                Case LabelTables.BuildingCategory.Tourism, LabelTables.BuildingCategory.Lodging
                                     sSales = "売上" & pLData.Slot13
                             End Select
                         End If

@@ -233,7 +233,7 @@ Public Class VillageState
             If (ti.Stat21 > 0) Then
                 With ti
                     .Stat21 -= 1
-                    If ([Shared].Player.HasDecree(CityPolicy.RapidConstruction)) Then
+                    If ([Shared].Player.HasDecree(CityPolicy.BuilderPriority)) Then
                         .Stat21 -= 1
                         If (.Stat21 < 0) Then
                             .Stat21 = 0
@@ -363,7 +363,7 @@ Public Class VillageState
                     Dim er As Integer = MiscTools.NextSeededRandom(1, 100, Num)
                     i1 += 1
                     Dim probil As Integer = 7
-                    If ([Shared].Player.HasDecree(CityPolicy.RockfallNets) = True) Then probil = 1
+                    If ([Shared].Player.HasDecree(CityPolicy.SafetyFirst) = True) Then probil = 1
                     If (MiscTools.NextRandom(1, 100) <= probil) Then
 
                         ti.IncreaseStat19(MiscTools.NextSeededRandom(3 + ch.Health, 8 + ch.Health * 2, er))
@@ -402,7 +402,7 @@ Public Class VillageState
                         If (ti.Stat02 = hit.Offset AndAlso ti.Stat05 > 0 AndAlso ti.Stat21 = 0) Then
                             Dim kind = CType(ti.Stat05, MapSpotType)
                             Select Case kind
-                                Case MapSpotType.City, MapSpotType.Fort, MapSpotType.Maze
+                                Case MapSpotType.City, MapSpotType.Fort, MapSpotType.Labyrinth
                                 Case Else
                                     ti.IncreaseStat19(MiscTools.NextSeededRandom(40, 80, er + ti.Stat01))
                                     dm2 += 1
@@ -1098,7 +1098,7 @@ next1:
             Dim k As PlayerStatus = tile
             If (k.Stat05 > 0 AndAlso k.Stat21 = 0 AndAlso k.Stat19 = 0 AndAlso [Shared].Stats.HasTask(k.Stat01) = False) Then
                 Select Case k.Stat05
-                    Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Mine, MapSpotType.GatheringHut, MapSpotType.Orchard, MapSpotType.LumberCamp
+                    Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Mine, MapSpotType.GatheringHut, MapSpotType.Orchard, MapSpotType.Lumberyard
                     Case Else
                         GoTo next1
                 End Select
@@ -1793,19 +1793,19 @@ next1:
         Dim k As PlayerStatus = FindPlot(regionId, plot)
 
         Select Case action
-            Case UnitAction.Develop, UnitAction.Operate, UnitAction.Repair, UnitAction.Clear, UnitAction.Reclaim, UnitAction.Garrison, UnitAction.Planting, UnitAction.CustomBuild
-                If ([Shared].Player.HasSpareOrders() = False AndAlso k.Stat05 <> MapSpotType.Maze) Then
+            Case UnitAction.Construct, UnitAction.Contract, UnitAction.Repair, UnitAction.Dismantle, UnitAction.Logging, UnitAction.Deploy, UnitAction.Planting, UnitAction.Modify
+                If ([Shared].Player.HasSpareOrders() = False AndAlso k.Stat05 <> MapSpotType.Labyrinth) Then
                     ans = "命令書がありません"
 
                 End If
         End Select
 
         Select Case action
-            Case UnitAction.Garrison
+            Case UnitAction.Deploy
                 If ([Shared].Military.CountActiveUnits() = [Shared].Player.UnitSlots) Then
                     ans = MiscTools.JoinWithNewLine(ans, "")
                 End If
-            Case UnitAction.Deliver
+            Case UnitAction.Bombard
                 If (FindFarmColumn(regionId, False) = plot) Then
                     If ([Shared].Player.HasSpareOrders() = False) Then
                         ans = "命令書がありません"
@@ -1840,12 +1840,12 @@ next1:
         With ct
             If (.Stat05 = 0 AndAlso .Stat04 >= 60) Then
                 '軍指令要請書
-                AddCommand(ra, UnitAction.Develop)
+                AddCommand(ra, UnitAction.Construct)
 
             ElseIf (.Stat05 > 0 AndAlso .Stat21 = 0) Then
                 Select Case CType(.Stat05, MapSpotType)
-                    Case MapSpotType.Fort, MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Mine, MapSpotType.GatheringHut, MapSpotType.Orchard, MapSpotType.LumberCamp
-                        AddCommand(ra, UnitAction.Operate)
+                    Case MapSpotType.Fort, MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Mine, MapSpotType.GatheringHut, MapSpotType.Orchard, MapSpotType.Lumberyard
+                        AddCommand(ra, UnitAction.Contract)
 
                 End Select
             End If
@@ -1857,7 +1857,7 @@ next1:
 
                 If (.Stat17 = Habitat.Forest OrElse .Stat17 = Habitat.Wetland) Then
                     If (.Stat05 = 0 AndAlso .Stat04 >= 100) Then
-                        AddCommand(ra, UnitAction.Reclaim)
+                        AddCommand(ra, UnitAction.Logging)
                     End If
 
                 End If
@@ -1867,7 +1867,7 @@ next1:
                 Select Case CType(.Stat05, MapSpotType)
                     Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Orchard
                         '畑、牧場、果樹園
-                        AddCommand(ra, UnitAction.Clear)
+                        AddCommand(ra, UnitAction.Dismantle)
                 End Select
             End If
             'カスタムビルド
@@ -1879,11 +1879,11 @@ next1:
                         If (.Stat23 > 0) Then
                             hlk = True
                         End If
-                    Case MapSpotType.Mine, MapSpotType.GatheringHut, MapSpotType.LumberCamp
+                    Case MapSpotType.Mine, MapSpotType.GatheringHut, MapSpotType.Lumberyard
                         hlk = True
                 End Select
                 If (hlk = True) Then
-                    AddCommand(ra, UnitAction.CustomBuild)
+                    AddCommand(ra, UnitAction.Modify)
 
                 End If
             End If
@@ -1893,7 +1893,7 @@ next1:
                 If (.Stat05 = 1 OrElse .Stat05 = 2) Then
                     If (.Stat21 = 0) Then
                         '休息中でない
-                        AddCommand(ra, UnitAction.Deliver)
+                        AddCommand(ra, UnitAction.Bombard)
                         GoTo next1
                     End If
 
@@ -1906,7 +1906,7 @@ next1:
                             If (HasOpenSlots(.Stat02) = True) Then
                                 If ([Shared].Kingdom.GetJobPay(.Stat02) >= GetPlotDistance(ct, FindPlot(.Stat02, column))) Then
                                     '兵糧が足りている
-                                    AddCommand(ra, UnitAction.Deliver)
+                                    AddCommand(ra, UnitAction.Bombard)
                                 End If
                             End If
                         End If
@@ -1918,12 +1918,12 @@ next1:
 next1:
             If (.Stat05 = 1 OrElse .Stat05 = 2) Then
                 If (.Stat12 = 0 AndAlso .Stat21 = 0) Then
-                    AddCommand(ra, UnitAction.Garrison)
+                    AddCommand(ra, UnitAction.Deploy)
                 End If
 
             End If
             If (.Stat05 = 7 AndAlso .Stat04 >= 20) Then
-                AddCommand(ra, UnitAction.Clear)
+                AddCommand(ra, UnitAction.Dismantle)
             End If
             If (.Stat12 > 0) Then
                 Dim state = [Shared].Military.GetUnitState(.Stat12)
@@ -1933,34 +1933,34 @@ next1:
                     If (.Stat04 < 100 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Explore, CType(.Stat07, LandForm), CType(.Stat17, Habitat), regionId)) Then
                         AddCommand(ra, UnitAction.Explore, [Shared].Military.CalcSkillPower(UnitAction.Explore, CType(regionId, LandForm), Habitat.None, 0))
                     End If
-                    If (.Stat04 < 100 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Survey, CType(.Stat07, LandForm), CType(.Stat17, Habitat), regionId)) Then
-                        AddCommand(ra, UnitAction.Survey, [Shared].Military.CalcSkillPower(UnitAction.Survey, LandForm.None, Habitat.None, 0))
+                    If (.Stat04 < 100 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.GreatExplore, CType(.Stat07, LandForm), CType(.Stat17, Habitat), regionId)) Then
+                        AddCommand(ra, UnitAction.GreatExplore, [Shared].Military.CalcSkillPower(UnitAction.GreatExplore, LandForm.None, Habitat.None, 0))
                     End If
                     '買収する
                     '家臣に下賜する
-                    If (.Stat05 = 7 AndAlso .Stat04 >= 20 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Bribe, LandForm.None, Habitat.None, regionId)) Then
+                    If (.Stat05 = 7 AndAlso .Stat04 >= 20 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Expedition, LandForm.None, Habitat.None, regionId)) Then
                         Dim iu As Integer = [Shared].Military.FindMemberId(.Stat02, .Stat16, .Stat15)
                         If (iu > 0) Then
                             [Shared].Events.FindEvent(iu)
-                            AddCommand(ra, UnitAction.Bribe, [Shared].Military.CalcSkillPower(UnitAction.Bribe, LandForm.None, Habitat.None, 0))
+                            AddCommand(ra, UnitAction.Expedition, [Shared].Military.CalcSkillPower(UnitAction.Expedition, LandForm.None, Habitat.None, 0))
 
                         End If
                     End If
-                    If (.Stat05 = 7 AndAlso .Stat04 >= 100 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Bestow, LandForm.None, Habitat.None, regionId)) Then
+                    If (.Stat05 = 7 AndAlso .Stat04 >= 100 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.GreatExpedition, LandForm.None, Habitat.None, regionId)) Then
                         Dim iu As Integer = [Shared].Military.FindMemberId(.Stat02, .Stat16, .Stat15)
                         If (iu > 0) Then
                             [Shared].Events.FindEvent(iu)
-                            AddCommand(ra, UnitAction.Bestow, [Shared].Military.CalcSkillPower(UnitAction.Bestow, LandForm.None, Habitat.None, 0))
+                            AddCommand(ra, UnitAction.GreatExpedition, [Shared].Military.CalcSkillPower(UnitAction.GreatExpedition, LandForm.None, Habitat.None, 0))
 
                         End If
                     End If
                     If (points > 0) Then
                         '解任
-                        AddCommand(ra, UnitAction.Dismiss)
+                        AddCommand(ra, UnitAction.Rest)
                     End If
-                    If (points >= [Shared].Military.CalcSkillPower(UnitAction.AwardMedal, LandForm.None, Habitat.None, regionId)) Then
+                    If (points >= [Shared].Military.CalcSkillPower(UnitAction.[Return], LandForm.None, Habitat.None, regionId)) Then
                         '勲章授与
-                        AddCommand(ra, UnitAction.AwardMedal, [Shared].Military.CalcSkillPower(UnitAction.AwardMedal, LandForm.None, Habitat.None, 0))
+                        AddCommand(ra, UnitAction.[Return], [Shared].Military.CalcSkillPower(UnitAction.[Return], LandForm.None, Habitat.None, 0))
                     End If
                 End If
 
@@ -2034,7 +2034,7 @@ next1:
 
                     End If
                 ElseIf (cv = Habitat.Forest) Then
-                    AddProductOption(al, k, MapSpotType.LumberCamp)
+                    AddProductOption(al, k, MapSpotType.Lumberyard)
                 End If
                 If (k.Stat08 > 0) Then
                     Dim r As ItemRecord = [Shared].Events.FindFaction(k.Stat08)
@@ -2055,7 +2055,7 @@ next1:
                     AddProductOption(al, k, MapSpotType.Ranch)
                     AddProductOption(al, k, MapSpotType.Orchard)
                 ElseIf (cv = Habitat.Forest) Then
-                    AddProductOption(al, k, MapSpotType.LumberCamp)
+                    AddProductOption(al, k, MapSpotType.Lumberyard)
                 End If
                 If (k.Stat08 > 0) Then
                     Dim r As ItemRecord = [Shared].Events.FindFaction(k.Stat08)
@@ -2138,7 +2138,7 @@ next1:
     Public Function IsNotMaze(ByVal plot As Integer) As Boolean
         Dim r As Boolean = True
         Dim k As PlayerStatus = FindPlot(CurrentMapId, plot)
-        If (k.Stat05 = MapSpotType.Maze) Then '迷宮ならだめ
+        If (k.Stat05 = MapSpotType.Labyrinth) Then '迷宮ならだめ
             r = False
         End If
         Return r
@@ -2390,7 +2390,7 @@ next1:
                                 '牧場などは収穫できる物を返却
                                 GraphicsHelpers.AddOrIncrementCount(list, tile.Stat23, 1)
                             End If
-                        Case MapSpotType.LumberCamp
+                        Case MapSpotType.Lumberyard
                             GraphicsHelpers.AddOrIncrementCount(list, 88, 1)
 
                         Case MapSpotType.Mine, MapSpotType.GatheringHut
@@ -2414,7 +2414,7 @@ next1:
                             '牧場などは収穫できる物を返却
                             GraphicsHelpers.AddOrIncrementCount(em, tile.Stat23, 1)
                         End If
-                    Case MapSpotType.LumberCamp
+                    Case MapSpotType.Lumberyard
                         GraphicsHelpers.AddOrIncrementCount(em, 88, 1)
 
                     Case MapSpotType.Mine, MapSpotType.GatheringHut

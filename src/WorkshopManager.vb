@@ -4177,10 +4177,10 @@ Partial Public Class WorkshopManager
         Dim nin As Integer = 0
         Select Case unien
 
-            Case MapSpotType.Village, MapSpotType.Town, MapSpotType.Port
+            Case MapSpotType.Fort
                 nin = houB.Stat23
 
-            Case MapSpotType.Capital
+            Case MapSpotType.City
                 nin = 88
 
             Case MapSpotType.Farm, MapSpotType.Mine

@@ -22,6 +22,19 @@ Public Sub Start(ByVal Reserves() As Integer)
 		Call pShowDetailList(0)
 	End If
 End Sub
+''' <summary>
+''' 条例 id の名前・説明・費用をリストの下に描く。0 なら詳細欄を消すだけ。
+''' </summary>
+Private Sub pShowDetailList(ByVal id As Integer)
+	Using g As Graphics = CreateOverlayGraphics(True, 50)
+		If id > 0 Then
+			Dim policy As LabelTables.CityPolicy = CType(id, LabelTables.CityPolicy)
+			MiscTools.DrawTextWithOutline(g, [Shared].Catalog.GetCityPolicyLabel(policy) & "　費用 " & [Shared].Player.GetDecreeCost(policy), UiFonts.UiFont14, 0, 20, 520, 600, 20, Color.White, Color.Black, StringAlignment.Near, StringAlignment.Center)
+			MiscTools.DrawTextWithOutline(g, [Shared].Player.GetDecreeDescription(policy), UiFonts.UiFont12, 0, 20, 545, 900, 20, Color.White, Color.Black, StringAlignment.Near, StringAlignment.Center)
+		End If
+	End Using
+	Me.Refresh()
+End Sub
 Public Sub New(ByVal e As PictureBox)
 	MyBase.New(e, "", "")
 	Me._listTitle = "条例リスト"
@@ -44,6 +57,7 @@ Private Sub Selected(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBa
 		Me._selectedId = CInt(Me.List.GetCellByHeader(Index, "ID"))
 		Me.OkButton.Enabled = True
 	End If
+	Call pShowDetailList(Me._selectedId)
 End Sub
 ''' <summary>
 ''' Holds the id of the last selectable row hovered, or 0 when there is none.

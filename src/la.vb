@@ -225,6 +225,46 @@ Private Sub pMouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handle
 	' Starts a drag at the press point. Hover tracking stays frozen while _dragging is True.
 	Me._dragging = True
 End Sub
+''' <summary>
+''' 枠の本体をクリックした：その枠が変わったことを知らせる(工房は候補リストを出し直す)
+''' </summary>
+Private Sub pMouseButton(ByVal Index As Object)
+	RaiseEvent SlotChanged(CInt(Index))
+End Sub
+''' <summary>
+''' ドラッグ中、押した所から少し動いたらつかんでいるカーソルにする
+''' </summary>
+Private Sub pMouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
+	If Me._dragging AndAlso e.Button = MouseButtons.Left AndAlso (Math.Abs(e.X - Me._dragPoint.X) > 4 OrElse Math.Abs(e.Y - Me._dragPoint.Y) > 4) Then
+		Me.Cursor = Cursors.Hand
+	End If
+End Sub
+''' <summary>
+''' ドラッグを終える。押したときの枠(_hoverIndex)と離した所の枠がどちらも空でなければ入れ替える。
+''' </summary>
+Private Sub pMouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+	If Not Me._dragging Then Exit Sub
+	Me._dragging = False
+	Me.Cursor = Cursors.Default
+	Dim target As Integer = -1
+	For Each panel As ProductPanel In Me.SlotPanels
+		If panel.Left <= e.X AndAlso e.X < panel.Left + panel.Width AndAlso panel.Top <= e.Y AndAlso e.Y < panel.Top + panel.Height Then
+			target = panel.Index
+			Exit For
+		End If
+	Next
+	Dim source As Integer = Me._hoverIndex
+	If source > 0 AndAlso target > 0 AndAlso source <> target AndAlso Me.Items(source).Counter2 > 0 AndAlso Me.Items(target).Counter2 > 0 Then
+		Call pChangeAction(source, target)
+		Me.Modified = True
+		If target > source Then
+			RaiseEvent SlotMovedDown(source)
+		Else
+			RaiseEvent SlotMovedUp(source)
+		End If
+	End If
+	Me._hoverIndex = target
+End Sub
 '--------------------------------------------------------
 '登録する
 Private Sub pRegister(ByVal sender As Object, ByVal e As System.EventArgs) Handles AddButton.Click
