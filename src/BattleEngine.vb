@@ -65,7 +65,7 @@ Partial Public Class BattleEngine
             ' Surprise can only happen on round 1. Later rounds always fall through to Neutral.
             Select Case 巡目
                 Case 1
-                    ' Player ambush chance is 10 percent plus 10 per GoodTiming level, e.g. level
+                    ' Player ambush chance is 10 percent plus 10 per AmbushUp level, e.g. level
                     ' 2 gives 30 in 100.
                     If MiscTools.NextRandom(1, 100) <= 10 + [Shared].Military.CalcEquipmentBonus(主人公情報.Channel0, LabelTables.Trait.AmbushUp) * 10 Then
                         特殊 = SurpriseKind.PlayerAmbush
@@ -168,6 +168,61 @@ Partial Public Class BattleEngine
         ' True means the player's side was wiped out, not that it won.
         RunBattle = Not パーティーメンバーのチェック(味方キャラＣ)
     End Function
+
+    ''' <summary>
+    ''' 与えるダメージ：攻撃側の枠0(攻撃)から守る側の枠1(守り)の半分を引き、0.8～1.2倍のゆらぎを
+    ''' かける(最低1)。不意打ちをかけた側は1.5倍。
+    ''' </summary>
+    Private Function ダメージ計算(ByVal 攻撃側 As ExtendedRecord, ByVal 守備側 As ExtendedRecord, ByVal 不意打ち As Boolean) As Integer
+        Dim 結果 As Double = (攻撃側(0) - 守備側(1) \ 2) * MiscTools.NextRandom(80, 120) / 100
+        If 不意打ち Then 結果 *= 1.5
+        Return Math.Max(1, CInt(Fix(結果)))
+    End Function
+
+    ''' <summary>
+    ''' 味方の攻撃：対象の魔物それぞれにダメージを与え、数字を出して一拍おき、倒した数を記録に残す。
+    ''' </summary>
+    Private Sub 味方キャラ攻撃(ByRef e As Graphics, ByVal 行動者 As ExtendedRecord, ByVal 状態 As ControlState, ByVal 対象 As Collection, ByVal 魔物 As Collection, ByVal 特殊 As SurpriseKind)
+        [Shared].Sounds.PlayTrack("剣攻撃")
+        For Each t As ChannelState In 対象
+            Dim 相手 As ExtendedRecord = 敵キャラ取り出し(t.Level, 魔物)
+            Dim ダメージ As Integer = ダメージ計算(行動者, 相手, 特殊 = SurpriseKind.PlayerAmbush)
+            相手.DecrementOffset(ダメージ)
+            相手.Title = CStr(ダメージ)
+            Dim 文 As String = [Shared].Military.GetCatalogName(相手.Depth) & "に" & ダメージ & "のダメージ"
+            If 相手.Offset = 0 Then 文 &= "、倒した"
+            メッセージ追加(文)
+            RaiseEvent MessageLogged(文)
+        Next
+        戦闘画面の描画(e)
+        ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Formation, 行動者.Checksum, LabelTables.TrapKind.RollingStone, 0, 状態)
+        ScreenPainter.DrawBattleUnits(e, 魔物, 主人公情報, 0, 状態, 0)
+        処理時間(処理トーン, e)
+        表示名クリア(魔物)
+    End Sub
+
+    ''' <summary>
+    ''' 魔物の攻撃：対象の味方それぞれにダメージを与え、「～の攻撃」と数字を出して一拍おく。
+    ''' </summary>
+    Private Sub 敵キャラの行動(ByRef e As Graphics, ByVal 行動者 As ExtendedRecord, ByVal 状態 As ControlState, ByVal 対象 As Collection, ByVal 魔物 As Collection, ByVal 巡目 As Integer, ByVal 特殊 As SurpriseKind)
+        [Shared].Sounds.PlayTrack("モンスター攻撃")
+        ' 不意打ちが効くのは1巡目だけ
+        Dim 不意打ち As Boolean = 特殊 = SurpriseKind.EnemyAmbush AndAlso 巡目 = 1
+        For Each t As ChannelState In 対象
+            Dim 相手 As ExtendedRecord = 味方キャラ取り出し(t.Level)
+            Dim ダメージ As Integer = ダメージ計算(行動者, 相手, 不意打ち)
+            相手.DecrementOffset(ダメージ)
+            相手.Title = CStr(ダメージ)
+            Dim 文 As String = [Shared].Military.GetCatalogName(行動者.Depth) & "の攻撃で" & ダメージ & "のダメージ"
+            メッセージ追加(文)
+            RaiseEvent MessageLogged(文)
+        Next
+        戦闘画面の描画(e)
+        ScreenPainter.DrawSoldierSlots(e, 味方キャラＣ, 主人公情報, 4, 5, ScreenPainter.DrawKind.Formation, 0, LabelTables.TrapKind.RollingStone, 0, 状態)
+        ScreenPainter.DrawBattleUnits(e, 魔物, 主人公情報, 行動者.Checksum, 状態, 0)
+        処理時間(処理トーン, e)
+        表示名クリア(魔物)
+    End Sub
 
     Private Sub 戦闘画面の描画(ByRef e As Graphics)
         e.DrawImage([Shared].Images.Get(画像パス), 0, 0, New Rectangle(0, 0, 1280, 720), GraphicsUnit.Pixel)

@@ -337,7 +337,7 @@ Public Class CityPopulation
                     revbad += 10
                 End If
 
-                revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.CitizenSupportUp)
+                revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.AllJobSupportUp)
                 If [Shared].Population.GetMaxLevel(LabelTables.BuildingType.Church) > 0 Then
                     revbad += 2
                 End If

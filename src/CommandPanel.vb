@@ -75,9 +75,9 @@ Public Class CommandPanel
                         Case "交配2　牡馬選択"
                             MiscTools.DrawTextWithOutline(g, "交配可能牡馬" & [Shared].Turns.CountHorsesBySex(1) & "頭", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         Case "商品売却"
-                            MiscTools.DrawTextWithOutline(g, "交易路" & [Shared].Stats.ContractCount(LabelTables.CargoKind.Goods) & "本", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                            MiscTools.DrawTextWithOutline(g, "交易路" & [Shared].Stats.ContractCount(LabelTables.CargoKind.Cargo) & "本", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                         Case "観光客運搬"
-                            MiscTools.DrawTextWithOutline(g, "交易路" & [Shared].Stats.ContractCount(LabelTables.CargoKind.Tourists) & "本", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                            MiscTools.DrawTextWithOutline(g, "交易路" & [Shared].Stats.ContractCount(LabelTables.CargoKind.Passenger) & "本", UiFonts.UiFont11, 0, .Left + 10, .Top + 20, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                     End Select
                 End With
             Next

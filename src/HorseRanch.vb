@@ -1053,7 +1053,7 @@ Partial Public Class HorseRanch
     Public Function BuildHorseMenu(sl As HorseFilter, Optional mzid As Integer = 0, Optional minSub As Integer = 0, Optional minBreed As Integer = 0, Optional minLevel As Integer = 0, Optional checkMode As Integer = 0, Optional sex As ListOption = ListOption.Default) As ArrayList
         BuildHorseMenu = New ArrayList
 
-        ' HorseAppraisal gates detail: above 0 shows trait marks, growth and the pregnancy
+        ' The CarriageHorse reward level gates detail: above 0 shows trait marks, growth and the pregnancy
         ' countdown, and above 1 also shows the maturity countdown and generation.
         Dim mutMin As Integer = [Shared].Player(LabelTables.RewardKind.CarriageHorse)
         For Each sv As ControllerSettings In horses

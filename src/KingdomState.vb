@@ -640,11 +640,11 @@ Public Class KingdomState
                 Dim info As ElevenPartRecord = [Shared].Events.FindEvent(city.Slot0)
                 gain -= MiscTools.NextRandom(0, info.Value3)
                 Select Case CType(info.Value6, LabelTables.ClassTier)
-                    Case LabelTables.ClassTier.High
+                    Case LabelTables.ClassTier.Upper
                         If MiscTools.NextRandom(1, 100) >= 20 Then
                             gain += 8
                         End If
-                    Case LabelTables.ClassTier.Low
+                    Case LabelTables.ClassTier.Lower
                         If MiscTools.NextRandom(1, 100) >= 50 Then
                             gain += 5
                         End If
@@ -703,19 +703,19 @@ Public Class KingdomState
                     Dim text As String = "人口が" & CStr(bonus.ValueB) & "人を超えたので、"
                     With bonus
                         Select Case CType(.ValueC, LabelTables.BonusKind)
-                            Case LabelTables.BonusKind.Materials
+                            Case LabelTables.BonusKind.Resources
                                 materialsCounter.Increment(.ValueD)
                                 text = text & "資源" & CStr(.ValueD) & "をもらいました"
-                            Case LabelTables.BonusKind.Funds
+                            Case LabelTables.BonusKind.Money
                                 fundsCounter.Increment(.ValueD)
                                 text = text & "お金" & CStr(.ValueD) & "をもらいました"
-                            Case LabelTables.BonusKind.OrderSheet
+                            Case LabelTables.BonusKind.OrderIncrease
                                 ordersCounter.Increment(.ValueD)
                                 text = text & "命令書が" & CStr(.ValueD) & "枚増えました"
-                            Case LabelTables.BonusKind.OrdinanceSlot
+                            Case LabelTables.BonusKind.OrdinanceSlotIncrease
                                 ordinanceSlotsCounter.Increment(.ValueD)
                                 text = text & "条例が" & CStr(.ValueD) & "枠増えました"
-                            Case LabelTables.BonusKind.UnitSlot
+                            Case LabelTables.BonusKind.UnitIncrease
                                 AddUnitSlots(.ValueD)
                                 text = text & "ユニットが" & CStr(.ValueD) & "枠増えました"
                         End Select
@@ -760,7 +760,7 @@ Public Class KingdomState
                     If tier = LabelTables.ClassTier.Middle Then
                         minDrop += 0
                         maxDrop += 1
-                    ElseIf tier = LabelTables.ClassTier.High Then
+                    ElseIf tier = LabelTables.ClassTier.Upper Then
                         minDrop += 1
                         maxDrop += 2
                     End If
@@ -881,11 +881,11 @@ Public Class KingdomState
                 chance = CInt(chance + Math.Ceiling(Math.Sqrt(GetCityScore(.Value1)) * 1))
                 chance += ([Shared].Population.Points - .Value3 * 4)
                 Select Case CType(city.Value6, LabelTables.ClassTier)
-                    Case LabelTables.ClassTier.High
+                    Case LabelTables.ClassTier.Upper
                         chance -= 10
                     Case LabelTables.ClassTier.Middle
                         chance -= 5
-                    Case LabelTables.ClassTier.Low
+                    Case LabelTables.ClassTier.Lower
                 End Select
                 If Discontent > 0 Then
                     chance \= 2
@@ -944,7 +944,7 @@ Public Class KingdomState
             CStr([Shared].Satisfaction.GetCitizenCount()),
             CStr([Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Noble)),
             CStr([Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Merchant)),
-            CStr([Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Artisan)),
+            CStr([Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Craftsman)),
             CStr([Shared].Satisfaction.CountCitizensOfType(LabelTables.Occupation.Farmer)),
             CStr(Funds),
             CStr([Shared].Population.CountResearched()),
@@ -1740,11 +1740,11 @@ Public Class KingdomState
             Dim tier As LabelTables.ClassTier = CType(.Value6, LabelTables.ClassTier)
             Dim rate As Double = 1 + (.Value5 - 1) / 10
             Select Case tier
-                Case LabelTables.ClassTier.High
+                Case LabelTables.ClassTier.Upper
                     rate += 0.6
                 Case LabelTables.ClassTier.Middle
                     rate += 0.3
-                Case LabelTables.ClassTier.Low
+                Case LabelTables.ClassTier.Lower
             End Select
             Dim baseCost As Integer = CInt(.Value2 * 16 * rate)
             Dim unit As Integer = 500
@@ -1791,8 +1791,8 @@ Public Class KingdomState
                 row.AppendText = CStr(info.Value8) & "%"
                 row.AppendText = CStr(info.Value9) & "%"
                 row.AppendText = CStr(info.Value10) & "%"
-                row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Import))
-                row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Export))
+                row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Passenger))
+                row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Cargo))
                 row.AppendText = CStr(GetCityRisk(info.Value1))
                 row.AppendText = CStr(GetCityRecovery(info.Value1))
                 row.AppendText = CStr(GetCityEventCount(info.Value1))
@@ -1854,8 +1854,8 @@ Public Class KingdomState
             row.AppendText = CStr(info.Value8) & "%"
             row.AppendText = CStr(info.Value9) & "%"
             row.AppendText = CStr(info.Value10) & "%"
-            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Import))
-            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Export))
+            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Passenger))
+            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Cargo))
             row.AppendText = CStr(GetCityRisk(info.Value1))
             row.AppendText = CStr(GetCityRecovery(info.Value1))
             row.AppendText = CStr(GetCityEventCount(info.Value1))
@@ -1887,8 +1887,8 @@ Public Class KingdomState
             row.AppendText = CStr(info.Value8) & "%"
             row.AppendText = CStr(info.Value9) & "%"
             row.AppendText = CStr(info.Value10) & "%"
-            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Import))
-            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Export))
+            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Passenger))
+            row.AppendText = CStr([Shared].Stats.ContractCount(info.Value1, LabelTables.CargoKind.Cargo))
             row.AppendText = CStr(GetCityRisk(info.Value1))
             row.AppendText = CStr(GetCityRecovery(info.Value1))
             row.AppendText = CStr(GetCityEventCount(info.Value1))
@@ -1950,7 +1950,7 @@ Public Class KingdomState
         If info.Value7 >= dice Then
             kind = LabelTables.Occupation.Noble
         ElseIf info.Value7 + info.Value9 >= dice Then
-            kind = LabelTables.Occupation.Artisan
+            kind = LabelTables.Occupation.Craftsman
         ElseIf info.Value9 + info.Value7 + info.Value8 >= dice Then
             kind = LabelTables.Occupation.Merchant
         Else
@@ -1965,31 +1965,31 @@ Public Class KingdomState
         Dim tier As LabelTables.ClassTier
         Dim dice As Integer = MiscTools.NextRandom(1, 100)
         Dim cityTier As LabelTables.ClassTier = CType(info.Value6, LabelTables.ClassTier)
-        tier = LabelTables.ClassTier.Low
+        tier = LabelTables.ClassTier.Lower
         Select Case cityTier
-            Case LabelTables.ClassTier.High
+            Case LabelTables.ClassTier.Upper
                 If dice <= 50 Then
-                    tier = LabelTables.ClassTier.High
+                    tier = LabelTables.ClassTier.Upper
                 ElseIf dice <= 75 Then
                     tier = LabelTables.ClassTier.Middle
                 Else
-                    tier = LabelTables.ClassTier.Low
+                    tier = LabelTables.ClassTier.Lower
                 End If
-            Case LabelTables.ClassTier.Low
+            Case LabelTables.ClassTier.Lower
                 If dice <= 70 Then
-                    tier = LabelTables.ClassTier.Low
+                    tier = LabelTables.ClassTier.Lower
                 ElseIf dice <= 90 Then
                     tier = LabelTables.ClassTier.Middle
                 Else
-                    tier = LabelTables.ClassTier.High
+                    tier = LabelTables.ClassTier.Upper
                 End If
             Case LabelTables.ClassTier.Middle
                 If dice <= 70 Then
                     tier = LabelTables.ClassTier.Middle
                 ElseIf dice >= 80 Then
-                    tier = LabelTables.ClassTier.High
+                    tier = LabelTables.ClassTier.Upper
                 Else
-                    tier = LabelTables.ClassTier.Low
+                    tier = LabelTables.ClassTier.Lower
                 End If
         End Select
         Return tier
@@ -2008,10 +2008,10 @@ Public Class KingdomState
                 Dim threshold As Integer = 20 + .Value3 * 10
                 Dim stepSize As Integer = 30
                 Select Case tier
-                    Case LabelTables.ClassTier.High
+                    Case LabelTables.ClassTier.Upper
                         threshold += 20
                         stepSize += 15
-                    Case LabelTables.ClassTier.Low
+                    Case LabelTables.ClassTier.Lower
                         threshold -= 10
                         stepSize -= 10
                 End Select
@@ -2058,10 +2058,10 @@ Public Class KingdomState
                                 If [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Noble) > 60 Then
                                     chance += ([Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Noble) - 60)
                                 End If
-                            Case LabelTables.Occupation.Artisan
+                            Case LabelTables.Occupation.Craftsman
                                 chance += cityInfo.Value9
-                                If [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Artisan) > 50 Then
-                                    chance += ([Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Artisan) - 50)
+                                If [Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Craftsman) > 50 Then
+                                    chance += ([Shared].Satisfaction.GetFacilityScore(LabelTables.Occupation.Craftsman) - 50)
                                 End If
                             Case LabelTables.Occupation.Farmer
                                 chance += cityInfo.Value10
@@ -2075,7 +2075,7 @@ Public Class KingdomState
                                 End If
                         End Select
                         Select Case CType(cityInfo.Value6, LabelTables.ClassTier)
-                            Case LabelTables.ClassTier.High
+                            Case LabelTables.ClassTier.Upper
                                 chance -= 30
                             Case LabelTables.ClassTier.Middle
                                 chance -= 10

@@ -57,6 +57,10 @@ Partial Public Class LabelTables
   Public Enum Habitat As Integer
     Forest = 1
     Marsh = 2
+    ''' <summary>
+    ''' None is 0, the value of a tile with no habitat; it has no label.
+    ''' </summary>
+    None = 0
   End Enum
 
   Public Enum LandForm As Integer 'エリア地形
@@ -64,6 +68,10 @@ Partial Public Class LabelTables
     Mountain = 2
     Valley = 3
     Sea = 4
+    ''' <summary>
+    ''' None is 0, the value of a tile with no land form; it has no label.
+    ''' </summary>
+    None = 0
   End Enum
 
   Public Enum Occupation As Integer '職種
@@ -89,6 +97,11 @@ Partial Public Class LabelTables
     Jewelry = 13
     Cannon = 14
     Carriage = 15
+    Armor = 16 '防具
+    Medicine = 17 '医薬品
+    Potion = 18 'ポーション
+    Pet = 19 'ペット
+    Weapon = 20 '武器
   End Enum
 
   Public Enum FarmType As Integer '生産施設
@@ -148,6 +161,11 @@ Partial Public Class LabelTables
     Park = 36
     Castle = 37
     ArtificialDungeon = 38
+    Bathhouse = 39 '浴場
+    Club = 40 'クラブ
+    Tannery = 41 '皮なめし場
+    Cemetery = 42 '墓地
+    Slaughterhouse = 43 '屠畜場
   End Enum
 
   Public Enum BuildingCategory As Integer '建物分野
@@ -328,6 +346,7 @@ Partial Public Class LabelTables
     SafetyFirst = 20
     Checkpoint = 21
     SoldierPatrol = 22
+    WiseRuler = 23 '名君
   End Enum
 
   Public Enum ActionState As Integer
@@ -380,6 +399,7 @@ Partial Public Class LabelTables
     CommercialZone = 2
     IndustrialZone = 3
     TourismZone = 4
+    Slum = 5 'スラム
   End Enum
 
   Public Enum CargoKind As Integer '交易品目種別　荷物と人の識別

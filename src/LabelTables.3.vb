@@ -125,7 +125,7 @@ Partial Public Class LabelTables
   End Function
 
   ''' <summary>
-  ''' Fifteen categories run from 1 to 15 with no gaps.
+  ''' Twenty categories run from 1 to 20 with no gaps.
   ''' </summary>
   Public Function GetGoodsCategoryLabel(ByVal e As GoodsCategory) As String
     Dim g As String = ""
@@ -145,6 +145,11 @@ Partial Public Class LabelTables
       Case GoodsCategory.Jewelry : g = "宝飾"
       Case GoodsCategory.Cannon : g = "大砲"
       Case GoodsCategory.Carriage : g = "馬車"
+      Case GoodsCategory.Armor : g = "防具"
+      Case GoodsCategory.Medicine : g = "医薬品"
+      Case GoodsCategory.Potion : g = "ポーション"
+      Case GoodsCategory.Pet : g = "ペット"
+      Case GoodsCategory.Weapon : g = "武器"
     End Select
     Return g
   End Function
@@ -171,7 +176,7 @@ Partial Public Class LabelTables
   End Function
 
   ''' <summary>
-  ''' Thirty-eight buildings run from 1 to 38. Workshop, FoodProcessingPlant and Canteen share
+  ''' Forty-three buildings run from 1 to 43. Workshop, FoodProcessingPlant and Canteen share
   ''' labels with FarmType, but not always the same numbers.
   ''' </summary>
   Public Function GetBuildingTypeLabel(ByVal e As BuildingType) As String
@@ -215,6 +220,11 @@ Partial Public Class LabelTables
       Case BuildingType.Park : g = "公園"
       Case BuildingType.Castle : g = "城"
       Case BuildingType.ArtificialDungeon : g = "人工ダンジョン"
+      Case BuildingType.Bathhouse : g = "浴場"
+      Case BuildingType.Club : g = "クラブ"
+      Case BuildingType.Tannery : g = "皮なめし場"
+      Case BuildingType.Cemetery : g = "墓地"
+      Case BuildingType.Slaughterhouse : g = "屠畜場"
     End Select
     Return g
   End Function
@@ -435,7 +445,7 @@ Partial Public Class LabelTables
   End Function
 
   ''' <summary>
-  ''' Twenty-two policies run from 1 to 22.
+  ''' Twenty-three policies run from 1 to 23.
   ''' </summary>
   Public Function GetCityPolicyLabel(ByVal e As CityPolicy) As String
 
@@ -464,6 +474,7 @@ Partial Public Class LabelTables
       Case CityPolicy.SafetyFirst : g = "安全第一"
       Case CityPolicy.Checkpoint : g = "検問"
       Case CityPolicy.SoldierPatrol : g = "兵士巡回"
+      Case CityPolicy.WiseRuler : g = "名君"
     End Select
     Return g
   End Function
@@ -546,6 +557,7 @@ Partial Public Class LabelTables
       Case DistrictZone.CommercialZone : g = "商業特区"
       Case DistrictZone.IndustrialZone : g = "工業特区"
       Case DistrictZone.TourismZone : g = "観光特区"
+      Case DistrictZone.Slum : g = "スラム"
     End Select
     Return g
   End Function

@@ -199,13 +199,13 @@ Public Class MapScreen
                         Dim unittype As LabelTables.ActionState = [Shared].Military.GetUnitState(.Stat12)
                         Dim file As String = ""
                         Select Case unittype
-                            Case LabelTables.ActionState.Active
+                            Case LabelTables.ActionState.Unacted
                                 If [Shared].Military.GetUnitHp(.Stat12) > 0 Then
                                     file = "兵士_5"
                                 Else
                                     file = "兵士_7"
                                 End If
-                            Case LabelTables.ActionState.Resting
+                            Case LabelTables.ActionState.Rest
                                 file = "兵士_7"
                         End Select
                         ' The 150 by 150 sprite is scaled to 100 by 100. It is centred
@@ -253,7 +253,7 @@ Public Class MapScreen
                     End If
                     If .Flag14 = True Then
                         ' The number at the bottom left is GetBuildCost. MoveIcon_MouseClick charges the
-                        ' same value, less MoveCostReduction, when a unit moves onto this tile.
+                        ' same value, less MoveCostDown, when a unit moves onto this tile.
                         Dim i As Integer = [Shared].Kingdom.GetBuildCost(.Stat07, .Stat17, .Stat04)
                         MiscTools.DrawTextWithOutline(gr, i, UiFonts.UiFont18, 2, tilePositions(ctlcnt).X + 5, tilePositions(ctlcnt).Y + 120 - 25, 35, 25, Color.Aqua, Color.Blue, StringAlignment.Near, StringAlignment.Far)
 
@@ -440,7 +440,7 @@ Public Class MapScreen
                     Dim mybusho As NamedScoreRecord = [Shared].Events.FindWeapon(unit.Channel1)
                     MiscTools.DrawStringSmooth(gr, mybusho.Label & " Lv" & unit.Channel18, UiFonts.UiFont12, New RectangleF(100, 30, pbUnitTips.Width, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
-                    ' Food use per step is lowered by the FoodSaving trait and never drops below
+                    ' Food use per step is lowered by the FoodConsumptionDown trait and never drops below
                     ' 1. ScoreValue2 = 2 with a trait of 4 gives 2+1-4 = -1, which is shown as 1.
                     Dim step1 As Integer = mybusho.ScoreValue2 + 1 - [Shared].Military.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.FoodConsumptionDown)
                     If step1 < 1 Then
@@ -757,18 +757,18 @@ Public Class MapScreen
             ' northern one.
             If Math.Abs(sa) > Math.Abs(s2) Then
                 If sa > 0 Then
-                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.West)
+                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.Left)
                 Else
-                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.East)
+                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.Right)
                 End If
                 If Math.Abs(sa) < iki Then
                     map = 0
                 End If
             Else
                 If s2 > 0 Then
-                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.North)
+                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.Up)
                 Else
-                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.South)
+                    map = [Shared].Kingdom.GetNeighborId([Shared].Kingdom.CurrentMapId, LabelTables.Direction.Down)
                 End If
                 If Math.Abs(s2) < iki Then
                     map = 0
@@ -831,7 +831,7 @@ Public Class MapScreen
         Dim map As PlayerStatus = [Shared].Kingdom.FindPlot([Shared].Kingdom.CurrentMapId, xx)
         With map
             If .Stat12 > 0 Then
-                If [Shared].Military.GetUnitState(.Stat12) = LabelTables.ActionState.Active Then
+                If [Shared].Military.GetUnitState(.Stat12) = LabelTables.ActionState.Unacted Then
                     For ctlcnt As Integer = 0 To 3
                         If [Shared].Kingdom.CanUpgradeInDirection(map, ctlcnt) = True Then
                             ' The loop index is used as the direction value and as the moveIcons
@@ -841,16 +841,16 @@ Public Class MapScreen
                             Dim px As Integer = tilePositions(xx).X
                             Dim py As Integer = tilePositions(xx).Y
                             Select Case syoku
-                                Case LabelTables.Direction.East
+                                Case LabelTables.Direction.Right
                                     px += 130 - 10
                                     py += 45
-                                Case LabelTables.Direction.North
+                                Case LabelTables.Direction.Up
                                     px += 50
                                     py -= 20
-                                Case LabelTables.Direction.South
+                                Case LabelTables.Direction.Down
                                     px += 50
                                     py += 120 - 10
-                                Case LabelTables.Direction.West
+                                Case LabelTables.Direction.Left
                                     px -= 20
                                     py += 45
                             End Select
@@ -1005,7 +1005,7 @@ Public Class MapScreen
                         bb = True
                     End If
                     If bb Then
-                        [Shared].Military.SetUnitState([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.Resting)
+                        [Shared].Military.SetUnitState([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.Rest)
                         [Shared].Military.MarkUnitChanged([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click))
                         bubun = True
                     Else
@@ -1023,7 +1023,7 @@ Public Class MapScreen
                         bb = True
                     End If
                     If bb Then
-                        [Shared].Military.SetUnitState([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.Returning)
+                        [Shared].Military.SetUnitState([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click), LabelTables.ActionState.[Return])
                         [Shared].Military.MarkUnitChanged([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, click))
                         [Shared].Kingdom.SetPlotLevel([Shared].Kingdom.CurrentMapId, click, 0)
                         bubun = True
@@ -1100,7 +1100,7 @@ Public Class MapScreen
         [Shared].Military.SetCurrentUnitId(map.Stat12)
         ' Channel12 is multiplied by the repeat count, so a double exploration doubles it. A
         ' starving unit (Channel17 above zero) gets 2 whatever the count and is counted under
-        ' StarvingExploration.
+        ' Hunger.
         ginza.Channel12 = [Shared].Military.CalcPersonCapacity(map.Stat02, ginza.Channel6, nana) * bbb
         If ginza.Channel17 > 0 Then
             ginza.Channel12 = 2
@@ -1128,7 +1128,7 @@ Public Class MapScreen
         Dim kainou As EightFieldRecord = fSearch.gpl(rrr, fuyana, ginza, hajime, rena, sand1, map.Stat03)
 
         [Shared].Sounds.PlayTrack("エリア")
-        ' A set Flag is the defeat path. It is counted under StatKey.Defeat and the tile's unit
+        ' A set Flag is the defeat path. It is counted under StatKey.WipeoutCount and the tile's unit
         ' slot is cleared to 0.
         If kainou.Flag = False Then
             ' Food changes by the net of Field2 + Field7 against Field3. A gain is capped at
@@ -1141,7 +1141,7 @@ Public Class MapScreen
             End If
 
             ginza.IncrementChannel16(kainou.Field5)
-            ' The cap is the same GetUnitCapacity plus CarryCapacity sum the unit tip shows after Channel16,
+            ' The cap is the same GetUnitCapacity plus Strength sum the unit tip shows after Channel16,
             ' so collected resources never exceed the displayed limit.
             If [Shared].Military.GetUnitCapacity(ginza.Channel1) + [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.Strength) < ginza.Channel16 Then ginza.Channel16 = [Shared].Military.GetUnitCapacity(ginza.Channel1) + [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.Strength)
 
@@ -1153,7 +1153,7 @@ Public Class MapScreen
             [Shared].Military.AddLineExp(ginza.Channel0, qw, bbb)
 
             ginza.DecrementChannel4([Shared].Military.CalcSkillPower(tt, map.Stat07, map.Stat17, map.Stat02))
-            ' The EncounterReduction trait is multiplied by the repeat count. It is applied to the
+            ' The EncounterRateDown trait is multiplied by the repeat count. It is applied to the
             ' area through AddPlotProgress or to the dungeon through SetMemberRank, matching what rrr holds.
             Dim hisa As Integer = [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.EncounterRateDown) * bbb
             If hisa > 0 Then
@@ -1184,11 +1184,11 @@ Public Class MapScreen
                         [Shared].Turns.AddHorseFromMaze(kainou.Field6)
                     Case 3
                         Select Case [Shared].Military.GetMemberKind(rrr)
-                            Case LabelTables.CapturePolicy.IfSpace
+                            Case LabelTables.CapturePolicy.CaptureWhenFree
                                 If [Shared].Turns.IsFull() = False Then
                                     [Shared].Turns.AddHorseFromMaze(kainou.Field6)
                                 End If
-                            Case LabelTables.CapturePolicy.Always
+                            Case LabelTables.CapturePolicy.CaptureWhenFull
                                 [Shared].Turns.AddHorseFromMaze(kainou.Field6)
                         End Select
                 End Select
@@ -1244,7 +1244,7 @@ Public Class MapScreen
                 [Shared].Military.SetUnitAmount(.Stat12, [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.CalcEquipmentBonus(.Stat12, LabelTables.Trait.MoveCostDown))
 
                 Dim y As Integer = [Shared].Kingdom.GetBuildCost(newmap.Stat07, newmap.Stat17, newmap.Stat04) - [Shared].Military.CalcEquipmentBonus(.Stat12, LabelTables.Trait.MoveCostDown)
-                ' Only a positive amount is added to the MoveCost statistic.
+                ' Only a positive amount is added to the TotalMoveActionPoints statistic.
                 If y > 0 Then
                     [Shared].Military.AddParameter(LabelTables.StatKey.TotalMoveActionPoints, y)
                 End If

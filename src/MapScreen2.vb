@@ -260,7 +260,7 @@ Public Class MapScreen2
 		If ret > 0 Then
 			Call addLog([Shared].Catalog.GetTrapKindLabel(ret) & "の罠を踏んでしまった")
 
-			' Alarm and Summon leave frames at 0, so they only play a sound and log. They get
+			' AlarmSwitch and Summon leave frames at 0, so they only play a sound and log. They get
 			' no animation or damage here; the caller sees them through the return value. Bear
 			' trap shows one frame held for 300 ms.
 			Select Case kind
@@ -330,7 +330,7 @@ Public Class MapScreen2
 					Case LabelTables.TrapKind.BigLandmine
 						For Each member As ExtendedRecord In gcPB
 							' Members whose Gain equals the victim's take the victim's share.
-							' Mine example: max HP 120 gives 120 \ 4 * 3 = 90, and another
+							' BigLandmine example: max HP 120 gives 120 \ 4 * 3 = 90, and another
 							' member at HP 85 takes 85 \ 10 * 6 = 48.
 							If member.Gain = victim.Gain Then
 								damage = Fix(member.Balance \ 4) * 3
@@ -346,7 +346,7 @@ Public Class MapScreen2
 					Case LabelTables.TrapKind.Landmine
 						For Each member As ExtendedRecord In gcPB
 							If member.Gain = victim.Gain Then
-								' Bomb example: max HP 120 gives 120 \ 5 * 2 = 48, and another
+								' Landmine example: max HP 120 gives 120 \ 5 * 2 = 48, and another
 								' member at HP 85 takes 85 \ 10 * 3 = 24.
 								damage = Fix(member.Balance \ 5) * 2
 							Else
@@ -422,7 +422,7 @@ Public Class MapScreen2
 
 	Private Function isFound() As Boolean
 		Dim ret As Boolean = False
-		' Each Scouting trait level adds 5 points to the find chance. Areas not listed never
+		' Each TileExploreUp trait level adds 5 points to the find chance. Areas not listed never
 		' find anything.
 		Dim bonus As Integer = [Shared].Military.CalcEquipmentBonus(cSetting.Channel0, LabelTables.Trait.TileExploreUp) * 5
 
@@ -448,7 +448,7 @@ Public Class MapScreen2
 
 	Private Function isAmbushed() As Boolean
 		Dim ret As Boolean = False
-		' Scouting lowers the ambush chance by 5 per level. For example, level 2 in the
+		' TileExploreUp lowers the ambush chance by 5 per level. For example, level 2 in the
 		' default case gives 50 - 10 = 40%.
 		Dim bonus As Integer = [Shared].Military.CalcEquipmentBonus(cSetting.Channel0, LabelTables.Trait.TileExploreUp) * 5
 

@@ -459,8 +459,8 @@ Public Class PartyState
         For Each unit As SettingsRecord In Me.units
             Dim person As NamedScoreRecord = [Shared].Events.FindWeapon(unit.Channel1)
             Dim state As Integer = unit.Channel11
-            ' Food per turn is the person's ScoreValue2 plus one, less the FoodUpkeep skills
-            ' in the unit's slots, and never below 1. For ScoreValue2 3 with FoodUpkeepDown2
+            ' Food per turn is the person's ScoreValue2 plus one, less the FoodConsumptionDown skills
+            ' in the unit's slots, and never below 1. For ScoreValue2 3 with FoodPreservation
             ' equipped: 3 + 1 - 2 = 2.
             Dim foodNeeded As Integer = person.ScoreValue2 + 1 - Me.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.FoodConsumptionDown)
             If foodNeeded < 1 Then foodNeeded = 1
@@ -505,15 +505,15 @@ Public Class PartyState
         For Each unit As SettingsRecord In Me.units
             Dim state As Integer = unit.Channel11
             ' Base recovery is twice Channel4. A resting unit (state 3) gets six times
-            ' Channel4, scaled by 1 plus the RestRecovery bonus over 10. With Channel4 5 and
-            ' RestRecoveryUp20 (bonus 2): 30 × 1.2 = 36, and Fix drops any fraction.
+            ' Channel4, scaled by 1 plus the RecoveryUp bonus over 10. With Channel4 5 and
+            ' Endurance (bonus 2): 30 × 1.2 = 36, and Fix drops any fraction.
             Dim recovery As Integer = unit.Channel4 * 2
             If state = 3 Then
                 recovery = unit.Channel4 * 6
                 Dim rate As Double = 1 + (Me.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.RecoveryUp) / 10)
                 recovery = CInt(Fix(recovery * rate))
-                ' Rests grows by Channel4 for each resting unit. This is the stat that
-                ' RestRecoveryUp20 and RestRecoveryUp50 test.
+                ' RestActionPoints grows by Channel4 for each resting unit. This is the stat that
+                ' Endurance and Survival test.
                 Me.AddParameter(LabelTables.StatKey.RestActionPoints, unit.Channel4)
             End If
             ' Any food shortfall cancels recovery for the turn, rest included.
@@ -588,7 +588,7 @@ Public Class PartyState
                         Dim personList As Collection = [Shared].Events.GetArmors()
                         Dim allTrained As Boolean = True
                         For Each person As NamedScoreRecord In personList
-                            ' Luck1 needs every person of rank 2 or lower to have line level 2
+                            ' Luck needs every person of rank 2 or lower to have line level 2
                             ' or more. An empty person list grants it.
                             If person.ScoreValue18 <= 2 AndAlso Me.GetLineLevel(person.ScoreValue1) < 2 Then
                                 allTrained = False
@@ -600,8 +600,8 @@ Public Class PartyState
                         Dim personList As Collection = [Shared].Events.GetArmors()
                         Dim allTrained As Boolean = True
                         For Each person As NamedScoreRecord In personList
-                            ' Luck2 raises the bar to rank 3 or lower at level 4, and also
-                            ' needs Luck1 slotted 50 times.
+                            ' LuckPlus raises the bar to rank 3 or lower at level 4, and also
+                            ' needs Luck slotted 50 times.
                             If person.ScoreValue18 <= 3 AndAlso Me.GetLineLevel(person.ScoreValue1) < 4 Then
                                 allTrained = False
                                 Exit For
@@ -810,7 +810,7 @@ Public Class PartyState
             .Channel8 = .Channel4
             ' Melee includes the AttackBonus from completed treasure combos. It is fixed at
             ' recruit time, so combos completed later do not change an existing unit.
-            .Channel6 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Exploration, level) + Me.SumTreasureBonus(LabelTables.PolicyBonus.AttackBonus) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Exploration)
+            .Channel6 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Exploration, level) + Me.SumTreasureBonus(LabelTables.PolicyBonus.ExploreUp) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Exploration)
             .Channel7 = Me.CalcPersonStat(personId, LabelTables.SkillCategory.Stealth, level) + Me.GetExtraStat(personId, LabelTables.SkillCategory.Stealth)
             .Channel11 = 1
             Me.AddParameter(LabelTables.StatKey.RecruitedExploration, .Channel6)
@@ -938,10 +938,10 @@ Public Class PartyState
                 Dim rate As Double = growth * (MiscTools.NextRandom(10 + level, 40 + level) / 20)
                 ' At line level above 0 the Foot and Spear combo bonuses are included here and
                 ' added again after the status effects, so indexes 0 and 1 carry them twice.
-                Dim bonus0 As Integer = CInt(Fix(strength * rate) + Me.SumTreasureBonus(LabelTables.PolicyBonus.FootBonus))
+                Dim bonus0 As Integer = CInt(Fix(strength * rate) + Me.SumTreasureBonus(LabelTables.PolicyBonus.FormationAttackUp))
                 equipment(0) += bonus0
                 rate = growth * (MiscTools.NextRandom(10 + level, 40 + level) / 20)
-                Dim bonus1 As Integer = CInt(Fix(strength * rate) + Me.SumTreasureBonus(LabelTables.PolicyBonus.SpearBonus))
+                Dim bonus1 As Integer = CInt(Fix(strength * rate) + Me.SumTreasureBonus(LabelTables.PolicyBonus.FormationDefenseUp))
                 equipment(1) += bonus1
                 rate = growth * (MiscTools.NextRandom(10 + level, 40 + level) / 20)
                 Dim bonus3 As Integer = CInt(Fix(strength * rate))
@@ -960,31 +960,31 @@ Public Class PartyState
             For Each effectRow As QuadRecord2 In effectList
                 If effectRow.ValueTwo = personId AndAlso effectRow.ValueThree = slot Then
                     Dim effect As LabelTables.StatusEffect = CType(effectRow.ValueFour, LabelTables.StatusEffect)
-                    Dim statKind As LabelTables.StatKind = LabelTables.StatKind.Hp
+                    Dim statKind As LabelTables.StatKind = LabelTables.StatKind.Defense
                     Dim isIncrease As Boolean = True
                     Dim percent As Integer = 5
                     Dim limit As Integer = 20
                     Select Case effect
-                        Case LabelTables.StatusEffect.HpUp
-                            statKind = LabelTables.StatKind.Hp
-                        Case LabelTables.StatusEffect.HpDown
+                        Case LabelTables.StatusEffect.DefenseUp
+                            statKind = LabelTables.StatKind.Defense
+                        Case LabelTables.StatusEffect.DefenseDown
                             isIncrease = False
-                            statKind = LabelTables.StatKind.Hp
-                        Case LabelTables.StatusEffect.MpUp
-                            statKind = LabelTables.StatKind.Mp
-                        Case LabelTables.StatusEffect.MpDown
+                            statKind = LabelTables.StatKind.Defense
+                        Case LabelTables.StatusEffect.SpeedUp
+                            statKind = LabelTables.StatKind.Speed
+                        Case LabelTables.StatusEffect.SpeedDown
                             isIncrease = False
-                            statKind = LabelTables.StatKind.Mp
+                            statKind = LabelTables.StatKind.Speed
                         Case LabelTables.StatusEffect.AttackUp
                             statKind = LabelTables.StatKind.Attack
                         Case LabelTables.StatusEffect.AttackDown
                             isIncrease = False
                             statKind = LabelTables.StatKind.Attack
-                        Case LabelTables.StatusEffect.MagicUp
-                            statKind = LabelTables.StatKind.Magic
-                        Case LabelTables.StatusEffect.MagicDown
+                        Case LabelTables.StatusEffect.EvasionUp
+                            statKind = LabelTables.StatKind.Evasion
+                        Case LabelTables.StatusEffect.EvasionDown
                             isIncrease = False
-                            statKind = LabelTables.StatKind.Magic
+                            statKind = LabelTables.StatKind.Evasion
                         Case LabelTables.StatusEffect.AccuracyUp
                             statKind = LabelTables.StatKind.Accuracy
                         Case LabelTables.StatusEffect.AccuracyDown
@@ -1000,8 +1000,8 @@ Public Class PartyState
             Next
             ' These come after the status effects, so the percentage changes never scale the
             ' combo bonus.
-            equipment(0) += Me.SumTreasureBonus(LabelTables.PolicyBonus.FootBonus)
-            equipment(1) += Me.SumTreasureBonus(LabelTables.PolicyBonus.SpearBonus)
+            equipment(0) += Me.SumTreasureBonus(LabelTables.PolicyBonus.FormationAttackUp)
+            equipment(1) += Me.SumTreasureBonus(LabelTables.PolicyBonus.FormationDefenseUp)
         End With
         Me.equipments.Add(equipment, "ID" & equipment.Gain)
     End Sub
@@ -1114,7 +1114,7 @@ Public Class PartyState
     End Sub
     '行動をさせるためにユニットのCPを掛ける値を見る
     Public Function CalcSkillPower(ByVal action As LabelTables.UnitAction, Optional ByVal landForm As LabelTables.LandForm = 0, Optional ByVal habitat As LabelTables.Habitat = 0, Optional ByVal areaId As Integer = 0) As Integer
-        ' areaLevel is the area's Health, halved by integer division. Health 5 gives Scouting
+        ' areaLevel is the area's Health, halved by integer division. Health 5 gives GreatExpedition
         ' 10 + 2 × 2 = 14.
         Dim power As Integer = 0
         Dim areaLevel As Integer = 0
@@ -1132,20 +1132,20 @@ Public Class PartyState
                 power = 4 + (areaLevel \ 2)
                 ' Woods and Grassland take precedence. The Mountain habitat bonus counts only
                 ' when the land form is neither.
-                If landForm = LabelTables.LandForm.Woods Then
+                If landForm = LabelTables.LandForm.Mountain Then
                     power += 1
-                ElseIf landForm = LabelTables.LandForm.Grassland Then
+                ElseIf landForm = LabelTables.LandForm.Plains Then
                     power -= 1
-                ElseIf habitat = LabelTables.Habitat.Mountain Then
+                ElseIf habitat = LabelTables.Habitat.Forest Then
                     power += 2
                 End If
             Case LabelTables.UnitAction.GreatExplore
                 power = 8 + ((areaLevel \ 2) * 2)
-                If landForm = LabelTables.LandForm.Woods Then
+                If landForm = LabelTables.LandForm.Mountain Then
                     power += 2
-                ElseIf landForm = LabelTables.LandForm.Grassland Then
+                ElseIf landForm = LabelTables.LandForm.Plains Then
                     power -= 2
-                ElseIf habitat = LabelTables.Habitat.Mountain Then
+                ElseIf habitat = LabelTables.Habitat.Forest Then
                     power += 4
                 End If
         End Select
@@ -1373,8 +1373,8 @@ Public Class PartyState
     End Function
 
     ''' <summary>
-    ''' Adds experience to the line of the unit's person, plus the unit's FormationExp skill
-    ''' bonus times multiplier: amount 3 with FormationExpUp2 and multiplier 2 gives 7. An
+    ''' Adds experience to the line of the unit's person, plus the unit's ExpUp skill
+    ''' bonus times multiplier: amount 3 with Perception and multiplier 2 gives 7. An
     ''' unknown unit changes nothing.
     ''' </summary>
     Public Sub AddLineExp(ByVal unitId As Integer, ByVal amount As Integer, Optional ByVal multiplier As Integer = 1)
@@ -1615,7 +1615,7 @@ Public Class PartyState
                 leveledUp = True
                 Dim site As SextetNamedRecord = [Shared].Events.FindTerrain(memberId)
                 ' A new treasure is found when a 1 to 100 roll is at most Morale × 20 plus the
-                ' Luck bonus × 5. Morale 2 with Luck2 slotted gives 50, and from Morale 5
+                ' Luck bonus × 5. Morale 2 with LuckPlus slotted gives 50, and from Morale 5
                 ' every roll succeeds. A treasure already collected ends the attempt.
                 If Me.IsTreasureCollected(site.Value4) = True OrElse (MiscTools.NextRandom(1, 100) > (member.Morale * 20) + (Me.CalcEquipmentBonus(unitId, LabelTables.Trait.Luck) * 5)) Then Exit For
                 Me.CollectTreasure(site.Value4)
@@ -2220,7 +2220,7 @@ Public Class PartyState
 
     ''' <summary>
     ''' Sums the bonus of every slot from 0 to 5, so one skill in two slots counts twice. The
-    ''' RestRecovery values 2 and 5 are tenths: ApplyTurnEnd divides them by 10, giving the 20%
+    ''' RecoveryUp values 2 and 5 are tenths: ApplyTurnEnd divides them by 10, giving the 20%
     ''' and 50% in the descriptions.
     ''' </summary>
     Public Function CalcEquipmentBonus(ByVal unitId As Integer, ByVal trait As LabelTables.Trait) As Integer

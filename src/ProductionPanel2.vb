@@ -153,7 +153,7 @@ Public Class ProductionPanel2
 
     Private Sub clickM1() Handles MyBase.OkClicked
 
-        ' Stays 0 for every type but cm_tenpo, so the handler receives 0 when no quantity applies.
+        ' Stays 0 for every type but Shop, so the handler receives 0 when no quantity applies.
         Dim slider1 As Integer = 0
         Select Case typ1
             Case LabelTables.BuildingType.Shop

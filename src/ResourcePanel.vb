@@ -545,6 +545,33 @@ Public Class ResourcePanel
         Return result
     End Function
 
+    ''' <summary>
+    ''' 1ターン進めて報告書を出す。各部のターン処理が messages に書いた行(キー、数、文、…、色)を
+    ''' そのまま報告書データにする。順番：農地と建設・生産(村)、監獄、工房と売却・契約、馬車馬、
+    ''' ユニット、住民の流出入、食料の消費、維持費の支払い、最後に暦を進める(余剰の売却と記録の
+    ''' 更新もここ)。払った後に資金が負なら破産の報告になる。
+    ''' </summary>
+    Public Sub BeginNextTurn()
+        Dim messages As New Collection
+        [Shared].Kingdom.ProcessTurn(messages)
+        [Shared].Population.ApplyPrisonBonus(messages)
+        [Shared].Stats.ProcessEndOfDay(messages)
+        [Shared].Turns.AdvanceTurn(messages)
+        [Shared].Military.ApplyTurnEnd(messages)
+        [Shared].Satisfaction.ProcessTurnChanges(messages)
+        [Shared].Player.ConsumeFood(messages)
+        [Shared].Player.PayMaintenance(messages)
+        [Shared].Player.AdvanceTurn(messages)
+
+        Me.報告書データ = messages
+        Me.前回の項目 = [Shared].Player.Funds >= 0
+        _regions.Clear()
+        _hoverKey = ""
+        _tooltip.Visible = False
+        Call ShowOverlay()
+        Call DrawReport()
+    End Sub
+
     Public Sub New(ByVal owner As System.Windows.Forms.PictureBox)
         MyBase.New(owner, "", "")
         _regions = New Collection

@@ -27,8 +27,8 @@ Partial Public Class ShopStockEditor : Inherits TextOverlay
             Dim messY As Integer = cPanel.Top + 320 + 20
             Dim shoppingCost As Integer = 0
             Dim text As String
-            ' Each building type counts usage differently: dedigoods counts 1 per filled slot,
-            ' realEstate adds Value18 per slot, goods adds Value17 times the quantity in Stat3.
+            ' Each building type counts usage differently: Stable counts 1 per filled slot,
+            ' Workshop adds Value18 per slot, Shop adds Value17 times the quantity in Stat3.
             For Each v As StatsRecord In gSellList
                 ' Stat2 of zero or less marks an empty slot; it is skipped before the item lookup.
                 If v.Stat2 <= 0 Then Continue For

@@ -2686,7 +2686,7 @@ Public Class TownManager
                     End If
                 ElseIf category = LabelTables.BuildingCategory.Industrial Then
                     If spec.Rank > 0 Then
-                        [Shared].Satisfaction.ClearAssignments(LabelTables.Occupation.Artisan, building.Slot0)
+                        [Shared].Satisfaction.ClearAssignments(LabelTables.Occupation.Craftsman, building.Slot0)
                     End If
                 End If
         End Select

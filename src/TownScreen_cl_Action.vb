@@ -12,7 +12,7 @@ Partial Public Class TownScreen
                 fDistrict.ShowDistricts()
             Case LabelTables.MenuCommand.Area
                 ShowArea(0, 0)
-            Case LabelTables.MenuCommand.NextTurn
+            Case LabelTables.MenuCommand.[Next]
                 Dim pAlert As String = ""
                 If [Shared].Config("alertmoney") = "0" AndAlso Not [Shared].Player.CanAffordUpkeep() Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")
@@ -58,23 +58,23 @@ Partial Public Class TownScreen
                     ShowDialogBox("", False, 0)
                     pCancel = True
                 End If
-            Case LabelTables.MenuCommand.Factory
+            Case LabelTables.MenuCommand.Processing
                 fOrderFactory.ReloadSlots()
             Case LabelTables.MenuCommand.Horse
                 fHorse.ResetSelection()
-            Case LabelTables.MenuCommand.Information
+            Case LabelTables.MenuCommand.Info
                 fInfomation.RefreshAll()
             Case LabelTables.MenuCommand.Load
                 SaveLoadActive = True
                 fSaveLoad.Open("load")
             Case LabelTables.MenuCommand.Negotiate
                 fNegotiate.RefreshPanel()
-            Case LabelTables.MenuCommand.Regulation
+            Case LabelTables.MenuCommand.Ordinance
                 fRegulation.LoadValues()
             Case LabelTables.MenuCommand.Save
                 SaveLoadActive = True
                 fSaveLoad.Open("save")
-            Case LabelTables.MenuCommand.Setting
+            Case LabelTables.MenuCommand.Settings
                 fSetting.LoadSettings()
             Case LabelTables.MenuCommand.Workshop
                 fOrderWorkshop.ReloadSlots()

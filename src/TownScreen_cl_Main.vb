@@ -53,25 +53,25 @@ Partial Public Class TownScreen
                         Case Keys.E
                             ExecuteCommand(LabelTables.MenuCommand.Workshop)
                         Case Keys.R
-                            ExecuteCommand(LabelTables.MenuCommand.Factory)
+                            ExecuteCommand(LabelTables.MenuCommand.Processing)
                         Case Keys.T
                             ExecuteCommand(LabelTables.MenuCommand.Horse)
                         Case Keys.A
                             ExecuteCommand(LabelTables.MenuCommand.Negotiate)
                         Case Keys.S
-                            ExecuteCommand(LabelTables.MenuCommand.Regulation)
+                            ExecuteCommand(LabelTables.MenuCommand.Ordinance)
                         Case Keys.D
                             ExecuteCommand(LabelTables.MenuCommand.Exchange)
                         Case Keys.F
-                            ExecuteCommand(LabelTables.MenuCommand.Information)
+                            ExecuteCommand(LabelTables.MenuCommand.Info)
                         Case Keys.G
-                            ExecuteCommand(LabelTables.MenuCommand.NextTurn)
+                            ExecuteCommand(LabelTables.MenuCommand.[Next])
                         Case Keys.Z
                             ExecuteCommand(LabelTables.MenuCommand.Save)
                         Case Keys.X
                             ExecuteCommand(LabelTables.MenuCommand.Load)
                         Case Keys.C
-                            ExecuteCommand(LabelTables.MenuCommand.Setting)
+                            ExecuteCommand(LabelTables.MenuCommand.Settings)
                     End Select
                 End If
             Case LabelTables.MapScale.Area, LabelTables.MapScale.Scene

@@ -180,7 +180,7 @@ Public Class TradeSellPanel
         route.Counter3 = _cityId
         route.Counter4 = cSlider(False)
         route.Flag1 = (route.Counter4 = 0)
-        route.Counter5 = LabelTables.CargoKind.Freight
+        route.Counter5 = LabelTables.CargoKind.Cargo
         Dim id As Integer = [Shared].Stats.AddContract(route)
         For Each t As FiveTallySet In _goods
             t.Tally2 = id

@@ -605,16 +605,16 @@ Public Class VillageState
                             End Select
                         Case 60, 66, 73
                             Select Case habitatKind
-                                Case Habitat.Wetland
+                                Case Habitat.Marsh
                                     aca = True
                             End Select
                         Case 64, 75, 78
-                            If (habitatKind = Habitat.None AndAlso landKind = LandForm.Plain) Then
+                            If (habitatKind = Habitat.None AndAlso landKind = LandForm.Plains) Then
                                 aca = True
                             End If
                         Case 79, 81, 82, 85
                             Select Case landKind
-                                Case LandForm.Coast
+                                Case LandForm.Sea
                                     aca = True
                             End Select
                         Case 63, 65, 67, 72, 74, 76, 77
@@ -784,21 +784,21 @@ Public Class VillageState
 
         Dim izz As CharacterRecord = [Shared].Events.FindUnit(regionId)
         Select Case dir
-            Case Direction.North
+            Case Direction.Up
                 If (izz.Attack > 1) Then
                     ans = FindRegionId(izz.Attack - 1, izz.Defense)
                 End If
 
-            Case Direction.East
+            Case Direction.Right
                 If (izz.Defense < 6) Then
                     ans = FindRegionId(izz.Attack, izz.Defense + 1)
                 End If
-            Case Direction.West
+            Case Direction.Left
                 If (izz.Defense > 1) Then
                     ans = FindRegionId(izz.Attack, izz.Defense - 1)
                 End If
 
-            Case Direction.South
+            Case Direction.Down
                 If (izz.Attack < 5) Then
                     ans = FindRegionId(izz.Attack + 1, izz.Defense)
                 End If
@@ -817,13 +817,13 @@ Public Class VillageState
         Dim za As PlayerStatus = FindPlot(regionId, plot)
         Dim ka As Integer = 0
         If (za.Stat15 = 1) Then
-            ka = GetNeighborId(regionId, Direction.West)
+            ka = GetNeighborId(regionId, Direction.Left)
         ElseIf (za.Stat16 = 1 AndAlso za.Stat15 > 1 AndAlso za.Stat15 < 7) Then
-            ka = GetNeighborId(regionId, Direction.North)
+            ka = GetNeighborId(regionId, Direction.Up)
         ElseIf (za.Stat15 = 6) Then
-            ka = GetNeighborId(regionId, Direction.East)
+            ka = GetNeighborId(regionId, Direction.Right)
         ElseIf (za.Stat16 = 5 AndAlso za.Stat15 > 1 AndAlso za.Stat15 < 7) Then
-            ka = GetNeighborId(regionId, Direction.South)
+            ka = GetNeighborId(regionId, Direction.Down)
         End If
 
         If (ka > 0 AndAlso HasRoad(regionId, ka) = True) Then
@@ -971,15 +971,15 @@ Public Class VillageState
                 Else
                     r = "山"
                 End If
-            Case LandForm.Plain
+            Case LandForm.Plains
                 If (hab = Habitat.Forest) Then
                     r = "森林（平地）"
-                ElseIf (hab = Habitat.Wetland) Then
+                ElseIf (hab = Habitat.Marsh) Then
                     r = "湿地"
                 Else
                     r = "平地"
                 End If
-            Case LandForm.Coast
+            Case LandForm.Sea
                 r = "海岸"
             Case LandForm.Valley
                 r = "谷"
@@ -1211,8 +1211,8 @@ next1:
                                     Case Habitat.Forest
                                         ans = "鉱山" & [Shared].Catalog.GetLandFormLabel(CType(.Stat07, LandForm)) & [Shared].Catalog.GetHabitatLabel(CType(.Stat17, Habitat))
 
-                                    Case Habitat.Wetland
-                                        ans = "鉱山" & [Shared].Catalog.GetHabitatLabel(Habitat.Wetland)
+                                    Case Habitat.Marsh
+                                        ans = "鉱山" & [Shared].Catalog.GetHabitatLabel(Habitat.Marsh)
 
                                 End Select
                             Else
@@ -1224,8 +1224,8 @@ next1:
                                     Case Habitat.Forest
                                         ans = "採取小屋" & [Shared].Catalog.GetLandFormLabel(CType(.Stat07, LandForm)) & [Shared].Catalog.GetHabitatLabel(CType(.Stat17, Habitat))
 
-                                    Case Habitat.Wetland
-                                        ans = "採取小屋" & [Shared].Catalog.GetHabitatLabel(Habitat.Wetland)
+                                    Case Habitat.Marsh
+                                        ans = "採取小屋" & [Shared].Catalog.GetHabitatLabel(Habitat.Marsh)
 
                                 End Select
                             Else
@@ -1237,8 +1237,8 @@ next1:
                                     Case Habitat.Forest
                                         ans = "迷宮" & [Shared].Catalog.GetLandFormLabel(CType(.Stat07, LandForm)) & [Shared].Catalog.GetHabitatLabel(CType(.Stat17, Habitat))
 
-                                    Case Habitat.Wetland
-                                        ans = "迷宮" & [Shared].Catalog.GetHabitatLabel(Habitat.Wetland)
+                                    Case Habitat.Marsh
+                                        ans = "迷宮" & [Shared].Catalog.GetHabitatLabel(Habitat.Marsh)
                                 End Select
                             Else
                                 ans = "迷宮" & [Shared].Catalog.GetLandFormLabel(CType(.Stat07, LandForm))
@@ -1258,8 +1258,8 @@ next1:
                             Case Habitat.Forest
                                 ans = "tile" & [Shared].Catalog.GetLandFormLabel(CType(.Stat07, LandForm)) & [Shared].Catalog.GetHabitatLabel(CType(.Stat17, Habitat))
 
-                            Case Habitat.Wetland
-                                ans = "tile" & [Shared].Catalog.GetHabitatLabel(Habitat.Wetland)
+                            Case Habitat.Marsh
+                                ans = "tile" & [Shared].Catalog.GetHabitatLabel(Habitat.Marsh)
 
                         End Select
                     Else
@@ -1319,21 +1319,21 @@ next1:
     Public Function CanMove(px As Integer, py As Integer, dir As Direction) As Boolean
         Dim ak As Boolean = False
         Select Case dir
-            Case Direction.East
+            Case Direction.Right
                 If (px < [Shared].Events.ReadCounter3) Then
                     ak = True
                 End If
-            Case Direction.North
+            Case Direction.Up
                 If (py > 1) Then
                     ak = True
                 End If
 
-            Case Direction.South
+            Case Direction.Down
                 If (py < [Shared].Events.ReadCounter2) Then
                     ak = True
                 End If
 
-            Case Direction.West
+            Case Direction.Left
                 If (px > 1) Then
                     ak = True
                 End If
@@ -1401,16 +1401,16 @@ next1:
                 Else
                     ans = 6
                 End If
-            Case LandForm.Plain
+            Case LandForm.Plains
                 If (hab = Habitat.Forest) Then
                     ans = 8
 
-                ElseIf (hab = Habitat.Wetland) Then
+                ElseIf (hab = Habitat.Marsh) Then
                     ans = 10
                 Else
                     ans = 4
                 End If
-            Case LandForm.Coast
+            Case LandForm.Sea
                 ans = 6
             Case LandForm.Valley
                 ans = 4
@@ -1425,13 +1425,13 @@ next1:
 
     Public Sub StepDirection(ByRef px As Integer, ByRef py As Integer, dir As Direction)
         Select Case dir
-            Case Direction.East
+            Case Direction.Right
                 px += 1
-            Case Direction.North
+            Case Direction.Up
                 py -= 1
-            Case Direction.South
+            Case Direction.Down
                 py += 1
-            Case Direction.West
+            Case Direction.Left
                 px -= 1
 
         End Select
@@ -1855,7 +1855,7 @@ next1:
             End If
             If (.Flag14 = True) Then
 
-                If (.Stat17 = Habitat.Forest OrElse .Stat17 = Habitat.Wetland) Then
+                If (.Stat17 = Habitat.Forest OrElse .Stat17 = Habitat.Marsh) Then
                     If (.Stat05 = 0 AndAlso .Stat04 >= 100) Then
                         AddCommand(ra, UnitAction.Logging)
                     End If
@@ -1928,7 +1928,7 @@ next1:
             If (.Stat12 > 0) Then
                 Dim state = [Shared].Military.GetUnitState(.Stat12)
                 Dim points = [Shared].Military.GetUnitGauge(.Stat12)
-                If (state = ActionState.Ready) Then
+                If (state = ActionState.Unacted) Then
 
                     If (.Stat04 < 100 AndAlso points >= [Shared].Military.CalcSkillPower(UnitAction.Explore, CType(.Stat07, LandForm), CType(.Stat17, Habitat), regionId)) Then
                         AddCommand(ra, UnitAction.Explore, [Shared].Military.CalcSkillPower(UnitAction.Explore, CType(regionId, LandForm), Habitat.None, 0))
@@ -2004,7 +2004,7 @@ next1:
             .Stat23 = 0
             .Stat20 = 0
             .Stat21 = 0
-            [Shared].Satisfaction.ClearAssignments(Occupation.Laborer, .Stat01)
+            [Shared].Satisfaction.ClearAssignments(Occupation.Farmer, .Stat01)
         End With
         [Shared].Player.AddTourists(1)
     End Sub
@@ -2023,7 +2023,7 @@ next1:
         Dim cv As Habitat = k.Stat17
 
         Select Case cg
-            Case LandForm.Plain
+            Case LandForm.Plains
                 If (cv = Habitat.None) Then
 
                     AddProductOption(al, k, MapSpotType.Farm)
@@ -2040,7 +2040,7 @@ next1:
                     Dim r As ItemRecord = [Shared].Events.FindFaction(k.Stat08)
                     AddProductOption(al, k, [Shared].FromLegacyKind(CType(r.Value2, FacilityKind)))
                 End If
-            Case LandForm.Coast
+            Case LandForm.Sea
                 If (k.Stat08 > 0) Then
                     Dim r As ItemRecord = [Shared].Events.FindFaction(k.Stat08)
                     AddProductOption(al, k, [Shared].FromLegacyKind(CType(r.Value2, FacilityKind)))
@@ -2285,9 +2285,9 @@ next1:
 
         ev = th.Health * 20 * 3
 
-        If (k.Stat07 = LandForm.Coast) Then
+        If (k.Stat07 = LandForm.Sea) Then
             ev += th.Health * 20
-        ElseIf (k.Stat17 = Habitat.Wetland) Then
+        ElseIf (k.Stat17 = Habitat.Marsh) Then
             ev += th.Health * 50
         End If
 
@@ -2299,7 +2299,7 @@ next1:
         Dim k As PlayerStatus = FindPlot(regionId, plot)
 
         ev = th.Health * 20
-        If (k.Stat07 = LandForm.Plain) Then
+        If (k.Stat07 = LandForm.Plains) Then
             ev += th.Health * 5
         End If
         Return ev
@@ -2646,11 +2646,11 @@ next1:
                     ef += 10
                 Case Terrain.Hills
                     ef += 5
-                Case Terrain.Snowfield
+                Case Terrain.Valley
                     ef += 15
-                Case Terrain.Mountains
+                Case Terrain.Mountain
                     ef += 12
-                Case Terrain.Grassland
+                Case Terrain.Plains
                     ef += 4
                 Case Terrain.Marsh
                     ef += 8
@@ -2661,9 +2661,9 @@ next1:
             Select Case land
                 Case LandForm.Mountain
                     ef += 5
-                Case LandForm.Plain
+                Case LandForm.Plains
                     ef += 2
-                Case LandForm.Coast
+                Case LandForm.Sea
                     ef += 3
                 Case LandForm.Valley
                     ef += 6
@@ -2671,7 +2671,7 @@ next1:
             Select Case hab
                 Case Habitat.Forest
                     ef += 6
-                Case Habitat.Wetland
+                Case Habitat.Marsh
                     ef += 4
             End Select
 

@@ -562,7 +562,7 @@ Partial Public Class WorkshopManager
                 '「回数なし」以外
                 If ieA.Counter4 = 0 Then
                     '回数0
-                    If ieA.Counter5 = CargoKind.Freight Then
+                    If ieA.Counter5 = CargoKind.Cargo Then
                         RemoveIngredients(ieA.Counter1)
                         hikA += 1
 
@@ -725,7 +725,7 @@ Partial Public Class WorkshopManager
             natA = 0
 
             Dim unmA As GoodsCategory = CType([Shared].Events.FindFaction(itm_id_).Value19, GoodsCategory)
-            If unmA = GoodsCategory.Cannon OrElse unmA = GoodsCategory.Armor Then
+            If unmA = GoodsCategory.Weapon OrElse unmA = GoodsCategory.Armor Then
                 Dim zoku_idT As Integer = 0
                 Dim count As Integer = 0
                 Dim zoku_in As Integer = 1
@@ -1074,7 +1074,7 @@ Partial Public Class WorkshopManager
                 tuika_.Value2 = .Value18 * 2
                 [Shared].Events.FindFaction(.Value20)
                 Select Case unitU
-                    Case GoodsCategory.Cannon, GoodsCategory.Armor, GoodsCategory.Carriage
+                    Case GoodsCategory.Weapon, GoodsCategory.Armor, GoodsCategory.Carriage
                         tuika_.Value2 = 200 + .Value18 * 4
 
                     Case GoodsCategory.Cannon, GoodsCategory.Pet
@@ -1161,7 +1161,7 @@ Partial Public Class WorkshopManager
                 Next item
 
                 Select Case orotiryou_
-                    Case ClassTier.Tier3
+                    Case ClassTier.Lower
                         If itmA = 2 Then
                             moto_otori = moto_otori - 10
 
@@ -1172,7 +1172,7 @@ Partial Public Class WorkshopManager
                             moto_otori = moto_otori - 50
 
                         End If
-                    Case ClassTier.Tier2
+                    Case ClassTier.Middle
                         If itmA = 1 Then
                             moto_otori = moto_otori - 10
 
@@ -1183,7 +1183,7 @@ Partial Public Class WorkshopManager
                             moto_otori = moto_otori - 40
 
                         End If
-                    Case ClassTier.Tier1
+                    Case ClassTier.Upper
                         If itmA = 1 Then
                             moto_otori = moto_otori - 50
 
@@ -1304,7 +1304,7 @@ Partial Public Class WorkshopManager
                 tanA.AppendText = itmB.Title
                 tanA.AppendText = [Shared].Catalog.GetGoodsCategoryLabel(CType(itmB.Value19, GoodsCategory))
 
-                If uniA = GoodsCategory.Cannon OrElse uniA = GoodsCategory.Armor Then
+                If uniA = GoodsCategory.Weapon OrElse uniA = GoodsCategory.Armor Then
                     [suB] = itmB.Value4
 
                 ElseIf uniA = GoodsCategory.Carriage Then
@@ -1509,7 +1509,7 @@ Partial Public Class WorkshopManager
             Select Case kamA
                 Case BuildingType.Shop
                     '商い
-                    If itmunitZ <> GoodsCategory.Cannon _
+                    If itmunitZ <> GoodsCategory.Weapon _
                         AndAlso itmunitZ <> GoodsCategory.Armor Then
 
                         If ibA.Counter4 >= 1 Then
@@ -1521,7 +1521,7 @@ Partial Public Class WorkshopManager
 
                 Case BuildingType.Workshop
                     '備品
-                    If itmunitZ = GoodsCategory.Cannon _
+                    If itmunitZ = GoodsCategory.Weapon _
                         OrElse itmunitZ = GoodsCategory.Armor Then
 
                         If ibA.Flag = True Then
@@ -1613,13 +1613,13 @@ Partial Public Class WorkshopManager
 
         Dim suA As Integer = 0
         Select Case ank_
-            Case ClassTier.Tier1
+            Case ClassTier.Upper
                 suA = CInt(Math.Ceiling(ele / 9))
 
-            Case ClassTier.Tier2
+            Case ClassTier.Middle
                 suA = CInt(Math.Ceiling(ele / 12))
 
-            Case ClassTier.Tier3
+            Case ClassTier.Lower
                 suA = CInt(Math.Ceiling(ele / 15))
 
         End Select
@@ -1633,13 +1633,13 @@ Partial Public Class WorkshopManager
 
         Dim yakA As Integer = 0
         Select Case ank
-            Case ClassTier.Tier1
+            Case ClassTier.Upper
                 yakA = 50
 
-            Case ClassTier.Tier2
+            Case ClassTier.Middle
                 yakA = 40
 
-            Case ClassTier.Tier3
+            Case ClassTier.Lower
                 yakA = 30
 
         End Select
@@ -1973,7 +1973,7 @@ Partial Public Class WorkshopManager
                     '生産できる商品であるか
                     Dim out As Boolean = True
                     Dim itmunitZ As GoodsCategory = CType(episB.Value19, GoodsCategory)
-                    If itmunitZ = GoodsCategory.Cannon _
+                    If itmunitZ = GoodsCategory.Weapon _
                         OrElse itmunitZ = GoodsCategory.Armor Then
                         out = False
                     End If
@@ -2139,7 +2139,7 @@ Partial Public Class WorkshopManager
 
                 For Each dispatch As EightCounterSet In dispatches
 
-                    If dispatch.Counter5 = CargoKind.Freight Then
+                    If dispatch.Counter5 = CargoKind.Cargo Then
 
                         Dim huzB As Boolean = True
 
@@ -3513,7 +3513,7 @@ Partial Public Class WorkshopManager
             tanA.AppendText = [Shared].Turns.GetSexLabel(niA.Level6) & " SP" & CStr(niA.SecondaryLevel) & " ST" & CStr(niA.TertiaryLevel) & " 力" & CStr(niA.QuaternaryLevel) & " " & [Shared].Catalog.GetHorseCoatLabel(CType(niA.Level8, LabelTables.HorseCoat)) & "(" & CStr(niA.Level8) & ") 引退" & CStr(niA.Range)
 
             Select Case sisA
-                Case CargoKind.Freight
+                Case CargoKind.Cargo
                     tanA.AppendText = "重量 " & CStr(GetMaterialWeight(tniA.Counter1)) & " / " & CStr([Shared].Turns.ScaleByTen(niA.QuaternaryLevel) * niA.TertiaryLevel)
 
                 Case CargoKind.Passenger
@@ -3563,7 +3563,7 @@ Partial Public Class WorkshopManager
             tanA.AppendText = [Shared].Turns.GetSexLabel(niA.Level6) & " SP" & CStr(niA.SecondaryLevel) & " ST" & CStr(niA.TertiaryLevel) & " 力" & CStr(niA.QuaternaryLevel) & " " & [Shared].Catalog.GetHorseCoatLabel(CType(niA.Level8, LabelTables.HorseCoat)) & "(" & CStr(niA.Level8) & ") 引退" & CStr(niA.Range)
 
             Select Case sisA
-                Case CargoKind.Freight
+                Case CargoKind.Cargo
                     tanA.AppendText = "重量 " & CStr(GetMaterialWeight(tniA.Counter1)) & " / " & CStr([Shared].Turns.ScaleByTen(niA.QuaternaryLevel) * niA.TertiaryLevel)
 
                 Case CargoKind.Passenger
@@ -3612,7 +3612,7 @@ Partial Public Class WorkshopManager
 
             If ieA.Counter1 = num_ Then
                 Select Case CType(ieA.Counter5, CargoKind)
-                    Case CargoKind.Freight
+                    Case CargoKind.Cargo
                         RemoveIngredients(ieA.Counter1)
 
                     Case CargoKind.Passenger
@@ -3847,7 +3847,7 @@ Partial Public Class WorkshopManager
         'アイテム消費量
         For Each IP_ As EightCounterSet In dispatches
 
-            If IP_.Counter5 = CargoKind.Freight Then
+            If IP_.Counter5 = CargoKind.Cargo Then
 
                 Dim huzB As Boolean = True
                 If IP_.Flag2 = True Then
@@ -3929,7 +3929,7 @@ Partial Public Class WorkshopManager
                 Dim unine As GoodsCategory = CType(itmB.Value19, GoodsCategory)
 
                 '条件
-                If unine = GoodsCategory.Cannon OrElse unine = GoodsCategory.Armor Then
+                If unine = GoodsCategory.Weapon OrElse unine = GoodsCategory.Armor Then
                     ikeB = False
 
                 End If
@@ -4407,7 +4407,7 @@ Partial Public Class WorkshopManager
         For Each ibA As FourCounterSet In stockRecords
 
             Dim koyu As GoodsCategory = CType([Shared].Events.FindFaction(ibA.Counter1).Value19, GoodsCategory)
-            If koyu <> GoodsCategory.Cannon AndAlso
+            If koyu <> GoodsCategory.Weapon AndAlso
                 koyu <> GoodsCategory.Armor Then
                 kosuZ += 1
             End If
@@ -4427,7 +4427,7 @@ Partial Public Class WorkshopManager
 
                     If ibA.Flag = True Then
                         Dim koyu2 As GoodsCategory = CType([Shared].Events.FindFaction(ibA.Counter1).Value19, GoodsCategory)
-                        If koyu2 <> GoodsCategory.Cannon AndAlso
+                        If koyu2 <> GoodsCategory.Weapon AndAlso
                             koyu2 <> GoodsCategory.Armor Then
                             If kosu_j = tayoA Then
                                 nanamaA = ibA.Counter1
