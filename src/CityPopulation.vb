@@ -304,7 +304,7 @@ Public Class CityPopulation
                         If [Shared].Player.HasDecree(LabelTables.CityPolicy.TrafficControl) Then revadd += 4
                         If [Shared].Player.HasDecree(LabelTables.CityPolicy.IndustrySubsidy) Then revadd += 8
 
-                        revbad += CInt([Shared].Stats.GetCrimeRate / 11)
+                        revbad += CInt([Shared].Population.GetCrimeRate / 11)
                         revbad += [Shared].Military.SumTreasureBonus(LabelTables.PolicyBonus.CraftsmanSupportUp)
                     Case LabelTables.Occupation.Farmer
                         revbase = 6

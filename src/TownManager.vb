@@ -359,6 +359,14 @@ Public Class TownManager
         Next
 
     End Sub
+    '都市の犯罪発生率（建物ごとの犯罪発生率の合計）
+    Public Function GetCrimeRate() As Integer
+        Dim total As Integer = 0
+        For Each building As SkillBlock In buildings
+            If building.Slot3 > 0 Then total += building.Slot11
+        Next
+        Return total
+    End Function
     Private Function FindPlotLogged(ByVal block As Integer, ByVal slot As Integer) As SaveStatus
         Dim result As SaveStatus
         result = New SaveStatus
