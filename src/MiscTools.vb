@@ -1100,6 +1100,10 @@ Friend Module MiscTools
                              Optional ByVal RAlign As StringAlignment = StringAlignment.Center,
                              Optional ByVal Wrap As Boolean = False)
 
+        ' An empty string draws nothing, as GDI+ on Windows returns before it looks at the font;
+        ' Mono's DrawString checks the font first and throws on a caption not yet given one.
+        If String.IsNullOrEmpty(stx) Then Return
+
         Dim p1 As New SolidBrush(col)
 
         Dim sf As New StringFormat()

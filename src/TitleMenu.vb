@@ -220,7 +220,7 @@ Public Class TitleMenu
             ' caller starts its loading work.
             form.Show()
             Application.DoEvents()
-            default_font.Dispose()
+            ' default_font stays alive: the menu labels above still paint with it.
 
             ' A successful load returns here, so the message below is reached only when the file
             ' is missing.
