@@ -1137,7 +1137,7 @@ Public Class MapScreen
                 ginza.IncrementChannel5(kainou.Field2 + kainou.Field7 - kainou.Field3)
                 If ginza.Channel5 > ginza.Channel9 Then ginza.Channel5 = ginza.Channel9
             ElseIf kainou.Field2 + kainou.Field7 < kainou.Field3 Then
-                ginza.DecrementChannel5(kainou.Field3 + kainou.Field7 - kainou.Field2)
+                ginza.DecrementChannel5(kainou.Field3 - kainou.Field2 - kainou.Field7)
             End If
 
             ginza.IncrementChannel16(kainou.Field5)

@@ -172,7 +172,8 @@ Public Class MapScreen2
 
 	''' <summary>
 	''' seed picks the trap kind from the level table and also serves as the avoid roll. The
-	''' trap is avoided when seed is below the kind's avoid value. The return value is None when
+	''' trap is avoided when seed is below the kind's avoid value plus 10 per TrapEvade level
+	''' (seed is a 1 to 100 roll). The return value is None when
 	''' the trap was avoided, and otherwise the kind that fired.
 	''' </summary>
 	Private Function fireTrap(ByRef g As Graphics, ByVal seed As Integer) As LabelTables.TrapKind
@@ -205,21 +206,21 @@ Public Class MapScreen2
 
 		Select Case ret
 			Case LabelTables.TrapKind.Rockfall
-				avoid = 10
+				avoid += 10
 			Case LabelTables.TrapKind.Confusion
-				avoid = 25
+				avoid += 25
 			Case LabelTables.TrapKind.BearTrap
-				avoid = 20
+				avoid += 20
 			Case LabelTables.TrapKind.WoodArrow
-				avoid = 15
+				avoid += 15
 			Case LabelTables.TrapKind.PoisonArrow
-				avoid = 20
+				avoid += 20
 			Case LabelTables.TrapKind.RollingStone
-				avoid = 15
+				avoid += 15
 			Case LabelTables.TrapKind.Curse
-				avoid = 10
+				avoid += 10
 			Case Else
-				avoid = 5
+				avoid += 5
 		End Select
 
 		' kind keeps the drawn trap even after an avoid, so the animation and the log can
@@ -416,8 +417,17 @@ Public Class MapScreen2
 		Return ret
 	End Function
 
+	''' <summary>
+	''' 一歩ぶんの時間 value を使い、探索画面を描き直す。待ちは探索の速さ(0-4)×100ミリ秒。
+	''' </summary>
 	Private Sub onStep(ByVal value As Integer)
+		cSetting.DecrementChannel12(value)
 
+		If gcPB.Count > 0 Then
+			Using g As Graphics = Graphics.FromImage(Disp.Image)
+				Call drawFrame(g, ScreenPainter.DrawKind.Plain, 1, [Shared].Military.PrimaryResource * 100, 6, 0)
+			End Using
+		End If
 	End Sub
 
 	Private Function isFound() As Boolean
@@ -603,6 +613,318 @@ Public Class MapScreen2
 
 		RaiseEvent Closed()
 	End Sub
+
+	''' <summary>
+	''' 探索を実行する。残り時間(setting.Channel12)を一歩ずつ使って遭遇・罠・発見を重ね、
+	''' 全員倒れるか時間が尽きたら結果の枠を出し(閉じるまで待つ)、結果を返す。
+	''' </summary>
+	''' <param name="targetID">エリア番号(野外)か迷宮番号(迷宮)</param>
+	''' <param name="mode">野外か迷宮か</param>
+	''' <param name="setting">部隊。Channel12 が使える時間、Channel0 が特技を引く部隊番号</param>
+	''' <param name="members">部隊の兵(Offset=体力、Checksum=配置)。体力の増減はそのまま残る</param>
+	''' <param name="area">場所の名前(背景、発見・不意打ち・罠の確率)</param>
+	''' <param name="rate">一歩ごとのモンスター遭遇率(0-100)</param>
+	''' <param name="tile">タイル番号(結果の見出しに出す)</param>
+	''' <returns>Flag=全滅、Field1=探索度、Field2=見つけた食料、Field3=食べた食料、Field5=資源、
+	''' Field6=馬車馬を見つけた迷宮の番号(HorseRanch.AddHorseFromMaze へ)、Field7=戦闘後に得た食料</returns>
+	''' <remarks>
+	''' 元の数値が分からないので、次のように簡単に決めた。
+	''' ・一歩は TIME_RESEARCH_1、戦闘はさらに TIME_ATTACK、足止めの罠はさらに TIME_RESEARCH_1 を使う。
+	''' 　一歩ごとに食料を1食べる。
+	''' ・遭遇は一歩ごとに rate%。不意打ちされなければ(isAmbushed)先に気づいたので、
+	''' 　(50 + 遭遇ダウン×10)% でやり過ごす(隠密)。やり過ごせなければ戦闘。
+	''' ・迷宮では遭遇しなかった一歩の4回に1回、罠のある所に出る(isTrapped)。罠発見×10% で見破る。
+	''' 　警報・召喚の罠は戦闘になる。
+	''' ・野外の発見(isFound)は探索度+2(森では森林専門を足す)と、半々で食料(1+食料アップ)か資源(1+資源アップ)。
+	''' ・迷宮は一歩ごとに探索度+(2+迷宮探索アップ)。(5+馬車馬発見)% で馬車馬を見つける(部分30にその迷宮の行がある時だけ)。
+	''' 　迷宮の探索度は生きて帰れば TryGainMemberExp で迷宮に加える(100で階層が進み、財宝の見込み)。
+	''' ・戦闘に勝つと、解体(FoodGain)×10% で倒した数の食料、剥ぎ取り(Scavenge)×10% で倒した数の資源。
+	''' ・モンスター表(部分20)にレベルの列がないので、レベル(GetLevel)は数(1からレベル+1、最大5)にだけ効く。
+	''' </remarks>
+	Public Function gpl(ByVal targetID As Integer, ByVal mode As EncounterMode, ByVal setting As SettingsRecord, ByVal members As Collection, ByVal area As String, ByVal rate As Integer, ByVal tile As Integer) As EightFieldRecord
+		Dim ret As New EightFieldRecord([Shared].TrialTitle)
+
+		eMode = mode
+		lTargetID = targetID
+		cSetting = setting
+		gcPB = members
+		lArea = area
+		' 探索の速さ0(最速)は演出なし
+		bVisualEffect = [Shared].Military.PrimaryResource > 0
+
+		cLog.Clear()
+		cAMT.Clear()
+
+		Dim unitID As Integer = cSetting.Channel0
+		Dim startHP As Integer = 0
+		For Each member As ExtendedRecord In gcPB
+			startHP += member.Offset
+		Next
+
+		' 戦闘数、倒した数、発動した罠の数
+		Dim battles As Integer = 0
+		Dim kills As Integer = 0
+		Dim traps As Integer = 0
+
+		' その迷宮で捕まえられる馬車馬がいるか(部分30の IntValue2)
+		Dim hasHorse As Boolean = False
+		If eMode = EncounterMode.Dungeon Then
+			For Each svp As OptionSet In [Shared].Events.GetMissions()
+				If svp.IntValue2 = lTargetID Then
+					hasHorse = True
+					Exit For
+				End If
+			Next
+		End If
+
+		With Disp
+			.Visible = True
+			.Enabled = True
+			.BringToFront()
+		End With
+
+		Dim g As Graphics = Graphics.FromImage(Disp.Image)
+
+		Try
+			Call addLog(lArea & "の探索を始めた")
+			Call drawScreen(g)
+			Disp.Refresh()
+
+			Do While cSetting.Channel12 > 0 AndAlso isAnyAlive()
+				Dim spend As Integer = TIME_RESEARCH_1
+
+				ret.IncreaseField3(1)
+
+				If MiscTools.NextRandom(1, 100) <= rate Then
+					'遭遇
+					If isAmbushed() = False AndAlso MiscTools.NextRandom(1, 100) <= 50 + [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.EncounterDown) * 10 Then
+						Call addFinding("モンスターをやり過ごした")
+						Call [Shared].Military.AddParameter(LabelTables.StatKey.Stealth, 1)
+					Else
+						If doBattle(g, ret, kills) Then battles += 1
+						spend += TIME_ATTACK
+					End If
+
+				ElseIf eMode = EncounterMode.Dungeon AndAlso MiscTools.NextRandom(1, 4) = 1 AndAlso isTrapped() Then
+					'罠
+					If MiscTools.NextRandom(1, 100) <= [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.TrapFind) * 10 Then
+						Call addFinding("罠を見破った")
+						Call [Shared].Military.AddParameter(LabelTables.StatKey.TrapFound, 1)
+					Else
+						Dim kind As LabelTables.TrapKind = fireTrap(g, MiscTools.NextRandom(1, 100))
+
+						If kind <> LabelTables.TrapKind.None Then
+							traps += 1
+							Call [Shared].Military.AddParameter(LabelTables.StatKey.TrapTriggered, 1)
+
+							Select Case kind
+								Case LabelTables.TrapKind.AlarmSwitch, LabelTables.TrapKind.Summon
+									Call addFinding([Shared].Catalog.GetTrapKindLabel(kind) & "の罠でモンスターが現れた")
+									If doBattle(g, ret, kills) Then battles += 1
+									spend += TIME_ATTACK
+								Case LabelTables.TrapKind.BearTrap, LabelTables.TrapKind.Confusion, LabelTables.TrapKind.SleepGas, LabelTables.TrapKind.Curse
+									Call addFinding([Shared].Catalog.GetTrapKindLabel(kind) & "の罠で足止めされた")
+									spend += TIME_RESEARCH_1
+								Case Else
+									Call addFinding([Shared].Catalog.GetTrapKindLabel(kind) & "の罠を踏んだ")
+							End Select
+						End If
+					End If
+
+				ElseIf eMode = EncounterMode.Field AndAlso isFound() Then
+					'発見
+					Dim amount As Integer = 2
+					If lArea = "森" Then
+						amount += [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.ForestSpecialist)
+					End If
+					ret.IncreaseField1(amount)
+
+					If MiscTools.NextRandom(1, 2) = 1 Then
+						Dim food As Integer = 1 + [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.FoodUp)
+						ret.IncreaseField2(food)
+						Call [Shared].Military.AddParameter(LabelTables.StatKey.FoodGained, food)
+						Call addFinding("食料を見つけた(+" & food & ")")
+					Else
+						Dim res As Integer = 1 + [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.ResourceUp)
+						ret.IncreaseField5(res)
+						Call addFinding("資源を見つけた(+" & res & ")")
+					End If
+				End If
+
+				If eMode = EncounterMode.Dungeon AndAlso isAnyAlive() Then
+					ret.IncreaseField1(2 + [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.LabyrinthExploreUp))
+
+					If hasHorse AndAlso ret.Field6 = 0 AndAlso MiscTools.NextRandom(1, 100) <= 5 + [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.HorseFound) Then
+						ret.Field6 = lTargetID
+						Call addFinding("馬車馬を見つけた")
+					End If
+				End If
+
+				Call onStep(spend)
+			Loop
+		Finally
+			g.Dispose()
+		End Try
+
+		ret.Flag = Not isAnyAlive()
+
+		Dim endHP As Integer = 0
+		For Each member As ExtendedRecord In gcPB
+			endHP += member.Offset
+		Next
+		If startHP > endHP Then
+			Call [Shared].Military.AddParameter(LabelTables.StatKey.DamageTaken, startHP - endHP)
+		End If
+		Call [Shared].Military.AddParameter(LabelTables.StatKey.FoodLost, ret.Field3)
+
+		' 迷宮の探索度は生きて帰った時だけ迷宮に加える
+		If eMode = EncounterMode.Dungeon AndAlso ret.Flag = False AndAlso ret.Field1 > 0 Then
+			Dim leveledUp As Boolean = False
+			Dim treasure As Integer = [Shared].Military.TryGainMemberExp(lTargetID, ret.Field1, leveledUp, unitID)
+
+			If leveledUp Then
+				Call addFinding("迷宮の奥へ進めるようになった")
+			End If
+			If treasure > 0 Then
+				Call addFinding("財宝「" & [Shared].Military.GetTreasureName(treasure) & "」を手に入れた")
+			End If
+		End If
+
+		'結果
+		Dim leftList As New Collection
+		Dim rightList As New Collection
+
+		For Each s As String In cAMT
+			Call GraphicsHelpers.AddTextBlock(leftList, s)
+		Next
+		If leftList.Count = 0 Then
+			Call GraphicsHelpers.AddTextBlock(leftList, "何も見つからなかった")
+		End If
+
+		Call GraphicsHelpers.AddTextBlock(rightList, lArea & "(タイル" & tile & ")の探索結果")
+		If ret.Flag Then
+			Call GraphicsHelpers.AddTextBlock(rightList, "部隊は全滅した", , "ff0000")
+		End If
+		Call GraphicsHelpers.AddTextBlock(rightList, "探索度　+", ret.Field1, , "ffff00")
+		Call GraphicsHelpers.AddTextBlock(rightList, "見つけた食料　", ret.Field2 + ret.Field7, , "ffff00")
+		Call GraphicsHelpers.AddTextBlock(rightList, "食べた食料　", ret.Field3, , "ffff00")
+		Call GraphicsHelpers.AddTextBlock(rightList, "資源　", ret.Field5, , "ffff00")
+		Call GraphicsHelpers.AddTextBlock(rightList, "戦闘　value回", battles, , "ffff00")
+		Call GraphicsHelpers.AddTextBlock(rightList, "倒したモンスター　", kills, , "ffff00")
+		If eMode = EncounterMode.Dungeon Then
+			Call GraphicsHelpers.AddTextBlock(rightList, "発動した罠　", traps, , "ffff00")
+		End If
+
+		Call showResult(leftList, rightList)
+
+		Disp.Visible = False
+
+		RaiseEvent ActionRequested()
+
+		Return ret
+	End Function
+
+	''' <summary>
+	''' 結果の左欄に出す出来事。画面のログにも出す。枠に収まるよう新しい20行だけ残す。
+	''' </summary>
+	Private Sub addFinding(ByVal s As String)
+		cAMT.Add(s)
+		If cAMT.Count > 20 Then
+			cAMT.Remove(1)
+		End If
+
+		Call addLog(s)
+	End Sub
+
+	''' <summary>
+	''' モンスターの一団を作る。数は1からレベル+1(最大5)、種類はモンスター表(部分20)から無作為。
+	''' 戦闘エンジンが "ID" & Checksum で引くので、そのキーで入れる。
+	''' </summary>
+	Private Function createMonsters() As Collection
+		Dim ret As New Collection
+		Dim table As Collection = [Shared].Events.GetItemSets()
+
+		If table.Count > 0 Then
+			Dim n As Integer = MiscTools.NextRandom(1, Math.Min(GetLevel() + 1, 5))
+
+			For i As Integer = 1 To n
+				Dim sr As SaveRecord = CType(table(MiscTools.NextRandom(1, table.Count)), SaveRecord)
+				Dim m As New ExtendedRecord([Shared].TrialTitle)
+
+				With m
+					.Checksum = i
+					.Depth = sr.Slot0
+					.Balance = sr.Slot2
+					.Offset = sr.Slot2
+					.Rate = sr.Slot8
+					.Pan = i - 1
+					.Bass = i - 1
+					.Mid = (i - 1) Mod 2
+					' 逃げやすさ(BattleEngine の逃走判定 0-4)。表に列がないので中ほどの2
+					.Sequence = 2
+				End With
+
+				' 0=攻撃、1=防御、3=素早さ、4=命中(兵と同じ並び)
+				m(0) = sr.Slot3
+				m(1) = sr.Slot4
+				m(3) = sr.Slot5
+				m(4) = sr.Slot6
+
+				ret.Add(m, "ID" & m.Checksum)
+			Next
+		End If
+
+		Return ret
+	End Function
+
+	''' <summary>
+	''' 戦闘を1回行う。戦ったら True。倒した数を kills に足し、勝てば戦利品を ret に入れる。
+	''' </summary>
+	Private Function doBattle(ByRef g As Graphics, ByVal ret As EightFieldRecord, ByRef kills As Integer) As Boolean
+		Dim monsters As Collection = createMonsters()
+
+		If monsters.Count = 0 Then
+			Return False
+		End If
+
+		Dim lost As Boolean = cBattle.RunBattle(g, [Shared].Military.SecondaryResource, cSetting, gcPB, monsters, lArea)
+
+		Call [Shared].Military.AddParameter(LabelTables.StatKey.BattleCount, 1)
+
+		Dim defeated As Integer = 0
+		Dim dealt As Integer = 0
+
+		For Each m As ExtendedRecord In monsters
+			dealt += m.Balance - m.Offset
+			If m.Offset = 0 AndAlso m.Muted = False Then
+				defeated += 1
+			End If
+		Next
+
+		kills += defeated
+		Call [Shared].Military.AddParameter(LabelTables.StatKey.DamageDealt, dealt)
+
+		If lost Then
+			Call addFinding("モンスターに敗れた")
+		ElseIf defeated = 0 Then
+			Call addFinding("モンスターは逃げていった")
+		Else
+			Call addFinding("モンスターを" & defeated & "体倒した")
+
+			If MiscTools.NextRandom(1, 100) <= [Shared].Military.CalcEquipmentBonus(cSetting.Channel0, LabelTables.Trait.FoodGain) * 10 Then
+				ret.IncreaseField7(defeated)
+				Call [Shared].Military.AddParameter(LabelTables.StatKey.FoodGained, defeated)
+				Call addFinding("モンスターを解体して食料を得た(+" & defeated & ")")
+			End If
+
+			If MiscTools.NextRandom(1, 100) <= [Shared].Military.CalcEquipmentBonus(cSetting.Channel0, LabelTables.Trait.Scavenge) * 10 Then
+				ret.IncreaseField5(defeated)
+				Call addFinding("モンスターから資源を剥ぎ取った(+" & defeated & ")")
+			End If
+		End If
+
+		Return True
+	End Function
 
 	Public Sub New(ByVal _pbx As System.Windows.Forms.PictureBox)
 

@@ -1310,9 +1310,9 @@ Friend Module MiscTools
     ''' </summary>
     Public Function BitmapFromBytes(ByRef data() As Byte) As Bitmap
         Dim mstream As New System.IO.MemoryStream(data)
+        ' The stream stays open: a Bitmap reads its stream for as long as it lives, and one whose
+        ' stream was closed draws nothing under Mono.
         BitmapFromBytes = New Bitmap(mstream)
-        mstream.Close()
-        mstream.Dispose()
     End Function
 
     Public Function MeasureTextWidth(ByRef g As Graphics, ByRef F As Font, ByVal str As String) As Single

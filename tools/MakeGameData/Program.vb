@@ -3,7 +3,7 @@
 ''' with CRLF as UTF-16 text and scrambled with the key that MainForm loads it with.
 ''' Usage: MakeGameData.exe SOURCE.txt TARGET.yrt
 ''' </summary>
-Module Program
+Public Module Program
     Public Function GameDataText(ByVal sourcePath As String) As String
         Dim lines = System.IO.File.ReadAllLines(sourcePath, System.Text.Encoding.UTF8)
         Return String.Join(vbCrLf, lines.Where(Function(l) Not l.StartsWith("#")))

@@ -1,0 +1,138 @@
+''' <summary>
+''' Starts the game once for the whole run as Game.exe does: MainForm on its own UI thread, whose
+''' Load reads the data, images and sounds and shows the title menu. Tests run their steps on that
+''' thread through Run, and answer the game's blocking dialogs as a player would, by clicking the
+''' label that the dialog shows.
+''' </summary>
+Public Class GameFixture
+    Implements IDisposable
+
+    Public Form As MainForm
+    Private ReadOnly uiThread As Thread
+
+    Public Sub New()
+        Dim shown As New ManualResetEvent(False)
+        uiThread = New Thread(Sub()
+                                  Form = New MainForm()
+                                  AddHandler Form.Shown, Sub() shown.Set()
+                                  Application.Run(Form)
+                              End Sub)
+        uiThread.SetApartmentState(ApartmentState.STA)
+        uiThread.Start()
+        If Not shown.WaitOne(180000) Then Throw New TimeoutException("MainForm did not show")
+    End Sub
+
+    Public Sub Run(ByVal action As Action)
+        Form.Invoke(action)
+    End Sub
+
+    Public Function [Get](Of T)(ByVal f As Func(Of T)) As T
+        Return CType(Form.Invoke(f), T)
+    End Function
+
+    Public ReadOnly Property Town As TownScreen
+        Get
+            Return CType(Field(Form, "cMain"), TownScreen)
+        End Get
+    End Property
+
+    Public ReadOnly Property Title As TitleMenu
+        Get
+            Return CType(Field(Form, "fTitle"), TitleMenu)
+        End Get
+    End Property
+
+    ''' <summary>A private field of the game's object (a WithEvents field by its own name).</summary>
+    Public Shared Function Field(ByVal target As Object, ByVal name As String) As Object
+        Dim t As Type = target.GetType()
+        Do While t IsNot Nothing
+            Dim f As FieldInfo = t.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance)
+            If f Is Nothing Then f = t.GetField("_" & name, BindingFlags.NonPublic Or BindingFlags.Instance)
+            If f IsNot Nothing Then Return f.GetValue(target)
+            t = t.BaseType
+        Loop
+        Throw New MissingFieldException(target.GetType().Name, name)
+    End Function
+
+    ''' <summary>Calls a private method of the game's object.</summary>
+    Public Shared Function Invoke(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Dim t As Type = target.GetType()
+        Do While t IsNot Nothing
+            Dim m As MethodInfo = t.GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+            If m IsNot Nothing Then Return m.Invoke(target, args)
+            t = t.BaseType
+        Loop
+        Throw New MissingMethodException(target.GetType().Name, name)
+    End Function
+
+    ''' <summary>The visible labels of the window whose text is the given one.</summary>
+    Public Function VisibleLabels(ByVal text As String) As List(Of Label)
+        Dim found As New List(Of Label)
+        Dim walk As Action(Of Control) = Nothing
+        walk = Sub(c As Control)
+                   For Each child As Control In c.Controls
+                       If child.Visible Then
+                           If TypeOf child Is Label AndAlso child.Text = text Then found.Add(CType(child, Label))
+                           walk(child)
+                       End If
+                   Next
+               End Sub
+        walk(Form)
+        Return found
+    End Function
+
+    ''' <summary>A left click on a control, as the mouse gives it.</summary>
+    Public Shared Sub Click(ByVal c As Control)
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)
+        Invoke(c, "OnMouseDown", e)
+        Invoke(c, "OnClick", EventArgs.Empty)
+        Invoke(c, "OnMouseClick", e)
+        Invoke(c, "OnMouseUp", e)
+    End Sub
+
+    ''' <summary>
+    ''' Runs a step that opens blocking dialogs, and answers each by clicking the visible label
+    ''' with the answer given, in turn (the last answer repeats); a scene that plays meanwhile is
+    ''' clicked through. Returns the number of dialogs answered.
+    ''' </summary>
+    Public Function RunAnswering(ByVal action As Action, ParamArray answers() As String) As Integer
+        Dim answered As Integer = 0
+        Dim timer As Windows.Forms.Timer = Nothing
+        Run(Sub()
+                timer = New Windows.Forms.Timer With {.Interval = 300}
+                AddHandler timer.Tick, Sub()
+                                           Dim text As String = answers(Math.Min(answered, answers.Length - 1))
+                                           Dim labels = VisibleLabels(text)
+                                           Dim scene = CType(Field(Field(Town, "fScene"), "Disp"), PictureBox)
+                                           If labels.Count > 0 Then
+                                               answered += 1
+                                               Click(labels(0))
+                                           ElseIf scene.Visible Then
+                                               ' A scene is playing: a click shows its next line.
+                                               Invoke(scene, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+                                           End If
+                                       End Sub
+                timer.Start()
+                Try
+                    action()
+                Finally
+                    timer.Stop()
+                    timer.Dispose()
+                End Try
+            End Sub)
+        Return answered
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Form.Invoke(Sub() Form.Close())
+        Catch
+        End Try
+        uiThread.Join(30000)
+    End Sub
+End Class
+
+<CollectionDefinition("game")>
+Public Class GameCollection
+    Implements ICollectionFixture(Of GameFixture)
+End Class
