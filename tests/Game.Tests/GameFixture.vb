@@ -123,6 +123,14 @@ Public Class GameFixture
         Return answered
     End Function
 
+    ''' <summary>
+    ''' A new game as 始めから gives it (TownScreen.BeginSession): the prompt answered はい and the
+    ''' opening scene clicked through, back in the town.
+    ''' </summary>
+    Public Sub NewGame()
+        RunAnswering(Sub() Town.BeginSession(), "はい")
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             Form.Invoke(Sub() Form.Close())
