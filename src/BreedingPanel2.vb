@@ -52,7 +52,7 @@ Public Class BreedingPanel2
         With OkButton
             .Text = "相性評価"
 
-            .Size = New Size(100, 20)
+            .Size = New Size(100, 25) ' 25: Mono draws no line that does not fit whole (see TextOverlay)
             .Visible = True
             .Enabled = False
         End With

@@ -197,7 +197,7 @@ Partial Public Class CarriageDispatchPanel
         With OkButton
             .Text = "承認する"
 
-            .Size = New Size(150, 20)
+            .Size = New Size(150, 25) ' 25: Mono draws no line that does not fit whole (see TextOverlay)
             .Visible = True
             .Enabled = False
         End With

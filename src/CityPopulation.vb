@@ -420,11 +420,13 @@ Public Class CityPopulation
     End Function
     Public Function GetRecruitBlockReasons(ByVal job As LabelTables.Occupation) As String
         GetRecruitBlockReasons = ""
+        ' This build leaves these two reasons' wording empty; a blank line in its place keeps the
+        ' reason non-empty, so the refusal still holds (JoinWithNewLine drops an empty part).
         If [Shared].Player.HasSpareOrders() = False Then
-            GetRecruitBlockReasons = MiscTools.JoinWithNewLine(GetRecruitBlockReasons, "")
+            GetRecruitBlockReasons = MiscTools.JoinWithNewLine(GetRecruitBlockReasons, ControlChars.NewLine)
         End If
         If [Shared].Player.Funds < Me.GetRecruitCost(job) Then
-            GetRecruitBlockReasons = MiscTools.JoinWithNewLine(GetRecruitBlockReasons, "")
+            GetRecruitBlockReasons = MiscTools.JoinWithNewLine(GetRecruitBlockReasons, ControlChars.NewLine)
         End If
         If Me.GetRemainingRecruitTurns(job) > 0 Then
             GetRecruitBlockReasons = MiscTools.JoinWithNewLine(GetRecruitBlockReasons, [Shared].Catalog.GetOccupationLabel(job) + "は募集中です")
@@ -485,8 +487,9 @@ Public Class CityPopulation
     End Sub
     Public Function GetBonusBlockReasons(ByVal job As LabelTables.Occupation) As String
         GetBonusBlockReasons = ""
+        ' The wording is empty in this build; a blank line keeps the refusal (see GetRecruitBlockReasons).
         If [Shared].Player.HasSpareOrders() = False Then
-            GetBonusBlockReasons = MiscTools.JoinWithNewLine(GetBonusBlockReasons, "")
+            GetBonusBlockReasons = MiscTools.JoinWithNewLine(GetBonusBlockReasons, ControlChars.NewLine)
         End If
         If Me.CountCitizensOfType(job) = 0 Then
             GetBonusBlockReasons = MiscTools.JoinWithNewLine(GetBonusBlockReasons, [Shared].Catalog.GetOccupationLabel(job) + "はいません")

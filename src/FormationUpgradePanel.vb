@@ -59,11 +59,13 @@ Public Class FormationUpgradePanel
     End Sub
     Private Sub Me_OkClicked() Handles Me.OkClicked
         Dim errors As String = ""
+        ' The wording is empty in this build; a blank line in its place keeps the refusal
+        ' (JoinWithNewLine drops an empty part).
         If Not [Shared].Player.HasSpareOrders() Then
-            errors = MiscTools.JoinWithNewLine(errors, "")
+            errors = MiscTools.JoinWithNewLine(errors, ControlChars.NewLine)
         End If
         If [Shared].Player.Renown = 0 Then
-            errors = MiscTools.JoinWithNewLine(errors, "")
+            errors = MiscTools.JoinWithNewLine(errors, ControlChars.NewLine)
         End If
         If errors = "" Then
             Call [Shared].Player.AddTourists(1)

@@ -424,6 +424,129 @@ Public Class ColumnBuilder
     End Sub
     Public Sub New()
         columns = New Collection
+        AddNegotiationLayouts()
+        AddHorseLayouts()
+        AddTownCommandLayouts()
+        AddAreaLayouts()
+        AddSaveLoadLayouts()
+        AddInformationLayouts()
+    End Sub
+    ''' <summary>
+    ''' 情報(StatisticsPanel)の各タブの一覧(「情報」＋タブ名)。列は各タブの行を作る処理のフィールド順
+    ''' (GetAllRegionRows, BuildHorseMenu(AllAlive), GetContractList, GetProductDetails, GetRecipeList,
+    ''' GetProductList, GetOutputSummary, GetTaskList, BuildSkillMenu(1), BuildMemberReport, BuildCatalogMenu,
+    ''' BuildTreasureMenu, BuildFacilityReport, BuildIdleList, GetInventoryList, BuildUpkeepReport と
+    ''' AddUpkeepRows, GetAchievementRows)。
+    ''' </summary>
+    Private Sub AddInformationLayouts()
+        AddDataColumns("情報都市", "都市:90:N", "人口:50", "距離:40", "物価:40", "知名度:50", "必要毛色:70:N", "客層:40:N", "貴族:40", "商人:40", "職人:40",
+                       "農民:40", "旅客:40", "貨物:40", "今季交易:60", "総交易:60", "今季来訪:60", "総来訪:60", "ID:30")
+        AddDataColumns("情報馬車馬", "名前:80:N", "毛色:50:N", "性別:40:N", "SP:30", "ST:30", "力:30", "SP素質:50:N", "ST素質:50:N", "力素質:50:N", "成長:40:N",
+                       "成熟:60:N", "受胎:60:N", "状態:50:N", "世代:40", "引退:40", "ID:30")
+        AddDataColumns("情報交易", "種類:50:N", "都市:90:N", "回数:60:N", "条件:60:N", "馬車馬:80:N", "能力:260:N", "積荷:160:N", "ID:30")
+        AddDataColumns("情報商品", "No:40", "商品:110:N", "種類:60:N", "個数:40", "原料1:110:N", "原料2:110:N", "原料3:110:N", "原料4:110:N", "原料5:110:N", "ID:30")
+        AddDataColumns("情報レシピ", "品目:90:N", "施設:60:N", "客層:40:N", "収穫:40", "食料:40", "肥沃度:60:N", "降水量:60:N", "気温:60:N", "作付:40", "原価:40",
+                       "重量:40", "在庫仕様:60:N", "支持:80:N", "売却数:50", "ID:30")
+        AddDataColumns("情報生産物", "商品:110:N", "種類:60:N", "個数:40", "客層:40:N", "建物:90:N", "場所:120:N", "生産量:50", "総数:50", "ID:30")
+        AddDataColumns("情報改善生産", "品目:110:N", "改善数:50", "基本値:50", "原価:50", "客層:40:N", "重量:40", "ID:30")
+        AddDataColumns("情報長期契約", "商品:110:N", "生産地:120:N", "都市:90:N", "期間:40", "残り:40", "総数:50", "毎ターン:60", "ID:30")
+        AddDataColumns("情報陣形", "陣形:90:N", "隊員数:50", "雇用費:60", "Lv:30", "行動:60", "戦闘:60", "食料:60", "探索:60", "隠密:60", "補給:40",
+                       "特技枠:50", "スキルコスト:80", "条件:100:N", "ランク:40", "ID:30")
+        AddDataColumns("情報迷宮", "迷宮:110:N", "エリア:90:N", "探索度:50", "踏破:40", "発見:40", "財宝:110:N", "保留:40", "強さ:40", "ターン:40", "ID:30")
+        AddDataColumns("情報モンスター", "名前:90:N", "種族:60:N", "撃破数:50", "体力:40", "攻撃:40", "防御:40", "素早さ:50", "命中:40", "ID:30")
+        AddDataColumns("情報財宝", "財宝:110:N", "迷宮:110:N", "コンボ:130:N", "効果:110:N", "ID:30")
+        AddDataColumns("情報建物", "建物:80:N", "Lv:30", "分野:50:N", "維持費:50", "資源:50", "工期:40", "制限:60:N", "建材1:110:N", "建材2:110:N", "建材3:110:N",
+                       "集客:40", "定員:40", "ID:30")
+        AddDataColumns("情報建物売上", "建物:90:N", "Lv:30", "場所:120:N", "売上:60", "ID:30")
+        AddDataColumns("情報商品売上", "商品:110:N", "種類:60:N", "在庫:50", "原価:50", "客層:40:N", "重量:40", "在庫仕様:60:N", "開発:40:N", "物価:40", "売却数:50", "ID:30")
+        AddDataColumns("情報維持費", "名前:110:N", "Lv:30", "場所:120:N", "維持費:50")
+        AddDataColumns("情報シナリオ", "番号:40", "シナリオ:200:N", "条件:300:N", "ID:30")
+    End Sub
+    ''' <summary>
+    ''' セーブ・ロード(SaveLoadScreen)の一覧。列は GetSaveFile の行のフィールド順(選択、番号、
+    ''' 見出しの日付・人口・貴族・商人・職人・農民・資金・研究・食料・資材・プレイ時間・保存日時)。
+    ''' </summary>
+    Private Sub AddSaveLoadLayouts()
+        AddDataColumns("ゲームデータ", "選択:30", "番号:40", "日付:110:N", "人口:50", "貴族:40", "商人:40", "職人:40", "農民:40", "資金:70", "研究:40",
+                       "食料:50", "資材:50", "プレイ時間:100:N", "保存日時:170:N")
+    End Sub
+    ''' <summary>
+    ''' エリア画面のタイル行動が開く一覧。列は各一覧の行を作る処理のフィールド順(GetProductOptions,
+    ''' GetPlotDetails, GetCannonOptions, ContractPanel.ShowContracts, BuildSkillListMenu, MapScreen.SelectCapturePolicy)。
+    ''' </summary>
+    Private Sub AddAreaLayouts()
+        AddDataColumns("改善建設リスト", "選択:30", "改善:90:N", "資源:50", "工期:40", "人手:40", "維持費:50", "ID:30")
+        AddDataColumns("改善生産物リスト", "選択:30", "商品:110:N", "原価:50", "客層:40:N", "重量:40", "在庫仕様:60:N", "収穫:40", "食料:40",
+                       "肥沃度:50:N", "降水量:50:N", "気温:50:N", "輸送費:50", "支持:90:N", "生産数:50", "在庫:50", "ID:30")
+        AddDataColumns("大砲装備リスト", "選択:30", "大砲:110:N", "威力:40", "射程:40", "弾:40", "所持数:50", "ID:30")
+        AddDataColumns("契約リスト", "選択:30", "番号:40", "都市:90:N", "評価:40", "期間:40", "報酬:60", "1ターン:60", "契約数:50", "ID:30")
+        AddDataColumns("ユニットスキル", "選択:30", "番号:40", "スキル:110:N", "コスト:50", "回数:40", "ID:30")
+        AddDataColumns("馬車馬方針", "選択:30", "方針:150:N", "ID:30")
+    End Sub
+    ''' <summary>
+    ''' 町のコマンド(建設・商品設定・地区・工房・加工場・条例)が開く一覧。列は各一覧の行を作る処理の
+    ''' フィールド順(BuildReportList, BuildTechList, BuildImprovementList, BuildPolicyList,
+    ''' GetPurchaseList/GetCraftableItems, BuildItemList(商店), GetAvailableDecrees)。
+    ''' </summary>
+    Private Sub AddTownCommandLayouts()
+        AddDataColumns("建物建設リスト", "選択:30", "建物:90:N", "分野:50:N", "維持費:50", "資源:50", "工期:40", "建材1:110:N", "建材2:110:N", "建材3:110:N",
+                       "集客:40", "定員:40", "制限:60:N", "ID:30")
+        AddDataColumns("地区リスト", "選択:30", "地区:90:N", "状態:40:N", "区画:90:N", "消費アイテム:110:N", "ID:30")
+        AddDataColumns("区画リスト", "選択:30", "区画:90:N", "資源:50", "工期:40", "整理元:90:N", "ID:30")
+        AddDataColumns("特区リスト", "選択:30", "特区:90:N", "効果:300:N", "数:40", "ID:30")
+        AddDataColumns("生産物リスト", "選択:30", "商品:110:N", "種類:60:N", "在庫仕様:60:N", "客層:40:N", "重量:40", "在庫:50", "生産量:50", "原価:50",
+                       "個数:40", "原料費:50", "利益:50", "売却数:50", "期間:40", "予約:40", "必要数:50", "依頼:40", "ID:30")
+        AddDataColumns("商店リスト", "選択:30", "商品:110:N", "種類:60:N", "コスト:40", "値段:50", "仕入値:50", "利益:50", "客層:40:N", "在庫仕様:60:N",
+                       "宣伝:40", "売却数:50", "ID:30")
+        AddDataColumns("条例リスト", "選択:30", "条例:110:N", "効果:400:N", "費用:50", "ID:30")
+    End Sub
+    ''' <summary>
+    ''' 馬車馬コマンド(CommandPanel)が開く一覧。列は各一覧の行を作る処理のフィールド順
+    ''' (BuildHorseMenu(AllHorses/Available), ListHorsesBySex(0/1), ListMateCandidates, GetRegionRows,
+    ''' GetStockOffers, GetCollectibles, GetContractSummaries, GetReminderReport, GetStockReport, BuildShopList)。
+    ''' </summary>
+    Private Sub AddHorseLayouts()
+        AddDataColumns("馬車馬リスト", "選択:30", "名前:80:N", "毛色:50:N", "性別:40:N", "SP:30", "ST:30", "力:30", "SP素質:50:N", "ST素質:50:N", "力素質:50:N",
+                       "成長:40:N", "成熟:60:N", "受胎:60:N", "世代:40", "引退:40", "ID:30")
+        AddDataColumns("交配リスト", "選択:30", "名前:80:N", "毛色:50:N", "SP:30", "ST:30", "力:30", "SP素質:50:N", "ST素質:50:N", "力素質:50:N", "引退:40", "ID:30")
+        AddDataColumns("交配リスト2", "選択:30", "名前:80:N", "毛色:50:N", "SP:30", "ST:30", "力:30", "SP素質:50:N", "ST素質:50:N", "力素質:50:N", "世代:40", "引退:40", "ID:30")
+        AddDataColumns("交配リスト3", "選択:30", "名前:80:N", "毛色:50:N", "SP:30", "ST:30", "力:30", "SP素質:50:N", "ST素質:50:N", "力素質:50:N", "世代:40", "引退:40",
+                       "相性:40", "ID:30")
+        AddDataColumns("都市リスト", "選択:30", "都市:90:N", "人口:50", "距離:40", "物価:40", "知名度:50", "必要毛色:70:N", "客層:40:N", "貴族:40", "商人:40",
+                       "職人:40", "農民:40", "旅客:40", "貨物:40", "今季交易:60", "総交易:60", "今季来訪:60", "総来訪:60", "ID:30")
+        AddDataColumns("商品リスト", "選択:30", "商品:110:N", "種類:60:N", "客層:40:N", "販売数:50", "在庫仕様:60:N", "重量:40", "原価:50", "在庫:50",
+                       "消費:40", "不足:40", "生産:40", "総生産:50", "想定:40", "ID:30")
+        AddDataColumns("客車リスト", "選択:30", "客車:110:N", "在庫:50", "席:40", "重量:40", "ID:30")
+        AddDataColumns("中止リスト", "選択:30", "都市:90:N", "回数:60:N", "種類:50:N", "条件:60:N", "馬車馬:80:N", "能力:260:N", "積荷:160:N", "ID:30")
+        AddDataColumns("商品確保リスト", "選択:30", "商品:110:N", "数量:50", "在庫:50", "登録:70:N", "建材:160:N", "ID:30")
+        AddDataColumns("商品確保登録リスト", "選択:30", "商品:110:N", "原価:50", "種類:60:N", "重量:40", "客層:40:N", "販売数:50", "在庫仕様:60:N", "開発:40:N",
+                       "在庫:50", "ID:30")
+        AddDataColumns("商品確保建物リスト", "選択:30", "建物:80:N", "Lv:30", "分野:50:N", "維持費:50", "資源:50", "工期:40", "建材1:110:N", "建材2:110:N",
+                       "建材3:110:N", "集客:40", "定員:40", "制限:60:N", "ID:30")
+    End Sub
+    ''' <summary>
+    ''' 交渉(CommandMenuPanel)が開く一覧。列は各一覧の行を作る処理のフィールド順に並ぶ
+    ''' (GetCityRows, GetStockList, GetQuestList, BuildSkillMenu(0), BuildFormationMenu)。
+    ''' 先頭の「選択」はチェック状態("0"/"1")の列。
+    ''' </summary>
+    Private Sub AddNegotiationLayouts()
+        AddDataColumns("宣伝リスト", "選択:30", "都市:90:N", "人口:50", "宣伝費用:70", "距離:40", "物価:40", "知名度:50", "必要毛色:70:N", "客層:40:N",
+                       "貴族:40", "商人:40", "職人:40", "農民:40", "旅客:40", "貨物:40", "今季交易:70", "総交易:60", "今季来訪:70", "総来訪:60", "ID:30")
+        AddDataColumns("在庫リスト", "商品:110:N", "値段:50", "種類:60:N", "重量:40", "客層:40:N", "販売数:50", "在庫仕様:60:N", "開発:40:N", "在庫:50",
+                       "-10:45", "-1:40", "+1:40", "+10:45", "処分数:50", "ID:30")
+        AddDataColumns("納品依頼リスト", "選択:30", "商品:110:N", "必要数:50", "所持数:50", "期限:50", "報酬:70", "王国P:50", "ID:30")
+        AddDataColumns("出陣陣形リスト", "選択:30", "陣形:90:N", "隊員数:50", "雇用費:60", "Lv:30", "行動:60", "戦闘:60", "食料:60", "探索:60", "隠密:60",
+                       "補給:40", "特技枠:50", "スキルコスト:80", "条件:100:N", "ID:30")
+        AddDataColumns("ユニット性能", "選択:30", "能力:90:N", "ID:30")
+    End Sub
+    ' 各指定は "名前:幅" (数値は右寄せ)、"名前:幅:N" は左寄せ
+    Private Sub AddDataColumns(ByVal key As String, ByVal ParamArray specs() As String)
+        SetKey(key)
+        For Each spec As String In specs
+            Dim parts() As String = spec.Split(":"c)
+            AddDataColumn(parts(0), CInt(parts(1)), If(parts.Length > 2, StringAlignment.Near, StringAlignment.Far))
+        Next
+        SetKey("")
     End Sub
     Public Sub SetKey(ByVal key As String)
         currentKey = key

@@ -10,7 +10,7 @@ Public Class GridBox
     Public Event FeedbackRequested As FeedbackHandler
     Private WithEvents ScrollBar As PictureBox 'スクロールバー
     Private Items As Collection                         'Item("header" & n)でカラム定義を取得する
-    Private headers As ArrayList                        '行データ格納用
+    Private headers As New ArrayList                    '行データ格納用(表示前は空: LastRowIndex は -1)
     Private Com As SortableColumns = New SortableColumns    'ソート設定
     Private bDrag As Boolean = False                    '描画を止めているかどうか
     Private scrollbarColor As Color = Color.White       'スクロールバー枠の色

@@ -69,7 +69,7 @@ Public Class HorseCartReturnPicker
         'ここからコマンドボタン設定
         With OkButton
             .Text = "迷宮に戻す"
-            .Size = New Size(150, 20)
+            .Size = New Size(150, 25) ' 25: Mono draws no line that does not fit whole (see TextOverlay)
             .Visible = True
             .Enabled = False
         End With

@@ -207,8 +207,10 @@ Partial Public Class HorseRanch
     Public Sub StartNewGame()
         Call Reset()
 
-        ' The first horse is male (sex 1) and mature (allMin 1).
+        ' The first horses are a mature (allMin 1) stallion (sex 1) and mare (sex 2), so
+        ' breeding can be tried from the start.
         Call AddHorseFromMaze(9, 1, 1)
+        Call AddHorseFromMaze(9, 2, 1)
     End Sub
 
     ''' <summary>

@@ -95,7 +95,8 @@ Public Class HorseRenamePanel : Inherits ListPanelBase
     Private Sub txtName_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtName.TextChanged
         '-------------------------------------------------
         OkButton.Enabled = False
-        If MiscTools.AreDisjoint(txtName.Text, [Shared].Separators) AndAlso txtName.Text.Count <= 10 AndAlso yunname > 0 Then OkButton.Enabled = True
+        ' An emptied box (typed, then erased) is refused as on opening.
+        If MiscTools.AreDisjoint(txtName.Text, [Shared].Separators) AndAlso txtName.Text <> "" AndAlso txtName.Text.Count <= 10 AndAlso yunname > 0 Then OkButton.Enabled = True
     End Sub
 #End Region
 

@@ -234,6 +234,7 @@ Public Class InputDialog
         ' flag, so whatever window lies under the pointer receives a real click.
         mouse_event(CInt(MOUSEEVENTF_LEFTDOWN), 0, 0, 0, 0)
         mouse_event(CInt(MOUSEEVENTF_LEFTUP), 0, 0, 0, 0)
+        MiscTools.ReleaseMouseCapture([Shared].MainForm)
         Select Case state
             Case InteractionState.Idle,
                     InteractionState.ListShown

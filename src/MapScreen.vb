@@ -576,6 +576,8 @@ Public Class MapScreen
             moveIcons(sb) = New PictureBox
             With moveIcons(sb)
                 .Image = btm1(sb)
+                ' Mono hit-tests the whole box, not the Region: keep the box to the 30 px icon.
+                .Size = New Size(30, 30)
                 .Visible = False
             End With
             Dim path As New Drawing2D.GraphicsPath
@@ -597,6 +599,8 @@ Public Class MapScreen
             actionIcons(sb) = New PictureBox
             With actionIcons(sb)
                 .Image = btm2(sb)
+                ' Mono hit-tests the whole box, not the Region: keep the box to the 30 px icon.
+                .Size = New Size(30, 30)
                 .Visible = False
             End With
             Dim path As New Drawing2D.GraphicsPath
@@ -1173,7 +1177,7 @@ Public Class MapScreen
                 ' defers to the dungeon's own policy from GetMemberKind.
                 Select Case CInt([Shared].Config("catch"))
                     Case 0
-                        'なし
+                        [Shared].Turns.AddHorseFromMaze(kainou.Field6)
                     Case 1
                         If [Shared].Turns.IsFull() = True Then
                             '満員なので、逃がす
@@ -1181,7 +1185,7 @@ Public Class MapScreen
                             [Shared].Turns.AddHorseFromMaze(kainou.Field6)
                         End If
                     Case 2
-                        [Shared].Turns.AddHorseFromMaze(kainou.Field6)
+                        'なし
                     Case 3
                         Select Case [Shared].Military.GetMemberKind(rrr)
                             Case LabelTables.CapturePolicy.CaptureWhenFree

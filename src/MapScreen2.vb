@@ -629,13 +629,13 @@ Public Class MapScreen2
 	''' Field6=馬車馬を見つけた迷宮の番号(HorseRanch.AddHorseFromMaze へ)、Field7=戦闘後に得た食料</returns>
 	''' <remarks>
 	''' 元の数値が分からないので、次のように簡単に決めた。
-	''' ・一歩は TIME_RESEARCH_1、戦闘はさらに TIME_ATTACK、足止めの罠はさらに TIME_RESEARCH_1 を使う。
+	''' ・残り時間(CalcPersonCapacity、探索6の部隊で2)は歩数で、一歩に1、戦闘と足止めの罠はさらに1を使う。
 	''' 　一歩ごとに食料を1食べる。
 	''' ・遭遇は一歩ごとに rate%。不意打ちされなければ(isAmbushed)先に気づいたので、
 	''' 　(50 + 遭遇ダウン×10)% でやり過ごす(隠密)。やり過ごせなければ戦闘。
 	''' ・迷宮では遭遇しなかった一歩の4回に1回、罠のある所に出る(isTrapped)。罠発見×10% で見破る。
 	''' 　警報・召喚の罠は戦闘になる。
-	''' ・野外の発見(isFound)は探索度+2(森では森林専門を足す)と、半々で食料(1+食料アップ)か資源(1+資源アップ)。
+	''' ・野外の発見(isFound)は探索度+10(森では森林専門を足す。40で隣のタイルが開く)と、半々で食料(1+食料アップ)か資源(1+資源アップ)。
 	''' ・迷宮は一歩ごとに探索度+(2+迷宮探索アップ)。(5+馬車馬発見)% で馬車馬を見つける(部分30にその迷宮の行がある時だけ)。
 	''' 　迷宮の探索度は生きて帰れば TryGainMemberExp で迷宮に加える(100で階層が進み、財宝の見込み)。
 	''' ・戦闘に勝つと、解体(FoodGain)×10% で倒した数の食料、剥ぎ取り(Scavenge)×10% で倒した数の資源。
@@ -654,6 +654,8 @@ Public Class MapScreen2
 
 		cLog.Clear()
 		cAMT.Clear()
+		' Mono: the pressed action icon would keep every click of the run and its result panel.
+		MiscTools.ReleaseMouseCapture([Shared].MainForm)
 
 		Dim unitID As Integer = cSetting.Channel0
 		Dim startHP As Integer = 0
@@ -691,7 +693,7 @@ Public Class MapScreen2
 			Disp.Refresh()
 
 			Do While cSetting.Channel12 > 0 AndAlso isAnyAlive()
-				Dim spend As Integer = TIME_RESEARCH_1
+				Dim spend As Integer = 1
 
 				ret.IncreaseField3(1)
 
@@ -702,7 +704,7 @@ Public Class MapScreen2
 						Call [Shared].Military.AddParameter(LabelTables.StatKey.Stealth, 1)
 					Else
 						If doBattle(g, ret, kills) Then battles += 1
-						spend += TIME_ATTACK
+						spend += 1
 					End If
 
 				ElseIf eMode = EncounterMode.Dungeon AndAlso MiscTools.NextRandom(1, 4) = 1 AndAlso isTrapped() Then
@@ -721,10 +723,10 @@ Public Class MapScreen2
 								Case LabelTables.TrapKind.AlarmSwitch, LabelTables.TrapKind.Summon
 									Call addFinding([Shared].Catalog.GetTrapKindLabel(kind) & "の罠でモンスターが現れた")
 									If doBattle(g, ret, kills) Then battles += 1
-									spend += TIME_ATTACK
+									spend += 1
 								Case LabelTables.TrapKind.BearTrap, LabelTables.TrapKind.Confusion, LabelTables.TrapKind.SleepGas, LabelTables.TrapKind.Curse
 									Call addFinding([Shared].Catalog.GetTrapKindLabel(kind) & "の罠で足止めされた")
-									spend += TIME_RESEARCH_1
+									spend += 1
 								Case Else
 									Call addFinding([Shared].Catalog.GetTrapKindLabel(kind) & "の罠を踏んだ")
 							End Select
@@ -733,7 +735,7 @@ Public Class MapScreen2
 
 				ElseIf eMode = EncounterMode.Field AndAlso isFound() Then
 					'発見
-					Dim amount As Integer = 2
+					Dim amount As Integer = 10
 					If lArea = "森" Then
 						amount += [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.ForestSpecialist)
 					End If

@@ -445,6 +445,17 @@ Friend Module MiscTools
     End Function
 
     ''' <summary>
+    ''' Mono: a control pressed to open a blocking wait keeps the mouse capture through it, so every
+    ''' later click goes back to that control (Windows ends it with the click mouse_event injects).
+    ''' </summary>
+    Public Sub ReleaseMouseCapture(ByVal root As Control)
+        For Each c As Control In root.Controls
+            If c.Capture Then c.Capture = False
+            ReleaseMouseCapture(c)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' 2つの文字列を改行付きで結合する。1つのみならその値を返却する
     ''' </summary>
     Public Function JoinWithNewLine(ByVal str1 As String, ByVal str2 As String) As String
@@ -1310,9 +1321,13 @@ Friend Module MiscTools
     ''' </summary>
     Public Function BitmapFromBytes(ByRef data() As Byte) As Bitmap
         Dim mstream As New System.IO.MemoryStream(data)
-        ' The stream stays open: a Bitmap reads its stream for as long as it lives, and one whose
-        ' stream was closed draws nothing under Mono.
-        BitmapFromBytes = New Bitmap(mstream)
+        ' Mono: a 24-bit picture (a PNG without alpha) draws nothing onto a window, so a 32-bit
+        ' copy is returned; the copy no longer reads the stream.
+        Using decoded As New Bitmap(mstream)
+            BitmapFromBytes = New Bitmap(decoded)
+        End Using
+        mstream.Close()
+        mstream.Dispose()
     End Function
 
     Public Function MeasureTextWidth(ByRef g As Graphics, ByRef F As Font, ByVal str As String) As Single

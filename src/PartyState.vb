@@ -722,7 +722,7 @@ Public Class PartyState
     End Sub
 
     ''' <summary>
-    ''' Post-battle reset. Every unit goes back to state 1 with Channel10Enabled cleared, and
+    ''' Turn-start reset, run after ApplyTurnEnd. Every unit goes back to state 1 with Channel10Enabled cleared, and
     ''' Channel4 is refilled to Channel8, or to half of it by integer division while the unit
     ''' has a food shortfall. Only units without a shortfall add one experience to their
     ''' person's line.

@@ -37,7 +37,7 @@ Public Class ReserveListPanel2
 
         If Me.typ1 = ReserveListPanel2.ReserveMode.Building Then
 
-            lst1 = [Shared].Population.BuildIdleList()
+            lst1 = [Shared].Population.BuildShopList()
             _listTitle = "商品確保建物リスト"
             _clickAdvances = True
 

@@ -547,24 +547,36 @@ Public Class ResourcePanel
 
     ''' <summary>
     ''' 1ターン進めて報告書を出す。各部のターン処理が messages に書いた行(キー、数、文、…、色)を
-    ''' そのまま報告書データにする。順番：農地と建設・生産(村)、監獄、工房と売却・契約、馬車馬、
+    ''' そのまま報告書データにする。順番：農地と建設・生産(村)、街の造成・建設の残りターン、監獄、工房と売却・契約、馬車馬、
     ''' ユニット、住民の流出入、食料の消費、維持費の支払い、最後に暦を進める(余剰の売却と記録の
-    ''' 更新もここ)。払った後に資金が負なら破産の報告になる。
+    ''' 更新もここ)。維持費を払えなければ破産の報告になる。
     ''' </summary>
     Public Sub BeginNextTurn()
         Dim messages As New Collection
         [Shared].Kingdom.ProcessTurn(messages)
+        [Shared].Population.AdvanceConstruction(messages)
         [Shared].Population.ApplyPrisonBonus(messages)
+        ' The workshop's cost counter holds this turn's costs (ProcessEndOfDay adds the shops'
+        ' restocking), which PayMaintenance pays below; without clearing it each turn's costs
+        ' would be paid again in every later turn.
+        [Shared].Stats.Funds = 0
         [Shared].Stats.ProcessEndOfDay(messages)
+        [Shared].Stats.ProduceTurn(messages)
         [Shared].Turns.AdvanceTurn(messages)
         [Shared].Military.ApplyTurnEnd(messages)
+        ' Units start the new turn unacted with their action points refilled (after ApplyTurnEnd,
+        ' whose recovery reads the points left over).
+        [Shared].Military.RecoverAfterBattle(messages)
         [Shared].Satisfaction.ProcessTurnChanges(messages)
         [Shared].Player.ConsumeFood(messages)
+        ' Funds never go below 0 (their counter stops there), so the bankruptcy is the upkeep
+        ' that cannot be paid, taken before paying as the status bar's red funds show it.
+        Dim canPay As Boolean = [Shared].Player.CanAffordUpkeep()
         [Shared].Player.PayMaintenance(messages)
         [Shared].Player.AdvanceTurn(messages)
 
         Me.報告書データ = messages
-        Me.前回の項目 = [Shared].Player.Funds >= 0
+        Me.前回の項目 = canPay
         _regions.Clear()
         _hoverKey = ""
         _tooltip.Visible = False

@@ -102,6 +102,8 @@ Public Class ScenarioScreen
     ''' <remarks></remarks>
     Public Sub Play(ByVal SceneID As Integer)
         RaiseEvent SceneStarting()
+        ' Mono: the control that was pressed to start the scene would keep every click of the wait below.
+        MiscTools.ReleaseMouseCapture([Shared].MainForm)
 
         ' Reset here so that a Cancel from an earlier scene does not end this one at once.
         SkipFlg = False

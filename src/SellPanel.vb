@@ -87,7 +87,7 @@ Public Class SellPanel
         ' 確定ボタン
         With OkButton
             .Text = "選択する"
-            .Size = New Size(150, 20)
+            .Size = New Size(150, 25) ' 25: Mono draws no line that does not fit whole (see TextOverlay)
             .Visible = True
             .Enabled = False
         End With

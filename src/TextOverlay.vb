@@ -55,7 +55,8 @@ Public Class TextOverlay : Inherits PictureBox
 		BackButton = New HoverLabel
 		With BackButton
 			.Location = New Point(20, mSHig - 30)
-            .Size = New Size(60, 20)
+            ' Mono draws no line that does not fit whole; 20 px is under a 14 pt line, so 25.
+            .Size = New Size(60, 25)
             .Font = UiFonts.UiFont14
 			.TextAlign = ContentAlignment.TopLeft
 			.BackColor = Color.Transparent
@@ -68,7 +69,7 @@ Public Class TextOverlay : Inherits PictureBox
         OkButton = New HoverLabel
         With OkButton
             .Location = New Point(mSWid - 100, mSHig - 30)
-            .Size = New Size(80, 20)
+            .Size = New Size(80, 25) ' 25: see BackButton
             .Font = UiFonts.UiFont14
             .TextAlign = ContentAlignment.TopLeft
             .BackColor = Color.Transparent

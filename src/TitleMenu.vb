@@ -59,6 +59,8 @@ Public Class TitleMenu
             form.Controls.Add(Me)
 
             'フォント設定
+            ' Mono: a label shorter than its font's line (the stand-in fonts' lines are taller)
+            ' draws no text, so the labels below are 33 (16pt) and 28 (14pt) px high.
             Dim default_font As New Font("MS UI Gothic", 16, FontStyle.Bold)
 
             '各メニュー
@@ -67,7 +69,7 @@ Public Class TitleMenu
                 ' The label is centred horizontally with integer division. For an 800x600 picture
                 ' it sits at (325, 420).
                 .Location = New Point(((bmp.Width - 150) \ 2), (bmp.Height - 180))
-                .Size = New Size(150, 25)
+                .Size = New Size(150, 33)
                 .Font = default_font
                 .TextAlign = ContentAlignment.TopLeft
                 .BackColor = Color.Transparent
@@ -81,7 +83,7 @@ Public Class TitleMenu
             lblContinue = New Label
             With lblContinue
                 .Location = New Point(lblStart.Left, bmp.Height - 140)
-                .Size = New Size(150, 25)
+                .Size = New Size(150, 33)
                 .Font = default_font
                 .TextAlign = ContentAlignment.TopLeft
                 .BackColor = Color.Transparent
@@ -95,7 +97,7 @@ Public Class TitleMenu
             lblProgress = New Label
             With lblProgress
                 .Location = New Point(bmp.Width - 256, bmp.Height - 90)
-                .Size = New Size(256, 25)
+                .Size = New Size(256, 33)
                 .Font = default_font
                 .TextAlign = ContentAlignment.TopCenter
                 .BackColor = Color.Transparent
@@ -109,7 +111,7 @@ Public Class TitleMenu
             Me.lblStatus = New Label
             With lblStatus
                 .Location = New Point(bmp.Width - 220, bmp.Height - 50)
-                .Size = New Size(220, 25)
+                .Size = New Size(220, 33)
                 .Font = default_font
                 .TextAlign = ContentAlignment.TopCenter
                 .BackColor = Color.Transparent
@@ -125,7 +127,7 @@ Public Class TitleMenu
                 ' Sits 20 px left of the start entry, one row below the continue entry (Height-140
                 ' vs Height-100).
                 .Location = New Point(lblStart.Left - 20, bmp.Height - 100)
-                .Size = New Size(150, 25)
+                .Size = New Size(150, 33)
                 .Font = default_font
                 .TextAlign = ContentAlignment.TopLeft
                 .BackColor = Color.Transparent
@@ -171,7 +173,7 @@ Public Class TitleMenu
             lblBgmValue = New Label
             With lblBgmValue
                 .Location = New Point(300, bmp.Height - 100)
-                .Size = New Size(50, 20)
+                .Size = New Size(50, 28)
                 .Font = UiFonts.UiFont14
                 .TextAlign = ContentAlignment.TopCenter
                 .BackColor = Color.Transparent
@@ -184,7 +186,7 @@ Public Class TitleMenu
             lblSeValue = New Label
             With lblSeValue
                 .Location = New Point(300, bmp.Height - 50)
-                .Size = New Size(50, 20)
+                .Size = New Size(50, 28)
                 .Font = UiFonts.UiFont14
                 .TextAlign = ContentAlignment.TopCenter
                 .BackColor = Color.Transparent

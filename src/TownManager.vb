@@ -126,6 +126,22 @@ Public Class TownManager
 
         Points = ComputeTownRating()
     End Sub
+    '造成(Slot10)と建設・改修(Slot9)の残りターンを1つ進める。造成が先で、終わった区画から建てられる
+    Public Sub AdvanceConstruction(ByRef messages As Collection)
+        Dim developed As Integer = 0
+        Dim built As Integer = 0
+        For Each building As SkillBlock In buildings
+            If building.Slot10 > 0 Then
+                building.DecrementSlot10(1)
+                If building.Slot10 = 0 Then developed += 1
+            ElseIf building.Slot9 > 0 Then
+                building.DecrementSlot9(1)
+                If building.Slot9 = 0 Then built += 1
+            End If
+        Next
+        [Shared].AddTextEntry(messages, "developing", developed, developed & "カ所の造成が完了しました", False, 0, "ffff00")
+        [Shared].AddTextEntry(messages, "structurebuild", built, built & "件の建設・改修が完了しました", False, 0, "ffff00")
+    End Sub
     Public Function TotalBuildingValue() As Integer
         Dim total As Integer = 0
 

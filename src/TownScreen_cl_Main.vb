@@ -74,7 +74,10 @@ Partial Public Class TownScreen
                             ExecuteCommand(LabelTables.MenuCommand.Settings)
                     End Select
                 End If
-            Case LabelTables.MapScale.Area, LabelTables.MapScale.Scene
+            Case LabelTables.MapScale.Area
+                ' The form gets the keys (the area screen's PictureBox takes no focus): hand them on.
+                fArea.HandleKey(e)
+            Case LabelTables.MapScale.Scene
         End Select
     End Sub
 End Class

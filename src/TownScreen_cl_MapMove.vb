@@ -17,10 +17,14 @@ Partial Public Class TownScreen
         End If
     End Sub
     ''' <summary>
-    ''' PictureBoxのマウスアップ：MouseDown で始めたマップのドラッグを終える
+    ''' PictureBoxのマウスアップ：MouseDown で始めたマップのドラッグを終え、ドラッグ中は描かない
+    ''' ステータスバーを描き直す
     ''' </summary>
     Private Sub Disp_MouseUp(sender As Object, e As MouseEventArgs)
-        If e.Button = MouseButtons.Left Then MapMove = False
+        If e.Button = MouseButtons.Left AndAlso MapMove Then
+            MapMove = False
+            MapPaint()
+        End If
     End Sub
     '全画面マウス移動処理
     Private Sub Disp_MouseMove(sender As Object, e As MouseEventArgs) Handles Disp.MouseMove

@@ -40,22 +40,31 @@ Public Class TradeSellPanel
     Private Sub DrawSelectionInfo()
         Using g = Me.CreateOverlayGraphics(True, 50)
             Dim SP1 = 0
+            Dim ST1 = 0
             If _cityId = 0 Then
                 MiscTools.DrawTextWithOutline(g, "都市を選択してください", UiFonts.UiFont12, 0, 20, lCity.Top + 30, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
             Else
                 Dim e = [Shared].Events.FindEvent(_cityId)
                 SP1 = e.Value3
+                ST1 = e.Value5
                 MiscTools.DrawTextWithOutline(g, e.Label & "　距離" & e.Value3, UiFonts.UiFont12, 0, 20, lCity.Top + 30, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
             End If
             Dim horseSP = 0
+            Dim horseKG = 0
             If _horseId = 0 Then
                 MiscTools.DrawTextWithOutline(g, "馬車馬を選択してください", UiFonts.UiFont12, 0, 20, lHorse.Top + 30, 200, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
             Else
                 Dim u = [Shared].Turns.FindHorse(_horseId)
                 horseSP = u.SecondaryLevel
+                horseKG = u.Level8
                 MiscTools.DrawTextWithOutline(g, [Shared].Turns.GetHorseName(_horseId) & "　SP " & u.SecondaryLevel & " 積載 " & CarryLimit(), UiFonts.UiFont12, 0, 20, lHorse.Top + 30, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                Dim F1 = 50
                 If horseSP < SP1 Then
-                    MiscTools.DrawTextWithOutline(g, "馬車馬のSPでは目的地まで行けません", UiFonts.UiFont12, 0, 20, lHorse.Top + 50, 400, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                    MiscTools.DrawTextWithOutline(g, "馬車馬のSPでは目的地まで行けません", UiFonts.UiFont12, 0, 20, lHorse.Top + F1, 400, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+                    F1 += 20
+                End If
+                If ST1 > horseKG Then
+                    MiscTools.DrawTextWithOutline(g, "馬車馬の毛色では目的地に入れません", UiFonts.UiFont12, 0, 20, lHorse.Top + F1, 400, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                 End If
             End If
             Dim y = lSell.Top + 30
@@ -63,7 +72,12 @@ Public Class TradeSellPanel
                 MiscTools.DrawTextWithOutline(g, [Shared].Stats.GetItemName(t.Tally3) & " " & t.Tally4 & "個 " & t.Tally5 & "%", UiFonts.UiFont12, 0, 20, y, 300, 20, Color.White, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
                 y += 20
             Next
-            OkButton.Enabled = _cityId > 0 AndAlso _horseId > 0 AndAlso _goods.Count > 0 AndAlso SP1 <= horseSP
+            ' The goods must fit the horse's load (ScaleByTen(力) * ST), as the freight code reckons it.
+            Dim fits As Boolean = LoadedWeight() <= CarryLimit()
+            If _goods.Count > 0 AndAlso Not fits Then
+                MiscTools.DrawTextWithOutline(g, "商品が重すぎます", UiFonts.UiFont12, 0, 20, y, 400, 20, Color.Red, Color.Aqua, StringAlignment.Near, StringAlignment.Near)
+            End If
+            OkButton.Enabled = _cityId > 0 AndAlso _horseId > 0 AndAlso _goods.Count > 0 AndAlso SP1 <= horseSP AndAlso ST1 <= horseKG AndAlso fits
         End Using
         MyBase.Refresh()
     End Sub
@@ -88,7 +102,7 @@ Public Class TradeSellPanel
         MyBase.New(e, "", "")
         With OkButton
             .Text = "承認する"
-            .Size = New Size(150, 20)
+            .Size = New Size(150, 25) ' 25: Mono draws no line that does not fit whole (see TextOverlay)
             .Visible = True
             .Enabled = False
         End With
@@ -143,7 +157,8 @@ Public Class TradeSellPanel
             dist = c.Value3
             coat = c.Value5
         End If
-        fHorse.LoadHorses(_horseId, LoadedWeight(), coat, dist, 2, HorseRanch.HorseFilter.Available)
+        ' Mode 2 filters on SP (distance), coat and 力; the load is checked against the carry limit instead.
+        fHorse.LoadHorses(_horseId, 0, coat, dist, 2, HorseRanch.HorseFilter.Available)
     End Sub
 
     Private Sub fHorse_HorseChosen(G As Integer) Handles fHorse.HorseChosen

@@ -1876,9 +1876,9 @@ next1:
                 Select Case CType(.Stat05, MapSpotType)
                     '畑、牧場、果樹園
                     Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Orchard
-                        If (.Stat23 > 0) Then
-                            hlk = True
-                        End If
+                        ' A new farm has no crop yet (J finds it; the production panel takes Stat23 = 0):
+                        ' choosing one here is the only way it starts to produce.
+                        hlk = True
                     Case MapSpotType.Mine, MapSpotType.GatheringHut, MapSpotType.Lumberyard
                         hlk = True
                 End Select

@@ -1648,6 +1648,46 @@ Partial Public Class WorkshopManager
     End Function
 
 
+#Region " 生産"
+
+    ''' <summary>
+    ''' 1ターン分の生産：工房と加工場の生産力（パネルが「生産完了まで」の計算に使う値）で、生産リストの
+    ''' 先頭から順に進捗（Counter3）を必要量（Counter4）まで進め、完成した商品を入庫する。生産を始める
+    ''' 注文はその時に原価を払う（緊急生産の「自動生産」の費用と同じ原価）。
+    ''' </summary>
+    Public Sub ProduceTurn(ByVal messages As Collection)
+        ProduceFrom(urgentOrders, [Shared].Population.CalcTradeIncome(), messages, "workshop", "工房")
+        ProduceFrom(processingOrders, [Shared].Population.CalcMarketIncome(), messages, "factory", "食品加工場")
+    End Sub
+
+    Private Sub ProduceFrom(ByVal orders As Collection, ByVal power As Integer, ByVal messages As Collection, ByVal key As String, ByVal place As String)
+        Dim made As Integer = 0
+        Dim cost As Integer = 0
+        Do While power > 0 AndAlso orders.Count > 0
+            Dim order As SixCounterSet = DirectCast(orders(1), SixCounterSet)
+            If order.Counter3 = 0 Then
+                Dim price As Integer = GetProductionCost(order.Counter2)
+                [Shared].Player.SpendFunds(price)
+                cost += price
+            End If
+            Dim progress As Integer = Math.Min(power, order.Counter4 - order.Counter3)
+            order.IncreaseCounter3(progress)
+            power -= progress
+            If order.Counter3 >= order.Counter4 Then
+                Dim item As ItemRecord = [Shared].Events.FindFaction(order.Counter2)
+                AddStock(order.Counter2, item.Value3 * order.Counter5)
+                made += item.Value3 * order.Counter5
+                orders.Remove(1)
+                For Each rest As SixCounterSet In orders
+                    rest.Counter6 -= 1
+                Next rest
+            End If
+        Loop
+        [Shared].AddTextEntry(messages, key, made, place & "で商品を" & made & "個生産しました", False, 0, "ffffff")
+        [Shared].AddTextEntry(messages, key & "cost", cost, place & "の生産費" & cost & "がかかりました", False, 0, "ffffff")
+    End Sub
+#End Region
+
 #Region " 緊急生産"
 
     Public Function GetUrgentProductionCost() As Integer
@@ -4040,7 +4080,8 @@ Partial Public Class WorkshopManager
             If ibA.Counter2 > 0 Then
                 '在庫があるなら
                 Dim itemB As ItemRecord = [Shared].Events.FindFaction(ibA.Counter1)
-                If itemB.Value19 = CType(GoodsCategory.Pet, Integer) Then
+                ' 客車(席数のある馬車)だけを並べる
+                If itemB.Value19 = CType(GoodsCategory.Carriage, Integer) Then
                     Dim tanA As New FieldRow(20, False)
                     tanA.AppendText = CStr(0)
 

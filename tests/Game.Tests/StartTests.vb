@@ -9,7 +9,9 @@ Public Class StartTests
 
     <Fact>
     Public Sub LoadShowsTheTitleMenuAndStartingEntersTheTown()
-        ' Form1_Load has read the data, the pictures and the sounds, built the town and shown the menu.
+        ' Form1_Load has read the data, the pictures and the sounds and built the town; the title
+        ' menu is shown as at the start (or, after another test's game, as cMain_Finished shows it).
+        If game.Get(Function() game.VisibleLabels("始めから").Count) = 0 Then game.Run(Sub() GameFixture.Invoke(game.Form, "cMain_Finished"))
         Assert.True(game.Get(Function() game.Title.Visible))
         Assert.Single(game.Get(Function() game.VisibleLabels("始めから")))
         Assert.NotNull(game.Town)
