@@ -635,7 +635,7 @@ Public Class MapScreen2
 	''' 　(50 + 遭遇ダウン×10)% でやり過ごす(隠密)。やり過ごせなければ戦闘。
 	''' ・迷宮では遭遇しなかった一歩の4回に1回、罠のある所に出る(isTrapped)。罠発見×10% で見破る。
 	''' 　警報・召喚の罠は戦闘になる。
-	''' ・野外の発見(isFound)は探索度+10(森では森林専門を足す。40で隣のタイルが開く)と、半々で食料(1+食料アップ)か資源(1+資源アップ)。
+	''' ・野外の発見(isFound)は探索度+10(森では森林専門を足す。40で隣のタイルが開く)と、半々で食料(1+食料アップ)か資源(10+資源アップ。部隊は運べるだけ持ち帰り、帰還で町の資源になる)。
 	''' ・迷宮は一歩ごとに探索度+(2+迷宮探索アップ)。(5+馬車馬発見)% で馬車馬を見つける(部分30にその迷宮の行がある時だけ)。
 	''' 　迷宮の探索度は生きて帰れば TryGainMemberExp で迷宮に加える(100で階層が進み、財宝の見込み)。
 	''' ・戦闘に勝つと、解体(FoodGain)×10% で倒した数の食料、剥ぎ取り(Scavenge)×10% で倒した数の資源。
@@ -747,7 +747,7 @@ Public Class MapScreen2
 						Call [Shared].Military.AddParameter(LabelTables.StatKey.FoodGained, food)
 						Call addFinding("食料を見つけた(+" & food & ")")
 					Else
-						Dim res As Integer = 1 + [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.ResourceUp)
+						Dim res As Integer = 10 + [Shared].Military.CalcEquipmentBonus(unitID, LabelTables.Trait.ResourceUp)
 						ret.IncreaseField5(res)
 						Call addFinding("資源を見つけた(+" & res & ")")
 					End If

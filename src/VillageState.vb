@@ -1862,8 +1862,8 @@ next1:
 
                 End If
             End If
-            '整地
-            If (.Stat05 > 0 AndAlso .Stat21 = 0 AndAlso .Stat22 = 0 AndAlso [Shared].Stats.HasTask(.Stat01) = False AndAlso .Stat19 = 0) Then
+            '整地(長期契約中なら解体の代わりに契約の解除: MapScreen の解体がそう分ける)
+            If (.Stat05 > 0 AndAlso .Stat21 = 0 AndAlso .Stat22 = 0 AndAlso .Stat19 = 0) Then
                 Select Case CType(.Stat05, MapSpotType)
                     Case MapSpotType.Farm, MapSpotType.Ranch, MapSpotType.Orchard
                         '畑、牧場、果樹園
@@ -1923,7 +1923,8 @@ next1:
 
             End If
             If (.Stat05 = 7 AndAlso .Stat04 >= 20) Then
-                AddCommand(ra, UnitAction.Dismantle)
+                ' 迷宮では変更が馬車馬の方針(MapScreen、地図の「方針」も探索度20から)
+                AddCommand(ra, UnitAction.Modify)
             End If
             If (.Stat12 > 0) Then
                 Dim state = [Shared].Military.GetUnitState(.Stat12)

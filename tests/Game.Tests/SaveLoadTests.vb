@@ -72,10 +72,19 @@ Public Class SaveLoadTests
         game.Run(Sub() GameFixture.Click(ScreenPart("cBack")))
         Assert.False(game.Get(Function() ScreenPart("Disp").Visible))
 
-        ' Another game, then X, slot 24, ロード, はい: every part is back as saved and the town shows.
+        ' Another game with every part changed, then X, slot 24, ロード, はい: every part is back as
+        ' saved and the town shows.
         game.NewGame()
-        game.Run(Sub() [Shared].Player.AddFunds(777))
-        Assert.NotEqual(saved, PartStates())
+        game.Run(Sub()
+                     [Shared].Player.AddFunds(777)
+                     [Shared].Stats.AddStock(1, 5)
+                     [Shared].Population.DemolishBuilding(5, 2)
+                     [Shared].Satisfaction.StartRecruitment(LabelTables.Occupation.Farmer)
+                 End Sub)
+        Dim changed As String() = PartStates()
+        For part As Integer = 0 To 6
+            Assert.NotEqual(saved(part), changed(part))
+        Next
         Command(LabelTables.MenuCommand.Load)
         Assert.Equal("ロード", game.Get(Function() ScreenPart("cCmd").Text))
         ChooseAndConfirm(23)
@@ -142,6 +151,8 @@ Public Class SaveLoadTests
         ChooseAndConfirm(24)
         Assert.Equal(saved, PartStates())
         Assert.True(game.Get(Function() CType(GameFixture.Field(game.Town, "Disp"), PictureBox).Visible))
+        ' The title menu back as the start shows it, for the other tests.
+        game.Run(Sub() game.Title.ShowMenu())
     End Sub
 
     <Fact>
@@ -158,6 +169,7 @@ Public Class SaveLoadTests
         Assert.Equal(0, [Shared].Player.TurnCount)
         Assert.Equal(fresh, [Shared].Player.Funds)
         Assert.False(game.Get(Function() game.Title.Visible))
+        game.Run(Sub() game.Title.ShowMenu())
     End Sub
 
     <Fact>
