@@ -560,6 +560,7 @@ Public Class ResourcePanel
         ' restocking), which PayMaintenance pays below; without clearing it each turn's costs
         ' would be paid again in every later turn.
         [Shared].Stats.Funds = 0
+        [Shared].Stats.SellCargo(messages)
         [Shared].Stats.ProcessEndOfDay(messages)
         [Shared].Stats.ProduceTurn(messages)
         [Shared].Turns.AdvanceTurn(messages)

@@ -1648,6 +1648,38 @@ Partial Public Class WorkshopManager
     End Function
 
 
+#Region " 交易"
+
+    ''' <summary>
+    ''' 1ターン分の商品売却（交易路）：在庫にある積荷を売り、売却金額は商品価格*都市物価*売却比率
+    ''' （SellPanel の説明のとおり）。輸送費は都市の距離*馬車馬のST*10（観光客運搬と同じ）。回数の
+    ''' ある交易路は1回減り、0回になった交易路は ProcessEndOfDay が終える。
+    ''' </summary>
+    Public Sub SellCargo(ByVal messages As Collection)
+        Dim income As Integer = 0
+        Dim transport As Integer = 0
+        For Each route As EightCounterSet In dispatches
+            If route.Counter5 = CargoKind.Cargo Then
+                Dim city As ElevenPartRecord = [Shared].Events.FindEvent(route.Counter3)
+                Dim level As Double = [Shared].Player.GetScalingFactor(city.Value5)
+                For Each goods As FiveTallySet In dispatchItems
+                    If goods.Tally2 = route.Counter1 Then
+                        Dim sold As Integer = Math.Min(goods.Tally4, GetStock(goods.Tally3))
+                        RemoveStock(goods.Tally3, sold)
+                        income += CInt(GetBaseValue(goods.Tally3) * sold * level * goods.Tally5 / 100)
+                    End If
+                Next goods
+                transport += city.Value3 * [Shared].Turns.FindHorse(route.Counter2).TertiaryLevel * 10
+                If route.Flag1 = False Then route.Counter4 -= 1
+            End If
+        Next route
+        [Shared].Player.AddFunds(income)
+        [Shared].Player.SpendFunds(transport)
+        [Shared].AddTextEntry(messages, "traderesult", income, "商品売却で" & income & "エニスの収入がありました", False, 0, "ffffff")
+        [Shared].AddTextEntry(messages, "tradetransport", transport, "交易路の輸送費" & transport & "エニスがかかりました", False, 0, "ffffff")
+    End Sub
+#End Region
+
 #Region " 生産"
 
     ''' <summary>

@@ -174,10 +174,14 @@ Public Class HorseTests
         Assert.Equal({1, 5, 100}, {goods.Tally3, goods.Tally4, goods.Tally5})
         Assert.Equal(1, [Shared].Turns.CountIdle())
 
-        ' The next turns keep the route (no trip limit) and its goods; a save keeps them too.
-        For i As Integer = 1 To 2
-            game.Run(Sub() CType(GameFixture.Field(game.Town, "fResult"), ResourcePanel).BeginNextTurn())
-        Next
+        ' The next turn sells the goods from stock (price * city price level * rate) and keeps the
+        ' route (no trip limit) and its goods; a save keeps them too.
+        Dim report = CType(GameFixture.Field(game.Town, "fResult"), ResourcePanel)
+        game.Run(Sub() report.BeginNextTurn())
+        Assert.Equal(5, [Shared].Stats.GetStock(1))
+        Dim sales = CType(GameFixture.Field(report, "報告書データ"), Collection).Cast(Of FieldRow)().First(Function(r) r.GetText(0) = "traderesult")
+        Assert.True(CInt(sales.GetText(1)) > 0)
+        game.Run(Sub() report.BeginNextTurn())
         Assert.Equal(1, [Shared].Stats.ContractCount(LabelTables.CargoKind.Cargo))
         game.Run(Sub() [Shared].Stats.Deserialize([Shared].Stats.Serialize()))
         Assert.Equal(1, [Shared].Stats.GetIngredients(id).Count)
