@@ -192,6 +192,9 @@ Public Class EmptyMarker
     ''' A flat, half-clear grey of the given size, so a screenshot shows where each image lies.
     ''' </summary>
     Private Sub Blank(ByVal key As String, ByVal width As Integer, ByVal height As Integer)
+        ' Several families share names (a terrain label is also a land form): the first stays, as
+        ' ImageCache.Add keeps it, without making a bitmap for the cache to refuse.
+        If [Shared].Images.Contains(key) Then Return
         Dim bm As New Bitmap(width, height)
         Using g As Graphics = Graphics.FromImage(bm)
             g.Clear(Color.FromArgb(80, 128, 128, 128))
