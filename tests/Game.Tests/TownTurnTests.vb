@@ -164,9 +164,11 @@ Public Class TownTurnTests
     Public Sub ThreeTurnsMoveTheCalendarAndPayTheSeasonsUpkeepOnItsLastTurn()
         game.NewGame()
         Dim perSeason As Integer = [Shared].Events.ReadCounter1()
-        Assert.Equal(3, perSeason)
+        Assert.Equal(12, perSeason)
+        ' The season's last three turns.
+        game.Run(Sub() [Shared].Player.TurnCount = perSeason - 3)
         Dim upkeep As Integer = game.Get(Function() [Shared].Player.GetBaseUpkeep())
-        For turn As Integer = 1 To 3
+        For turn As Integer = perSeason - 2 To perSeason
             Dim funds As Integer = [Shared].Player.Funds
             NextTurn()
             Assert.Equal(turn, [Shared].Player.TurnCount)
