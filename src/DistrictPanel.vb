@@ -229,17 +229,24 @@ Public Class DistrictPanel
                 Me.lbSection.Shown = True
 
                 Dim qstr As String
+                Dim cost As Integer = -10000
+                Dim colo As String = ""
                 ' OK stays off until a block is picked, since the new district needs a block to
-                ' place.
+                ' place, and while its resource cost cannot be paid (the cost then shows in red).
                 If Me.selectedBlock = 0 Then
                     qstr = [Shared].Population.GetDistrictName(selectedId) & "地区に配置する区画を選択してください"
                 Else
                     Dim mnk As ProgressRecord = [Shared].Events.FindArmy(Me.selectedBlock)
                     ' SecondValue is shown as the resource cost and ThirdValue as the turn count.
-                    qstr = [Shared].Population.GetDistrictName(selectedId) & "地区に区画" & [Shared].Population.GetImprovementName(Me.selectedBlock) & "を配置 資源" & mnk.SecondValue & " " & mnk.ThirdValue & "turn"
-                    Me.OkButton.Enabled = True
+                    qstr = [Shared].Population.GetDistrictName(selectedId) & "地区に区画" & [Shared].Population.GetImprovementName(Me.selectedBlock) & "を配置 資源value " & mnk.ThirdValue & "turn"
+                    cost = mnk.SecondValue
+                    If [Shared].Population.IsTechAvailable(Me.selectedBlock) Then
+                        Me.OkButton.Enabled = True
+                    Else
+                        colo = "ff0000"
+                    End If
                 End If
-                GraphicsHelpers.AddTextBlock(Me._messages, qstr, , , , Me.lbSection.Left + Me.lbSection.Width + 20, Me.lbSection.Top + 2, 300, 20, StringAlignment.Near)
+                GraphicsHelpers.AddTextBlock(Me._messages, qstr, cost, , colo, Me.lbSection.Left + Me.lbSection.Width + 20, Me.lbSection.Top + 2, 300, 20, StringAlignment.Near)
 
                 Me.lbZone.Shown = True
                 ' selectedZone starts at 0 and is shown even before the player picks a zone.

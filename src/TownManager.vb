@@ -735,17 +735,19 @@ Public Class TownManager
 
     Public Function GetBlockedReasons(Optional ByVal mode As Integer = 0) As String
         Dim reasons As String = ""
+        ' This build leaves these reasons' wording empty; a blank line in its place keeps the
+        ' reason non-empty, so the refusal still holds (JoinWithNewLine drops an empty part).
         If HasUnfinishedBuildings() = True Then
-            reasons = MiscTools.JoinWithNewLine(reasons, "")
+            reasons = MiscTools.JoinWithNewLine(reasons, ControlChars.NewLine)
         End If
 
         If [Shared].Player.HasSpareOrders() = False Then
-            reasons = MiscTools.JoinWithNewLine(reasons, "")
+            reasons = MiscTools.JoinWithNewLine(reasons, ControlChars.NewLine)
         End If
 
         If mode = 0 Then
             If CountResearched() >= [Shared].Player(LabelTables.RewardKind.DistrictExpansion) + 1 Then
-                reasons = MiscTools.JoinWithNewLine(reasons, "")
+                reasons = MiscTools.JoinWithNewLine(reasons, ControlChars.NewLine)
             End If
         End If
 

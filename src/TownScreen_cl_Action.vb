@@ -14,29 +14,31 @@ Partial Public Class TownScreen
                 ShowArea(0, 0)
             Case LabelTables.MenuCommand.[Next]
                 Dim pAlert As String = ""
+                ' This build leaves the warnings' wording empty; a blank line in its place keeps a
+                ' warning non-empty, so the question is still asked (JoinWithNewLine drops an empty part).
                 If [Shared].Config("alertmoney") = "0" AndAlso Not [Shared].Player.CanAffordUpkeep() Then
-                    pAlert = MiscTools.JoinWithNewLine(pAlert, "")
+                    pAlert = MiscTools.JoinWithNewLine(pAlert, ControlChars.NewLine)
                 End If
                 If [Shared].Config("alertorder") = "0" AndAlso [Shared].Player.HasSpareOrders() Then
-                    pAlert = MiscTools.JoinWithNewLine(pAlert, "")
+                    pAlert = MiscTools.JoinWithNewLine(pAlert, ControlChars.NewLine)
                 End If
                 If [Shared].Config("alerthorse") = "0" AndAlso [Shared].Turns.IsOverCapacity() Then
-                    pAlert = MiscTools.JoinWithNewLine(pAlert, "")
+                    pAlert = MiscTools.JoinWithNewLine(pAlert, ControlChars.NewLine)
                 End If
-                If [Shared].Config("alertstorage") = "0" AndAlso [Shared].Stats.GetTotalQuantity() < [Shared].Stats.GetStorageCapacity() Then
-                    pAlert = MiscTools.JoinWithNewLine(pAlert, "")
+                If [Shared].Config("alertstorage") = "0" AndAlso [Shared].Stats.GetTotalQuantity() > [Shared].Stats.GetStorageCapacity() Then
+                    pAlert = MiscTools.JoinWithNewLine(pAlert, ControlChars.NewLine)
                 End If
                 If [Shared].Config("alertunit") = "0" AndAlso [Shared].Military.CountDeployedUnits() > 0 Then
-                    pAlert = MiscTools.JoinWithNewLine(pAlert, "")
+                    pAlert = MiscTools.JoinWithNewLine(pAlert, ControlChars.NewLine)
                 End If
                 If [Shared].Config("alertimprovement") = "0" AndAlso [Shared].Kingdom.HasUnstaffedSite() Then
-                    pAlert = MiscTools.JoinWithNewLine(pAlert, "")
+                    pAlert = MiscTools.JoinWithNewLine(pAlert, ControlChars.NewLine)
                 End If
                 If [Shared].Config("alertfood") = "0" AndAlso [Shared].Kingdom.Income + [Shared].Population.TotalLevelBonus() < [Shared].Satisfaction.GetTotalPopulationWeight() Then
-                    pAlert = MiscTools.JoinWithNewLine(pAlert, "")
+                    pAlert = MiscTools.JoinWithNewLine(pAlert, ControlChars.NewLine)
                 End If
                 If [Shared].Config("alertstore") = "0" AndAlso [Shared].Population.HasIdleBuilding() Then
-                    pAlert = MiscTools.JoinWithNewLine(pAlert, "")
+                    pAlert = MiscTools.JoinWithNewLine(pAlert, ControlChars.NewLine)
                 End If
                 If pAlert <> "" Then
                     pAlert = MiscTools.JoinWithNewLine(pAlert, "")

@@ -1802,8 +1802,9 @@ next1:
 
         Select Case action
             Case UnitAction.Deploy
+                ' The wording is empty in this build; a blank line keeps the refusal (see GetBlockedReasons in TownManager).
                 If ([Shared].Military.CountActiveUnits() = [Shared].Player.UnitSlots) Then
-                    ans = MiscTools.JoinWithNewLine(ans, "")
+                    ans = MiscTools.JoinWithNewLine(ans, ControlChars.NewLine)
                 End If
             Case UnitAction.Bombard
                 If (FindFarmColumn(regionId, False) = plot) Then

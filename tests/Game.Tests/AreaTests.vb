@@ -113,7 +113,7 @@ Public Class AreaTests
     ''' <summary>都市へ戻る, G and the report's 戻る, then Q: the next turn, back on the area screen.</summary>
     Private Sub NextTurn()
         game.Run(Sub() GameFixture.Click(AreaField(Of Control)("lbCity")))
-        Key(Keys.G)
+        game.RunAnswering(Sub() Key(Keys.G), "はい")
         Dim report = GameFixture.Field(game.Town, "fResult")
         Assert.True(game.Get(Function() CType(report, Control).Visible))
         game.RunAnswering(Sub() GameFixture.Click(CType(GameFixture.Field(report, "BackButton"), Control)), "はい")
@@ -329,6 +329,16 @@ Public Class AreaTests
         Assert.False([Shared].Player.HasSpareOrders())
         Assert.Equal(person.ScoreValue2, [Shared].Military.GetUnitsByGroup(unit).Count)
         Assert.Equal(LabelTables.ActionState.Unacted, [Shared].Military.GetUnitState(unit))
+
+        ' Every unit slot taken (1 at the start): with a sheet again, a second unit is refused
+        ' (the wording is empty in this build) and nothing is spent.
+        PutUnit(unit, OpenPlainsNeighbour())
+        game.Run(Sub() [Shared].Player.Tourists = 0)
+        funds = [Shared].Player.Funds
+        Assert.Equal(1, ClickAction(City(), LabelTables.UnitAction.Deploy, "はい"))
+        Assert.False(game.Get(Function() CType(GameFixture.Field(Area, "fStarting"), Control).Visible))
+        Assert.Equal(funds, [Shared].Player.Funds)
+        Assert.Equal(1, [Shared].Military.CountActiveUnits())
     End Sub
 
     <Fact>

@@ -222,29 +222,68 @@ Public Class TownCommandTests
         Assert.False(game.Get(Function() CType(Panel("fConstruct"), Control).Visible))
     End Sub
 
+    ''' <summary>W, 西 (4) and the plot 小区画 (14, 資源100): whether 開発する is enabled.</summary>
+    Private Function PickWestDistrict() As Boolean
+        Command(LabelTables.MenuCommand.District)
+        Dim district = Panel("fDistrict")
+        Return game.Get(Function()
+                            ClickRow(district, 4)
+                            ' No plot yet: 開発する stays off.
+                            Assert.False(OkEnabled(district))
+                            GameFixture.Invoke(district, "lbSection_MouseClick", Nothing, Nothing)
+                            Dim picker = GameFixture.Field(district, "fSection")
+                            ClickRow(picker, 14)
+                            GameFixture.Invoke(picker, "subEvent_Kettei")
+                            Return OkEnabled(district)
+                        End Function)
+    End Function
+
     <Fact>
     Public Sub DistrictDevelopmentStartsOnTheChosenPlotAndSpendsAnOrderSheet()
         game.NewGame()
-        Dim sheets = game.Get(Function() Spent())
-        Command(LabelTables.MenuCommand.District)
-        Dim district = Panel("fDistrict")
+        ' A second district needs its permit (地区拡張) and the plot's resources.
         game.Run(Sub()
-                     ClickRow(district, 4)
-                     ' No plot yet: 開発する stays off.
-                     Assert.False(OkEnabled(district))
-                     GameFixture.Invoke(district, "lbSection_MouseClick", Nothing, Nothing)
-                     Dim picker = GameFixture.Field(district, "fSection")
-                     ClickRow(picker, 14)
-                     GameFixture.Invoke(picker, "subEvent_Kettei")
-                     Assert.True(OkEnabled(district))
+                     [Shared].Player.SetUpgrade(LabelTables.RewardKind.DistrictExpansion)
+                     [Shared].Player.AddMaterials(100)
                  End Sub)
-        game.RunAnswering(Sub() GameFixture.Invoke(district, "cv_SelectGrid"), "はい")
+        Dim sheets = game.Get(Function() Spent())
+        Assert.True(PickWestDistrict())
+        game.RunAnswering(Sub() GameFixture.Invoke(Panel("fDistrict"), "cv_SelectGrid"), "はい")
 
         Assert.True(game.Get(Function() [Shared].Population.HasTech(4)))
         Assert.Equal(14, game.Get(Function() [Shared].Population.GetTechBlock(4)))
         Assert.Equal(4, game.Get(Function() [Shared].Population.CountBlockSlots(14)))
         Assert.True(game.Get(Function() [Shared].Population.FindBuildingAt(4, 1).Slot10 > 0))
         Assert.Equal(sheets + 1, game.Get(Function() Spent()))
+        Assert.Equal(0, game.Get(Function() [Shared].Player.Materials))
+    End Sub
+
+    <Fact>
+    Public Sub DistrictDevelopmentIsRefusedWithoutResourcesPermitSheetOrWhileBuilding()
+        game.NewGame()
+        ' 0 resources: 開発する stays off.
+        Assert.False(PickWestDistrict())
+        game.Run(Sub() [Shared].Player.AddMaterials(100))
+        Dim develop = Function() As Integer
+                          Assert.True(PickWestDistrict())
+                          Dim answered = game.RunAnswering(Sub() GameFixture.Invoke(Panel("fDistrict"), "cv_SelectGrid"), "はい")
+                          Assert.False(game.Get(Function() [Shared].Population.HasTech(4)))
+                          Return answered
+                      End Function
+        ' The district limit (1 / 1 at the start), then no sheet, then a district still being developed:
+        ' each refusal's wording is empty in this build, yet it is shown and nothing is developed.
+        Assert.Equal(1, develop())
+        game.Run(Sub()
+                     [Shared].Player.SetUpgrade(LabelTables.RewardKind.DistrictExpansion)
+                     SpendAllOrders()
+                 End Sub)
+        Assert.Equal(1, develop())
+        game.Run(Sub()
+                     [Shared].Player.Tourists = 0
+                     [Shared].Population.FindBuildingAt(5, 1).Slot10 = 1
+                 End Sub)
+        Assert.Equal(1, develop())
+        Assert.Equal(0, game.Get(Function() Spent()))
     End Sub
 
     <Fact>
@@ -326,7 +365,7 @@ Public Class TownCommandTests
         ' Each turn (G, then the report's 戻る) spends the workshop's production power on the order.
         For turn As Integer = 1 To 15
             If game.Get(Function() [Shared].Stats.UrgentCount()) = 0 Then Exit For
-            game.Run(Sub() game.Town.HandleKeyDown(New KeyEventArgs(Keys.G)))
+            game.RunAnswering(Sub() game.Town.HandleKeyDown(New KeyEventArgs(Keys.G)), "はい")
             game.RunAnswering(Sub() GameFixture.Click(CType(GameFixture.Field(Panel("fResult"), "BackButton"), Control)), "はい")
         Next
         Assert.Equal(0, game.Get(Function() [Shared].Stats.UrgentCount()))

@@ -46,9 +46,9 @@ Public Class TownTurnTests
                  End Sub)
     End Sub
 
-    ''' <summary>G, as the town's key for 次: the turn runs and its report opens.</summary>
+    ''' <summary>G, as the town's key for 次 (a warning answered はい): the turn runs and its report opens.</summary>
     Private Sub NextTurn()
-        Key(Keys.G)
+        game.RunAnswering(Sub() Key(Keys.G), "はい")
         Assert.True(game.Get(Function() Report.Visible))
     End Sub
 
@@ -185,6 +185,40 @@ Public Class TownTurnTests
         Next
         Assert.Equal(2, [Shared].Player.Season)
         Assert.Equal(1, [Shared].Player.TurnOfSeason)
+    End Sub
+
+    <Fact>
+    Public Sub NextAsksWhenASwitchedOnWarningHoldsAndStaysInTheTurnOnNo()
+        game.NewGame()
+        Dim warnings = {"alertmoney", "alertorder", "alerthorse", "alertstorage", "alertunit", "alertimprovement", "alertfood", "alertstore"}
+        Dim askedOnG = Function(answer As String) game.RunAnswering(Sub() Key(Keys.G), answer)
+        ' Only the order-sheet warning on ("0"), and a new game has its sheet left.
+        game.Run(Sub()
+                     For Each k In warnings
+                         [Shared].Config(k) = "1"
+                     Next
+                     [Shared].Config("alertorder") = "0"
+                 End Sub)
+        Assert.Equal(1, askedOnG("いいえ"))
+        Assert.Equal(0, [Shared].Player.TurnCount)
+        Assert.False(game.Get(Function() Report.Visible))
+        Assert.Equal(1, askedOnG("はい"))
+        Assert.Equal(1, [Shared].Player.TurnCount)
+        CloseReport()
+
+        ' Switched off: no question; nor from the storage warning while nothing overflows.
+        game.Run(Sub()
+                     [Shared].Config("alertorder") = "1"
+                     [Shared].Config("alertstorage") = "0"
+                 End Sub)
+        Assert.Equal(0, askedOnG("はい"))
+        Assert.Equal(2, [Shared].Player.TurnCount)
+        CloseReport()
+        game.Run(Sub()
+                     For Each k In warnings
+                         [Shared].Config(k) = "0"
+                     Next
+                 End Sub)
     End Sub
 
     <Fact>
