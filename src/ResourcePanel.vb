@@ -575,6 +575,8 @@ Public Class ResourcePanel
         Dim canPay As Boolean = [Shared].Player.CanAffordUpkeep()
         [Shared].Player.PayMaintenance(messages)
         [Shared].Player.AdvanceTurn(messages)
+        ' The settings' 自動セーブ: the town saves the new turn in its next autosave slot.
+        If CBool([Shared].Config("autosave")) Then RaiseEvent NotifyRequested()
 
         Me.報告書データ = messages
         Me.前回の項目 = canPay

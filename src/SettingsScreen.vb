@@ -186,7 +186,7 @@ Public Class SettingsScreen
 		cBGMValue = New Label()
 		With cBGMValue
 			.Location = New Point(300 + iniX, 50 + iniY)
-			.Size = New Size(50, 20)
+			.Size = New Size(50, 25) ' 25: Mono draws no 14 pt line in 20 px (see TextOverlay's BackButton)
 			.Font = UiFonts.UiFont14
 			.TextAlign = System.Drawing.ContentAlignment.TopCenter
 			.BackColor = Color.Transparent
@@ -199,7 +199,7 @@ Public Class SettingsScreen
 		cSEValue = New Label()
 		With cSEValue
 			.Location = New Point(300 + iniX, 100 + iniY)
-			.Size = New Size(50, 20)
+			.Size = New Size(50, 25) ' 25: Mono draws no 14 pt line in 20 px (see TextOverlay's BackButton)
 			.Font = UiFonts.UiFont14
 			.TextAlign = System.Drawing.ContentAlignment.TopCenter
 			.BackColor = Color.Transparent
@@ -371,11 +371,13 @@ Public Class SettingsScreen
 		cBGMValue.Text = CStr(値)
 		' Each slider change is written to config immediately, and there is no separate save step.
 		[Shared].Config("bgm") = CStr(値)
+		[Shared].Sounds.BgmVolume = 値
 	End Sub
 
 	Private Sub SEControl(ByRef 値 As Integer) Handles cSE.ValueChanged
 		cSEValue.Text = CStr(値)
 		[Shared].Config("se") = CStr(値)
+		[Shared].Sounds.SeVolume = 値
 	End Sub
 
 	''' <summary>

@@ -215,31 +215,31 @@ Public Class SaveLoadTests
         Assert.Equal(Imaging.PixelFormat.Format32bppArgb, game.Get(Function() game.Title.Image.PixelFormat))
         ' Each entry's text paints (Mono paints none in a label shorter than its font's line).
         For Each name In {"lblStart", "lblContinue", "lblBgmValue", "lblSeValue"}
-            Dim inked As Integer = game.Get(Function()
-                                                Dim c = CType(GameFixture.Field(game.Title, name), Label)
-                                                Dim n As Integer = 0
-                                                Using b As New Bitmap(c.Width, c.Height)
-                                                    c.DrawToBitmap(b, New Rectangle(0, 0, c.Width, c.Height))
-                                                    For x = 0 To c.Width - 1
-                                                        For y = 0 To c.Height - 1
-                                                            If b.GetPixel(x, y).ToArgb() = c.ForeColor.ToArgb() Then n += 1
-                                                        Next
-                                                    Next
-                                                End Using
-                                                Return n
-                                            End Function)
-            Assert.True(inked > 0, name)
+            Assert.True(Inked(CType(GameFixture.Field(game.Title, name), Label)) > 0, name)
         Next
     End Sub
+
+    ''' <summary>The pixels of a label's text colour that it paints.</summary>
+    Private Function Inked(ByVal c As Label) As Integer
+        Return game.Get(Function()
+                            Dim n As Integer = 0
+                            Using b As New Bitmap(c.Width, c.Height)
+                                c.DrawToBitmap(b, New Rectangle(0, 0, c.Width, c.Height))
+                                For x = 0 To c.Width - 1
+                                    For y = 0 To c.Height - 1
+                                        If b.GetPixel(x, y).ToArgb() = c.ForeColor.ToArgb() Then n += 1
+                                    Next
+                                Next
+                            End Using
+                            Return n
+                        End Function)
+    End Function
 
     <Fact>
     Public Sub TheTitlesSlidersSetTheVolumesAndTheNotePlaysAnEffect()
         Dim before = {[Shared].Config("bgm"), [Shared].Config("se")}
         Try
-            game.Run(Sub()
-                         CType(GameFixture.Field(game.Title, "cBGM"), ImageSlider)(False) = 73
-                         CType(GameFixture.Field(game.Title, "cSE"), ImageSlider)(False) = 40
-                     End Sub)
+            MoveSliders(game.Title, 73, 40)
             Assert.Equal("73", [Shared].Config("bgm"))
             Assert.Equal(73, [Shared].Sounds.BgmVolume)
             Assert.Equal("40", [Shared].Config("se"))
@@ -256,11 +256,70 @@ Public Class SaveLoadTests
                      End Sub)
             Assert.False([Shared].Sounds.IsTrackPlaying("お金"))
         Finally
-            game.Run(Sub()
-                         CType(GameFixture.Field(game.Title, "cBGM"), ImageSlider)(False) = CInt(before(0))
-                         CType(GameFixture.Field(game.Title, "cSE"), ImageSlider)(False) = CInt(before(1))
-                     End Sub)
+            MoveSliders(game.Title, CInt(before(0)), CInt(before(1)))
         End Try
+    End Sub
+
+    ''' <summary>Moves a screen's BGM and SE sliders (the title's or the settings').</summary>
+    Private Sub MoveSliders(ByVal screen As Object, ByVal bgm As Integer, ByVal se As Integer)
+        game.Run(Sub()
+                     CType(GameFixture.Field(screen, "cBGM"), ImageSlider)(False) = bgm
+                     CType(GameFixture.Field(screen, "cSE"), ImageSlider)(False) = se
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheSettingsSlidersSetTheVolumesAndShowTheirValues()
+        game.NewGame()
+        Command(LabelTables.MenuCommand.Settings)
+        Dim settings = GameFixture.Field(game.Town, "fSetting")
+        Dim before = {[Shared].Config("bgm"), [Shared].Config("se")}
+        Try
+            MoveSliders(settings, 73, 0)
+            game.Run(Sub() GameFixture.Click(CType(GameFixture.Field(settings, "cPlay"), Control)))
+            Assert.Equal(73, [Shared].Sounds.BgmVolume)
+            Assert.Equal(0, [Shared].Sounds.SeVolume)
+            ' At volume 0 its ♪ plays nothing.
+            Assert.False([Shared].Sounds.IsTrackPlaying("お金"))
+            Assert.True(Inked(CType(GameFixture.Field(settings, "cBGMValue"), Label)) > 0)
+        Finally
+            MoveSliders(game.Title, CInt(before(0)), CInt(before(1)))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AutosaveWritesItsThreeSlotsInTurnAndEachRowLoadsItsOwn()
+        game.NewGame()
+        For Each id In {"0", "00", "000"}
+            [Shared].Options.DeleteFile(SlotPath(id))
+        Next
+        Dim report = CType(GameFixture.Field(game.Town, "fResult"), ResourcePanel)
+        ' From the season's 11th turn (of 12), three turns: each saves the next autosave slot.
+        game.Run(Sub()
+                     [Shared].Config("autosave") = CStr(True)
+                     [Shared].Config("autosaveswitch") = "0"
+                     [Shared].Player.TurnCount = [Shared].Events.ReadCounter1() - 2
+                     For turn As Integer = 1 To 3
+                         report.BeginNextTurn()
+                     Next
+                     report.Visible = False
+                 End Sub)
+        Command(LabelTables.MenuCommand.Load)
+        Dim grid = CType(ScreenPart("cList"), GridBox)
+        Assert.Equal({"0", "00", "000"}, game.Get(Function() {grid.GetCell(25, 1), grid.GetCell(26, 1), grid.GetCell(27, 1)}))
+        Assert.Equal({"1年目春12turn", "1年目夏1turn", "1年目夏2turn"}, game.Get(Function() {grid.GetCell(25, 2), grid.GetCell(26, 2), grid.GetCell(27, 2)}))
+        ChooseAndConfirm(26)
+        Assert.Equal([Shared].Events.ReadCounter1(), [Shared].Player.TurnCount)
+
+        ' Switched off: the turn saves nothing.
+        [Shared].Options.DeleteFile(SlotPath("0"))
+        game.Run(Sub()
+                     [Shared].Config("autosave") = CStr(False)
+                     report.BeginNextTurn()
+                     report.Visible = False
+                     [Shared].Config("autosave") = CStr(True)
+                 End Sub)
+        Assert.False([Shared].Options.FileExists(SlotPath("0")))
     End Sub
 
     <Fact>
