@@ -21,6 +21,7 @@ Public Class CannonPanel : Inherits ListPanelBase
 
         Else
             GraphicsHelpers.AddTextBlock(_messages, "大砲がありません", -10000, "", "", OriginX, OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
+            ClearCanvas()
         End If
 
     End Sub

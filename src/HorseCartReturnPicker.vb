@@ -54,6 +54,7 @@ Public Class HorseCartReturnPicker
             ShowList(altdListkubw, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "仕事をしていない馬車馬がいません", -10000, "", "", OriginX, OriginY, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "")
+            subRefSentakSelect(0)
         End If
     End Sub
 

@@ -59,6 +59,7 @@ Public Class HorseSelectPanel
             Call ShowList(items, [Shared].Texts.GetColumnLayout(_listTitle))
         Else
             GraphicsHelpers.AddTextBlock(_messages, "選択できる馬車馬がいません", -10000, "", "", OriginX, OriginY, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "")
+            Call s駐馬()
         End If
     End Sub
 End Class

@@ -522,6 +522,14 @@ Public Class AreaTests
     End Sub
 
     <Fact>
+    Public Sub TheCannonPanelSaysWhenThereIsNoCannon()
+        game.NewGame()
+        OpenArea()
+        ClickAction(City(), LabelTables.UnitAction.Bombard)
+        Assert.True(game.Get(Function() GameFixture.WhitePixels(GameFixture.Field(Area, "fEquipCannon"), New Rectangle(20, 60, 300, 20))) > 0)
+    End Sub
+
+    <Fact>
     Public Sub ExploringALabyrinthRunsInItAndAddsToItsDepth()
         game.NewGame()
         OpenArea()

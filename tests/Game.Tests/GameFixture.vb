@@ -65,6 +65,22 @@ Public Class GameFixture
         Throw New MissingMethodException(target.GetType().Name, name)
     End Function
 
+    ''' <summary>
+    ''' The near-white pixels of a picture box's image within the area: text that a panel drew there,
+    ''' since a panel dims what lies under it.
+    ''' </summary>
+    Public Shared Function WhitePixels(ByVal picture As Object, ByVal area As Rectangle) As Integer
+        Dim bmp As Bitmap = CType(CType(picture, PictureBox).Image, Bitmap)
+        Dim n As Integer = 0
+        For x As Integer = area.Left To area.Right - 1
+            For y As Integer = area.Top To area.Bottom - 1
+                Dim c As Color = bmp.GetPixel(x, y)
+                If c.R > 230 AndAlso c.G > 230 AndAlso c.B > 230 Then n += 1
+            Next
+        Next
+        Return n
+    End Function
+
     ''' <summary>The visible labels of the window whose text is the given one.</summary>
     Public Function VisibleLabels(ByVal text As String) As List(Of Label)
         Dim found As New List(Of Label)

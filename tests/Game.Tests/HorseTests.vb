@@ -103,6 +103,27 @@ Public Class HorseTests
     End Sub
 
     <Fact>
+    Public Sub HorsePickersWithNoHorseToOfferSayWhy()
+        game.NewGame()
+        Dim notice As New Rectangle(20, 60, 300, 20)
+        ' タカネ (city 2) lies 5 away, beyond the SP of a new game's horses.
+        Command(6)
+        Dim p = Panel("fSellTrade")
+        game.Run(Sub()
+                     GameFixture.Invoke(p, "fCity_DestinationChanged", 2)
+                     GameFixture.Invoke(p, "lHorse_Click")
+                 End Sub)
+        Assert.True(game.Get(Function() GameFixture.WhitePixels(GameFixture.Field(p, "fHorse"), notice)) > 0)
+        ' No horse idle for 迷宮へ返す.
+        game.Run(Sub()
+                     [Shared].Turns.RemoveHorse(1)
+                     [Shared].Turns.RemoveHorse(2)
+                 End Sub)
+        Command(2)
+        Assert.True(game.Get(Function() GameFixture.WhitePixels(Panel("fHorseRemove"), notice)) > 0)
+    End Sub
+
+    <Fact>
     Public Sub BreedingNeedsBothHorsesAndTheFoalComesAfterTheDataTurns()
         game.NewGame()
         Command(3)
