@@ -12,13 +12,13 @@ Public Class EmptyMarker
     Function LoadImages() As Boolean
         With [Shared].Catalog
             '画面・背景
-            Blank("mainbar2", 1280, 40)
+            Blank("mainbar2", 1280, 40, True)
             For s As Integer = 1 To [Shared].Events.ReadCounter5()
                 Blank("season" & s, 40, 40)
             Next
             ' A strip of 20x20 faces, one per score rank; GetScoreRank(0) is the lowest rank's y.
             Blank("不満リスト", 20, [Shared].Satisfaction.GetScoreRank(0) + 20)
-            Blank("メイン", 2120, 1260)
+            Blank("メイン", 2120, 1260, True)
             Blank("地区", 640, 320)
             Blank("塔", 40, 80)
             Blank("壁a", 320, 195)
@@ -27,7 +27,7 @@ Public Class EmptyMarker
             For i As Integer = 0 To 39
                 Blank("mp" & [Shared].Population.GetMapTileId(i), 660, 340)
             Next
-            Blank("行政官部屋", 1280, 720)
+            Blank("行政官部屋", 1280, 720, True)
             ' ScenarioData registers these portrait keys only after the images load.
             Blank("kg25", 192, 192)
             Blank("kg30", 192, 192)
@@ -37,15 +37,15 @@ Public Class EmptyMarker
 
             'エリアの背景: 地形名、探索地の名前(GetLandName)、迷宮
             For Each t As LabelTables.Terrain In [Enum].GetValues(GetType(LabelTables.Terrain))
-                Blank(.GetTerrainLabel(t), 1280, 720)
+                Blank(.GetTerrainLabel(t), 1280, 720, True)
             Next
             For Each l As LabelTables.LandForm In [Enum].GetValues(GetType(LabelTables.LandForm))
-                Blank(.GetLandFormLabel(l), 1280, 720)
+                Blank(.GetLandFormLabel(l), 1280, 720, True)
             Next
             For Each h As LabelTables.Habitat In [Enum].GetValues(GetType(LabelTables.Habitat))
-                Blank(.GetHabitatLabel(h), 1280, 720)
+                Blank(.GetHabitatLabel(h), 1280, 720, True)
             Next
-            Blank("迷宮", 1280, 720)
+            Blank("迷宮", 1280, 720, True)
 
             'エリアのタイル: 名前は GetBuildingName が種別・地形・植生から作る
             ' 0 is a plain tile with no spot, and a tile with no habitat.
@@ -189,15 +189,16 @@ Public Class EmptyMarker
     End Function
 
     ''' <summary>
-    ''' A flat, half-clear grey of the given size, so a screenshot shows where each image lies.
+    ''' A flat, half-clear grey of the given size, so a screenshot shows where each image lies; a
+    ''' backdrop, which the drawing code paints over the last frame, is a plain opaque dark fill.
     ''' </summary>
-    Private Sub Blank(ByVal key As String, ByVal width As Integer, ByVal height As Integer)
+    Private Sub Blank(ByVal key As String, ByVal width As Integer, ByVal height As Integer, Optional ByVal backdrop As Boolean = False)
         ' Several families share names (a terrain label is also a land form): the first stays, as
         ' ImageCache.Add keeps it, without making a bitmap for the cache to refuse.
         If [Shared].Images.Contains(key) Then Return
         Dim bm As New Bitmap(width, height)
         Using g As Graphics = Graphics.FromImage(bm)
-            g.Clear(Color.FromArgb(80, 128, 128, 128))
+            g.Clear(If(backdrop, Color.FromArgb(32, 32, 32), Color.FromArgb(80, 128, 128, 128)))
         End Using
         [Shared].Images.Add(key, bm)
     End Sub
