@@ -498,6 +498,38 @@ Public Class AreaTests
     End Sub
 
     <Fact>
+    Public Sub AContractedSaltMineDeliversItsSaltUntilTheSaltGoodsAreDeveloped()
+        game.NewGame()
+        OpenArea()
+        Dim tile As Integer = game.Get(Function() Enumerable.Range(1, 35).First(Function(t) [Shared].Kingdom.FindPlot(20, t).Stat08 = 64))
+        game.Run(Sub()
+                     ' A finished mine on the salt, staffed by one farmer, and a city that knows the town.
+                     Plot(tile).Flag14 = True
+                     Plot(tile).Stat04 = 100
+                     Plot(tile).Stat05 = LabelTables.MapSpotType.Mine
+                     [Shared].Satisfaction.AssignCitizenId(New QuadCounter([Shared].TrialTitle) With {.ValueB = LabelTables.Occupation.Farmer, .ValueD = Plot(tile).Stat01})
+                     [Shared].Player.BoostCityScore(1, 10)
+                 End Sub)
+        ClickAction(tile, LabelTables.UnitAction.Contract)
+        Dim panel = GameFixture.Field(Area, "fContract")
+        ClickCell(CType(GameFixture.Field(panel, "List"), GridBox), 0)
+        game.RunAnswering(Sub() GameFixture.Click(Ok(panel)), "はい")
+        Assert.True([Shared].Stats.HasTask(Plot(tile).Stat01))
+
+        ' Each turn's produce goes to the contract as a trade; four trades of salt develop its goods.
+        For i As Integer = 1 To 4
+            Assert.False([Shared].Stats.IsAvailable(100))
+            game.Run(Sub()
+                         [Shared].Kingdom.ProcessTurn(New Collection)
+                         [Shared].Stats.ProcessEndOfDay(New Collection)
+                     End Sub)
+            Assert.Equal(i, [Shared].Stats.GetCount(64))
+        Next
+        Assert.True([Shared].Stats.IsAvailable(100))
+        Assert.True([Shared].Stats.IsAvailable(108))
+    End Sub
+
+    <Fact>
     Public Sub ACannonDeployedOnTheCityFiresAtATileAndLowersItsEncounters()
         game.NewGame()
         OpenArea()

@@ -81,10 +81,10 @@ Public Class NegotiationTests
     Public Sub PromoteIsRefusedWithoutTheMoneyOrAnOrder()
         game.NewGame()
         Dim panel = GameFixture.Field(Menu, "fAdvertise")
-        ' 5000 at the start: the cheapest city costs more, so checking it leaves OK disabled.
+        ' 5000 at the start: the far city (22000) costs more, so checking it leaves OK disabled.
         ClickIcon(0)
-        ClickCell(Grid(panel), 0)
-        Assert.True([Shared].Player.GetBuildCost(CInt(Grid(panel).GetCellByHeader(0, "ID"))) > [Shared].Player.Funds)
+        ClickCell(Grid(panel), 1)
+        Assert.True([Shared].Player.GetBuildCost(CInt(Grid(panel).GetCellByHeader(1, "ID"))) > [Shared].Player.Funds)
         Assert.False(Ok(panel).Enabled)
 
         ' With the money but no order left, OK says so and promotes nothing.
@@ -96,6 +96,20 @@ Public Class NegotiationTests
         Assert.Equal(1, ClickOk(panel))
         Assert.Equal(funds, [Shared].Player.Funds)
         Assert.Equal(2, [Shared].Player.GetCityRows().Count)
+    End Sub
+
+    <Fact>
+    Public Sub ANewGamePromotesTheNearCityWithItsOwnFundsAndTheNextTurnRaisesItsFame()
+        game.NewGame()
+        Dim panel = GameFixture.Field(Menu, "fAdvertise")
+        ClickIcon(0)
+        ClickCell(Grid(panel), 0)
+        Assert.True(Ok(panel).Enabled)
+        game.Run(Sub() GameFixture.Click(Ok(panel)))
+        Assert.Equal(2500, [Shared].Player.Funds)
+        game.Run(Sub() game.Town.HandleKeyDown(New KeyEventArgs(Keys.G)))
+        game.RunAnswering(Sub() GameFixture.Click(CType(GameFixture.Field(GameFixture.Field(game.Town, "fResult"), "BackButton"), Control)), "はい")
+        Assert.True([Shared].Player.GetCityScore(1) >= 4)
     End Sub
 
     <Fact>
