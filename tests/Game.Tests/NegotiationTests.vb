@@ -107,7 +107,7 @@ Public Class NegotiationTests
         Assert.True(Ok(panel).Enabled)
         game.Run(Sub() GameFixture.Click(Ok(panel)))
         Assert.Equal(2500, [Shared].Player.Funds)
-        game.Run(Sub() game.Town.HandleKeyDown(New KeyEventArgs(Keys.G)))
+        game.RunAnswering(Sub() game.Town.HandleKeyDown(New KeyEventArgs(Keys.G)), "はい")
         game.RunAnswering(Sub() GameFixture.Click(CType(GameFixture.Field(GameFixture.Field(game.Town, "fResult"), "BackButton"), Control)), "はい")
         Assert.True([Shared].Player.GetCityScore(1) >= 4)
     End Sub
