@@ -87,8 +87,8 @@ Public Class ContractPanel : Inherits ListPanelBase
     Private Sub Meireisyo() Handles Me.OkClicked
 
 
+        ' The order sheet is spent by AddTask, as RemoveTask spends one for releasing a contract.
         If [Shared].Player.HasSpareOrders() Then
-            [Shared].Player.AddTourists(1)
 
 
             For Each cmd As SevenCounterSet In cKeiyakuBase

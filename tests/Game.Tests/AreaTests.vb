@@ -276,8 +276,9 @@ Public Class AreaTests
                 End If
             Next
         Next
-        ' Part 33: three plains resources (64) in the home area.
-        Assert.Equal(3, game.Get(Function() Enumerable.Range(1, tiles).Count(Function(t) [Shared].Kingdom.FindPlot(20, t).Stat08 = 64)))
+        ' Part 33: salt (64) on every plains tile of the home area without forest, marsh or a site.
+        Assert.Equal(game.Get(Function() Enumerable.Range(1, tiles).Count(Function(t) [Shared].Kingdom.FindPlot(20, t).Stat07 = LabelTables.LandForm.Plains AndAlso [Shared].Kingdom.FindPlot(20, t).Stat17 = 0 AndAlso [Shared].Kingdom.FindPlot(20, t).Stat05 = 0)),
+                     game.Get(Function() Enumerable.Range(1, tiles).Count(Function(t) [Shared].Kingdom.FindPlot(20, t).Stat08 = 64)))
         ' Part 23: each road joins two neighbouring areas and meets an edge tile on both sides.
         For Each road As PairRecord In [Shared].Events.GetCosts()
             Dim x, y As Integer
@@ -497,9 +498,12 @@ Public Class AreaTests
         Dim panel = GameFixture.Field(Area, "fContract")
         Assert.True(game.Get(Function() CType(panel, Control).Visible))
         ClickCell(CType(GameFixture.Field(panel, "List"), GridBox), 0)
+        Dim used As Integer = [Shared].Player.Tourists
         game.RunAnswering(Sub() GameFixture.Click(Ok(panel)), "はい")
         Dim id As Integer = Plot(tile).Stat01
         Assert.True([Shared].Stats.HasTask(id))
+        ' One order sheet for the contract.
+        Assert.Equal(used + 1, [Shared].Player.Tourists)
 
         ' Under contract the tile is not demolished: 解体 releases the contract instead.
         Assert.Equal(1, ClickAction(tile, LabelTables.UnitAction.Dismantle, "はい"))

@@ -163,20 +163,21 @@ Public Class TownCommandTests
     Public Sub RenovateRaisesTheBuildingLevelForResourcesTimberAndAnOrderSheet()
         game.NewGame()
         game.Run(Sub()
-                     [Shared].Player.AddMaterials(100)
+                     [Shared].Player.AddMaterials(300)
                      [Shared].Stats.AddStock(88, 3)
                  End Sub)
         Dim materials = game.Get(Function() [Shared].Player.Materials)
         Dim sheets = game.Get(Function() Spent())
 
-        Assert.Equal(1, ClickAction(5, 2, LabelTables.BuildAction.Renovate, "はい"))
+        ' The government office: its level 2 takes 300 resources and three timber (the house's takes no timber).
+        Assert.Equal(1, ClickAction(5, 1, LabelTables.BuildAction.Renovate, "はい"))
 
-        Dim house = game.Get(Function() [Shared].Population.FindBuildingAt(5, 2))
-        Assert.Equal(2, house.Slot5)
-        Assert.Equal(91, house.Slot3)
-        Assert.Equal(2, house.Slot9)
+        Dim office = game.Get(Function() [Shared].Population.FindBuildingAt(5, 1))
+        Assert.Equal(2, office.Slot5)
+        Assert.Equal(2, office.Slot3)
+        Assert.Equal(2, office.Slot9)
         Assert.Equal(0, game.Get(Function() [Shared].Stats.GetStock(88)))
-        Assert.Equal(materials - 90, game.Get(Function() [Shared].Player.Materials))
+        Assert.Equal(materials - 300, game.Get(Function() [Shared].Player.Materials))
         Assert.Equal(sheets + 1, game.Get(Function() Spent()))
     End Sub
 
