@@ -70,12 +70,15 @@ Public Class GameFixture
     ''' since a panel dims what lies under it.
     ''' </summary>
     Public Shared Function WhitePixels(ByVal picture As Object, ByVal area As Rectangle) As Integer
-        Dim bmp As Bitmap = CType(CType(picture, PictureBox).Image, Bitmap)
+        Return CountPixels(CType(CType(picture, PictureBox).Image, Bitmap), area, Function(c) c.R > 230 AndAlso c.G > 230 AndAlso c.B > 230)
+    End Function
+
+    ''' <summary>The pixels of the bitmap within the area that pass the test.</summary>
+    Public Shared Function CountPixels(ByVal bmp As Bitmap, ByVal area As Rectangle, ByVal test As Func(Of Color, Boolean)) As Integer
         Dim n As Integer = 0
         For x As Integer = area.Left To area.Right - 1
             For y As Integer = area.Top To area.Bottom - 1
-                Dim c As Color = bmp.GetPixel(x, y)
-                If c.R > 230 AndAlso c.G > 230 AndAlso c.B > 230 Then n += 1
+                If test(bmp.GetPixel(x, y)) Then n += 1
             Next
         Next
         Return n

@@ -62,16 +62,6 @@ Public Class TownTurnTests
         Return game.Get(Function() CInt(GameFixture.Invoke(Report, "GetCount", key)))
     End Function
 
-    Private Function CountPixels(ByVal bmp As Bitmap, ByVal area As Rectangle, ByVal test As Func(Of Color, Boolean)) As Integer
-        Dim n As Integer = 0
-        For x As Integer = area.Left To area.Right - 1
-            For y As Integer = area.Top To area.Bottom - 1
-                If test(bmp.GetPixel(x, y)) Then n += 1
-            Next
-        Next
-        Return n
-    End Function
-
     <Fact>
     Public Sub NewGameResetsWhatTheTurnAndTheScreensRead()
         game.NewGame()
@@ -103,7 +93,7 @@ Public Class TownTurnTests
                                                    Using g As Graphics = Graphics.FromImage(bmp)
                                                        [Shared].DrawStatusBar(g)
                                                    End Using
-                                                   Return CountPixels(bmp, New Rectangle(200, 0, 100, 20), Function(c) c.R > 150 AndAlso c.G < 90 AndAlso c.B < 90)
+                                                   Return GameFixture.CountPixels(bmp, New Rectangle(200, 0, 100, 20), Function(c) c.R > 150 AndAlso c.G < 90 AndAlso c.B < 90)
                                                End Using
                                            End Function)
                        End Function
@@ -128,7 +118,7 @@ Public Class TownTurnTests
         Mouse("OnMouseUp", MouseButtons.Left, 500, 250)
         Assert.False(TownField(Of Boolean)("MapMove"))
         ' The release draws the status bar again (its funds in white), which the drag leaves off.
-        Assert.True(game.Get(Function() CountPixels(CType(Disp.Image, Bitmap), New Rectangle(200, 0, 100, 20), Function(c) c.R > 230 AndAlso c.G > 230 AndAlso c.B > 230)) > 0)
+        Assert.True(game.Get(Function() GameFixture.WhitePixels(Disp, New Rectangle(200, 0, 100, 20))) > 0)
         Mouse("OnMouseMove", MouseButtons.None, 400, 200)
         Assert.Equal(x0 + 100, TownField(Of Integer)("MapX"))
     End Sub
