@@ -91,23 +91,13 @@ Public Class AreaTests
     ''' </summary>
     Private Function RunClosingResults(ByVal action As Action, ParamArray answers() As String) As Integer
         If answers.Length = 0 Then answers = {"はい"}
-        Return game.RunAnswering(Sub()
-                                     Dim search = GameFixture.Field(Area, "fSearch")
-                                     Dim t As New Windows.Forms.Timer With {.Interval = 200}
-                                     AddHandler t.Tick, Sub()
-                                                            If CBool(GameFixture.Field(search, "bMenuOpen")) Then
-                                                                closedResults += 1
-                                                                GameFixture.Invoke(search, "cmdMenu_Click", Nothing, EventArgs.Empty)
-                                                            End If
-                                                        End Sub
-                                     t.Start()
-                                     Try
-                                         action()
-                                     Finally
-                                         t.Stop()
-                                         t.Dispose()
-                                     End Try
-                                 End Sub, answers)
+        Dim search = GameFixture.Field(Area, "fSearch")
+        Return game.RunAnswering(Sub() game.RunLooking(action, 200, Sub()
+                                                                        If CBool(GameFixture.Field(search, "bMenuOpen")) Then
+                                                                            closedResults += 1
+                                                                            GameFixture.Invoke(search, "cmdMenu_Click", Nothing, EventArgs.Empty)
+                                                                        End If
+                                                                    End Sub), answers)
     End Function
 
     ''' <summary>都市へ戻る, G and the report's 戻る, then Q: the next turn, back on the area screen.</summary>

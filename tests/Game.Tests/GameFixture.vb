@@ -13,6 +13,7 @@ Public Class GameFixture
     Public Sub New()
         Dim shown As New ManualResetEvent(False)
         uiThread = New Thread(Sub()
+                                  Application.AddMessageFilter(New NoPointer())
                                   Form = New MainForm()
                                   AddHandler Form.Shown, Sub() shown.Set()
                                   Application.Run(Form)
@@ -116,31 +117,55 @@ Public Class GameFixture
     ''' </summary>
     Public Function RunAnswering(ByVal action As Action, ParamArray answers() As String) As Integer
         Dim answered As Integer = 0
-        Dim timer As Windows.Forms.Timer = Nothing
-        Run(Sub()
-                timer = New Windows.Forms.Timer With {.Interval = 300}
-                AddHandler timer.Tick, Sub()
-                                           Dim text As String = answers(Math.Min(answered, answers.Length - 1))
-                                           Dim labels = VisibleLabels(text)
-                                           Dim scene = CType(Field(Field(Town, "fScene"), "Disp"), PictureBox)
-                                           If labels.Count > 0 Then
-                                               answered += 1
-                                               Click(labels(0))
-                                           ElseIf scene.Visible Then
-                                               ' A scene is playing: a click shows its next line.
-                                               Invoke(scene, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
-                                           End If
-                                       End Sub
-                timer.Start()
-                Try
-                    action()
-                Finally
-                    timer.Stop()
-                    timer.Dispose()
-                End Try
-            End Sub)
+        RunLooking(action, 300, Sub()
+                                    Dim text As String = answers(Math.Min(answered, answers.Length - 1))
+                                    Dim labels = VisibleLabels(text)
+                                    Dim scene = CType(Field(Field(Town, "fScene"), "Disp"), PictureBox)
+                                    If labels.Count > 0 Then
+                                        answered += 1
+                                        Click(labels(0))
+                                    ElseIf scene.Visible Then
+                                        ' A scene is playing: a click shows its next line.
+                                        Invoke(scene, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+                                    End If
+                                End Sub)
         Return answered
     End Function
+
+    ''' <summary>
+    ''' Runs a step on the UI thread while a thread-pool timer posts the look to that thread every
+    ''' interval (ms), where the waits of the game's dialogs and scenes run it; a look is skipped
+    ''' while the last one runs. The thread-pool timer counts on the steady clock; a Windows Forms
+    ''' timer under Mono ticks from the UI thread's timer list by the wall clock, and one run stalled
+    ''' there, a scene waiting for a click that no tick gave.
+    ''' </summary>
+    Public Sub RunLooking(ByVal action As Action, ByVal interval As Integer, ByVal look As Action)
+        Dim busy As Boolean = False
+        Dim done As Boolean = False
+        Dim once As Action = Sub()
+                                 If done OrElse busy Then Return
+                                 busy = True
+                                 Try
+                                     look()
+                                 Finally
+                                     busy = False
+                                 End Try
+                             End Sub
+        Using poll As New Threading.Timer(Sub()
+                                               Try
+                                                   If Not done Then Form.BeginInvoke(once)
+                                               Catch ex As InvalidOperationException
+                                               End Try
+                                           End Sub, Nothing, interval, interval)
+            Run(Sub()
+                    Try
+                        action()
+                    Finally
+                        done = True
+                    End Try
+                End Sub)
+        End Using
+    End Sub
 
     ''' <summary>
     ''' A new game as 始めから gives it (TownScreen.BeginSession): the prompt answered はい and the
@@ -157,6 +182,24 @@ Public Class GameFixture
         End Try
         uiThread.Join(30000)
     End Sub
+
+    ''' <summary>
+    ''' Drops the X server's mouse messages: the fixture gives its input through the controls'
+    ''' handlers, and under Xvfb the pointer moves only where the game itself sets Cursor.Position.
+    ''' Those moves would run the game's hover code on the UI thread while a test reads the game's
+    ''' state on its own thread, and both draw on MiscTools' one Random, which is not thread-safe:
+    ''' once two threads met in it, a test's FindUnit and the area's hover both spun for ever in
+    ''' BoundedCounter.SetValue, waiting for a free slot.
+    ''' </summary>
+    Private Class NoPointer
+        Implements IMessageFilter
+
+        Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
+            ' Non-client and client mouse messages, hover and leave, and Mono's mouse enter.
+            Return (m.Msg >= &HA0 AndAlso m.Msg <= &HAD) OrElse (m.Msg >= &H200 AndAlso m.Msg <= &H20E) OrElse
+                (m.Msg >= &H2A1 AndAlso m.Msg <= &H2A3) OrElse m.Msg = &H401
+        End Function
+    End Class
 End Class
 
 <CollectionDefinition("game")>
