@@ -153,16 +153,17 @@ Public Class AreaTests
         Return Plot(City()).Stat12
     End Function
 
-    ''' <summary>A plains tile next to the city without forest or marsh (at least one is open in a new game).</summary>
+    ''' <summary>A plains tile next to the city without forest, marsh or a spot such as a labyrinth (at least one is open in a new game).</summary>
     Private Function OpenPlainsNeighbour() As Integer
         For Each t As Integer In {City() - 7, City() + 7, City() - 1, City() + 1}
             Dim p = Plot(t)
-            If p.Flag14 AndAlso p.Stat07 = LabelTables.LandForm.Plains AndAlso p.Stat17 = 0 Then Return t
+            If p.Flag14 AndAlso p.Stat07 = LabelTables.LandForm.Plains AndAlso p.Stat17 = 0 AndAlso p.Stat05 = 0 Then Return t
         Next
         ' None by chance: make the first neighbour so, as the generator may.
         game.Run(Sub()
                      Plot(City() - 1).Stat07 = LabelTables.LandForm.Plains
                      Plot(City() - 1).Stat17 = 0
+                     Plot(City() - 1).Stat05 = 0
                  End Sub)
         Return City() - 1
     End Function
