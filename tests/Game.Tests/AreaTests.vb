@@ -49,9 +49,8 @@ Public Class AreaTests
     End Sub
 
     ''' <summary>
-    ''' The mouse leaves the tiles and comes onto the given one, on the UI thread. A step reads what
-    ''' the hover showed in the same call: the game moves the real pointer onto its dialogs' はい,
-    ''' and the pointer's own moves over the map would otherwise hover other tiles in between.
+    ''' The mouse leaves the tiles and comes onto the given one, on the UI thread, so that the tile
+    ''' is hovered anew even when it was the last one hovered.
     ''' </summary>
     Private Sub HoverNow(ByVal tile As Integer)
         Dim p As Point = Centre(tile)

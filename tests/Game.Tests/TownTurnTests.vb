@@ -35,17 +35,6 @@ Public Class TownTurnTests
         game.Run(Sub() GameFixture.Invoke(Disp, handler, New MouseEventArgs(button, 1, x, y, 0)))
     End Sub
 
-    ''' <summary>
-    ''' The X pointer off the window, so that no real mouse move (one Mono sends when a window
-    ''' appears under it) selects a block or scrolls the map between a test's own moves.
-    ''' </summary>
-    Private Sub PointerAway()
-        game.Run(Sub()
-                     Cursor.Position = New Point(0, 0)
-                     Application.DoEvents()
-                 End Sub)
-    End Sub
-
     ''' <summary>G, as the town's key for 次 (a warning answered はい): the turn runs and its report opens.</summary>
     Private Sub NextTurn()
         game.RunAnswering(Sub() Key(Keys.G), "はい")
@@ -107,7 +96,6 @@ Public Class TownTurnTests
     <Fact>
     Public Sub DraggingWithTheLeftButtonScrollsTheMapUntilReleased()
         game.NewGame()
-        PointerAway()
         Dim x0 As Integer = TownField(Of Integer)("MapX")
         Dim y0 As Integer = TownField(Of Integer)("MapY")
         Mouse("OnMouseDown", MouseButtons.Left, 600, 300)
@@ -126,7 +114,6 @@ Public Class TownTurnTests
     <Fact>
     Public Sub HoveringABlockShowsItsInformationAndActions()
         game.NewGame()
-        PointerAway()
         game.Run(Sub()
                      GameFixture.Invoke(Disp, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 1200, 650, 0))
                      GameFixture.Invoke(game.Town, "MapPaint")
