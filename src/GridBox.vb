@@ -400,6 +400,8 @@ Public Class GridBox
         Me.Items = columns
         Me.headers = rows
         Me.selectItemNum = checkOnClick
+        '先頭が「選択」列ならその列にチェックを持ち、なければどの列にも持たない
+        Me.CheckNum = If(columns.Count > 0 AndAlso CType(columns("header1"), ColumnDefinition).FieldName = "選択", 0, -1)
         Me.nowTitleNum = columns.Count - 1
         'カラムの左端の座標とカラム全体の幅
         ReDim Me.titleLine(Math.Max(Me.nowTitleNum, 0))

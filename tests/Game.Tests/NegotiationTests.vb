@@ -203,6 +203,8 @@ Public Class NegotiationTests
         ClickCell(Grid(panel), 0, 10)
         Assert.Equal("4", Grid(panel).GetCellByHeader(0, "処分数"))
         Assert.Equal("1", Grid(panel).GetCellByHeader(0, "在庫"))
+        ' The list has no 選択 column: a click keeps the goods' name in its first cell.
+        Assert.Equal([Shared].Events.FindFaction(1).Title, Grid(panel).GetCellByHeader(0, "商品"))
         Dim funds = [Shared].Player.Funds
         Assert.Equal(1, ClickOk(panel))
         Assert.Equal(funds + 4 * 5, [Shared].Player.Funds)

@@ -35,8 +35,8 @@ Public Class SaveLoadTests
         game.Run(Sub() ClickRowOnUiThread(row))
     End Sub
 
-    Private Sub ClickRowOnUiThread(ByVal row As Integer)
-        Dim grid = ScreenPart("cList")
+    Private Sub ClickRowOnUiThread(ByVal row As Integer, Optional ByVal grid As Control = Nothing)
+        If grid Is Nothing Then grid = ScreenPart("cList")
         GameFixture.Invoke(grid, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 100, 30 + row * 20, 0))
         GameFixture.Invoke(grid, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 100, 30 + row * 20, 0))
     End Sub
@@ -345,6 +345,10 @@ Public Class SaveLoadTests
         game.Run(Sub() GameFixture.Click(tabs(Array.IndexOf(names, "都市"))))
         Dim firstCity = CType([Shared].Events.GetEvents()(1), ElevenPartRecord)
         Assert.Equal(CStr(firstCity.Value1), game.Get(Function() grid.GetCellByHeader(0, "ID")))
+        ' No 情報 list has a 選択 column: a click on a row leaves the city's name in place.
+        Dim cityName = game.Get(Function() grid.GetCellByHeader(0, "都市"))
+        game.Run(Sub() ClickRowOnUiThread(0, grid))
+        Assert.Equal(cityName, game.Get(Function() grid.GetCellByHeader(0, "都市")))
     End Sub
 
     <Fact>
