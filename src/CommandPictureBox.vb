@@ -171,10 +171,10 @@ Public Class PictureListBox
         Using cg As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(MyBase.Image)
             '親がPictureBoxの場合
 
-            If Not (Me.Parent Is Nothing) Then
-                Dim p As System.Windows.Forms.PictureBox = DirectCast(Me.Parent, System.Windows.Forms.PictureBox)
+            Dim p As System.Windows.Forms.PictureBox = TryCast(Me.Parent, System.Windows.Forms.PictureBox)
+            If Not (p Is Nothing) AndAlso Not (p.Image Is Nothing) Then
                 ' Copies the part of the parent's image under this control so the list looks
-                ' transparent. The parent must be a PictureBox with an image, or this line throws.
+                ' transparent. It is skipped unless the parent is a PictureBox with an image.
                 cg.DrawImage(p.Image, 0, 0, New Rectangle(Me.Left, Me.Top, Me.Width, Me.Height), GraphicsUnit.Pixel)
             End If
 
@@ -213,7 +213,7 @@ Public Class PictureListBox
                         ' Centers the text across ContentWidth. Example: ContentWidth 200 and text
                         ' width 80 put it at OffsetX + 60.
                         gp.AddString(cb.Text, _
-                                     New System.Drawing.FontFamily("MS UI Gothic"), _
+                                     f.FontFamily, _
                                      CInt(System.Drawing.FontStyle.Regular), _
                                      CSng(Me._fontSize), _
                                      New Point(Me._offsetX + ((Me._contentWidth - bound.Width) \ 2), yy), _
@@ -253,7 +253,9 @@ Public Class PictureListBox
 
         ' Redraw draws onto this canvas, so Image must exist before LoadRows or any mouse move.
         If Not MyBase.Image Is Nothing Then
+            Dim oldImage As System.Drawing.Image = MyBase.Image
             MyBase.Image = Nothing
+            oldImage.Dispose()
         End If
 
         'Bitmapの作成
