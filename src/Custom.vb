@@ -455,8 +455,9 @@ Public Class ImageSlider
 
     Private Sub Coリフレッシュ画像()
         ' Graphics.FromImage needs Me.Image, which this class only creates in the SizeChanged
-        ' handler. Setting Maximum, Minimum or Value before the first size change reaches this
-        ' line with no image.
+        ' handler. Setting Maximum, Minimum or Value before the first size change skips the
+        ' redraw here.
+        If IsNothing(Me.Image) = True Then Exit Sub
         Using buf_Graphics As Graphics = Graphics.FromImage(Me.Image)
             Dim ParentPicture As PictureBox
 
@@ -687,7 +688,9 @@ Public Class ImageSlider
         ' The backing bitmap is rebuilt at the new size on every resize. New Bitmap throws if
         ' Width or Height is not positive.
         If Me.Image IsNot Nothing Then
+            Dim oldImage As Image = Me.Image
             Me.Image = Nothing
+            oldImage.Dispose()
         End If
         Dim buf_bitmap_tra As New Bitmap(Me.Width, Me.Height)
         'SetResolutionメソッドは必須
