@@ -147,8 +147,7 @@ Public Class ColumnComparer
             ' "10"; otherwise the text is compared.
             If IsNumeric(leftRow.GetText(column)) AndAlso IsNumeric(rightRow.GetText(column)) Then
                 ' Only the sign of the difference matters to the caller.
-                result = Integer.Parse(leftRow.GetText(column)) - _
-                            Integer.Parse(rightRow.GetText(column))
+                result = CDbl(leftRow.GetText(column)).CompareTo(CDbl(rightRow.GetText(column)))
             Else
                 result = String.Compare(leftRow.GetText(column), rightRow.GetText(column))
             End If
