@@ -51,23 +51,18 @@ Module GeometryUtil
         If (P1.X - P3.X) * (P1.Y - P2.Y) = (P1.X - P2.X) * (P1.Y - P3.Y) Then Return False
 
 
-        ' Centroid rounded to whole pixels by CInt, e.g. (0,0), (6,0), (0,3) gives (2,1).
-        Dim iGX As New Point
-        iGX.X = CInt(((P1.X + P2.X + P3.X) / 3))
-        iGX.Y = CInt(((P1.Y + P2.Y + P3.Y) / 3))
-
-        '点Pと重心Gは辺P1P2に対して同じ側にあります。
-        If PointPoArea(P1, P2, P, iGX) < 0 Then
+        '点Pと重心Gは辺P1P2に対して同じ側にあります（重心Gは頂点P3と同じ側）。
+        If PointPoArea(P1, P2, P, P3) < 0 Then
             Return False
         End If
 
-        '点Pと重心Gは辺P1P3に対して同じ側にあります。
-        If PointPoArea(P1, P3, P, iGX) < 0 Then
+        '点Pと重心Gは辺P1P3に対して同じ側にあります（重心Gは頂点P2と同じ側）。
+        If PointPoArea(P1, P3, P, P2) < 0 Then
             Return False
         End If
 
-        '点Pと重心Gは辺P2P3に対して同じ側にあります。
-        If PointPoArea(P2, P3, P, iGX) < 0 Then
+        '点Pと重心Gは辺P2P3に対して同じ側にあります（重心Gは頂点P1と同じ側）。
+        If PointPoArea(P2, P3, P, P1) < 0 Then
             Return False
         End If
 
