@@ -471,7 +471,11 @@ Public Class GridBox
 
         End If
 
-        If Not IsNothing(Me.Image) Then Me.Image = Nothing
+        If Not IsNothing(Me.Image) Then
+            Dim oldImage As Image = Me.Image
+            Me.Image = Nothing
+            oldImage.Dispose()
+        End If
 
         Dim bmp As Bitmap = New Bitmap(width, height)
         '水平解像度と垂直解像度を設定する
@@ -480,7 +484,11 @@ Public Class GridBox
 
         Me.ClientSize = New Size(bmp.Width, bmp.Height)
 
-        If Not IsNothing(Me.ScrollBar.Image) Then Me.ScrollBar.Image = Nothing
+        If Not IsNothing(Me.ScrollBar.Image) Then
+            Dim oldThumb As Image = Me.ScrollBar.Image
+            Me.ScrollBar.Image = Nothing
+            oldThumb.Dispose()
+        End If
         Dim bmp2 As Bitmap = New Bitmap(Me.scrollbarW - 2, bmp.Height - 2)
         'ビットマップに対応するGraphicsの取得
         Using g As Graphics = Graphics.FromImage(bmp2)
@@ -653,14 +661,14 @@ Public Class GridBox
                 ' The icon sheet is split into Spacing frames stacked vertically, each this many
                 ' pixels tall.
                 Dim pitctureH As Integer = tab.GetImage().Height \ tab.Spacing
-                Dim imageTop As Integer = toppos + ((mapH - tab.GetImage().Height) \ 2)
+                Dim imageTop As Integer = toppos + ((mapH - pitctureH) \ 2)
                 Dim lefpos As Integer = leftpos
                 If tab.HeaderAlignment = StringAlignment.Center Then
                     lefpos = lefpos + ((mapW - tab.GetImage().Width) \ 2)
                 ElseIf tab.HeaderAlignment = StringAlignment.Far Then
                     lefpos = lefpos + ((mapW - tab.GetImage().Width))
                 End If
-                g.DrawImage(tab.GetImage(), lefpos, imageTop, New Rectangle(0, pitctureH * abf(col) * pitctureH, tab.GetImage().Width, pitctureH), GraphicsUnit.Pixel)
+                g.DrawImage(tab.GetImage(), lefpos, imageTop, New Rectangle(0, pitctureH * CInt(abf(col)), tab.GetImage().Width, pitctureH), GraphicsUnit.Pixel)
 
         End Select
 
@@ -875,7 +883,7 @@ Public Class GridBox
         Dim newPos As Integer = 0   ' 枠の行番号
 
         'マウスがセル範囲にあるかどうか
-        If e.X >= Me.colNameH AndAlso e.X < Me.headerW _
+        If e.X >= 0 AndAlso e.X < Me.headerW _
                     AndAlso e.Y >= Me.colNameH AndAlso e.Y < Me.Height Then
             bClickHeader = True
         Else
@@ -908,8 +916,7 @@ Public Class GridBox
         End If
 
         '行の判定
-        newPos = CInt(Math.Ceiling((e.Y - Me.colNameH) / Me.itemH))
-        If Me.colNameH = 0 Then newPos = newPos + 1
+        newPos = CInt(Math.Floor((e.Y - Me.colNameH) / Me.itemH)) + 1
         '座標の内容をセットしてカーソルが行範囲内にあるときのイベントを発生
 
         If e.Y < Me.colNameH OrElse newPos < 1 Then
