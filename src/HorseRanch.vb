@@ -1379,9 +1379,9 @@ Partial Public Class HorseRanch
                         Dim t As Integer = 0
                         ' The order of the arguments changes the score; see EvaluateMatch.
                         If sm = BreedingRole.Male Then
-                            t = EvaluateMatch(svp, tgt)
-                        Else
                             t = EvaluateMatch(tgt, svp)
+                        Else
+                            t = EvaluateMatch(svp, tgt)
                         End If
 
                         row.AppendText = t
