@@ -21,6 +21,9 @@ Public Class InputDialog
     Private state As InteractionState
     Private moveCursor As Boolean = True
     Private waiting As Boolean = False
+    Private inputFont As Font
+    Private cancelFont As Font
+    Private okFont As Font
 
     Public Event Dismissed As DismissedHandler
 
@@ -209,6 +212,9 @@ Public Class InputDialog
         If sourcePicture IsNot Nothing Then
             ' The snapshot is retaken on every show; without SetSourcePicture before the first
             ' show, background stays Nothing and DrawBackground cannot draw.
+            If background IsNot Nothing Then
+                background.Dispose()
+            End If
             background = GraphicsHelpers.CaptureControlBitmap(sourcePicture)
         End If
         Using gr As Graphics = Graphics.FromImage(Disp.Image)
@@ -265,6 +271,9 @@ Public Class InputDialog
         ' Dismissed fires while the Show call is still on the stack.
         waiting = False
         Disp.Visible = False
+        cText.Visible = False
+        cList.Visible = False
+        cSlider.Visible = False
         RaiseEvent Dismissed()
     End Sub
     'クラス破棄
@@ -400,7 +409,10 @@ Public Class InputDialog
         Dim edge As Point = GetDialogLocation()
         Dim t As TextBox = cText
         t.Visible = True
-        t.Font = New Font("MS UI Gothic", InputFontSize)
+        Dim oldInputFont As Font = inputFont
+        inputFont = New Font("MS UI Gothic", InputFontSize)
+        t.Font = inputFont
+        If oldInputFont IsNot Nothing Then oldInputFont.Dispose()
         t.Text = ""
         n = TextBoxLeft + edge.X
         n2 = TextBoxTop + edge.Y
@@ -408,7 +420,7 @@ Public Class InputDialog
         If TextBoxTop = 0 Then n2 += CanvasHeight \ 2
         t.Location = New Point(n, n2)
         Dim width As Integer = TextBoxWidth
-        If width = 0 Then width = CanvasWidth - n * 2
+        If width = 0 Then width = CanvasWidth - (n - edge.X) * 2
         t.Size = New Size(width, TextBoxHeight)
         t.Enabled = True
     End Sub
@@ -424,7 +436,10 @@ Public Class InputDialog
         Dim b As Label = lblCancel
         b.Visible = ShowCancel
         If b.Visible Then
-            b.Font = New Font("MS UI Gothic", LabelFontSize)
+            Dim oldCancelFont As Font = cancelFont
+            cancelFont = New Font("MS UI Gothic", LabelFontSize)
+            b.Font = cancelFont
+            If oldCancelFont IsNot Nothing Then oldCancelFont.Dispose()
             b.Size = New Size(CancelWidth, CancelHeight)
             b.ForeColor = LabelColor
             n = CancelLeft + edge.X
@@ -442,7 +457,10 @@ Public Class InputDialog
         With okLabel
             .Visible = True
             .Size = New Size(OkWidth, OkHeight)
-            .Font = New Font("MS UI Gothic", LabelFontSize)
+            Dim oldOkFont As Font = okFont
+            okFont = New Font("MS UI Gothic", LabelFontSize)
+            .Font = okFont
+            If oldOkFont IsNot Nothing Then oldOkFont.Dispose()
             .Text = OkText
             .Enabled = False
             .ForeColor = LabelColor
@@ -505,6 +523,8 @@ Public Class InputDialog
         If cf IsNot Nothing Then
             currentKind = CallbackKind.TextInput
             callback = cf
+        Else
+            currentKind = CallbackKind.None
         End If
         cText.Focus()
         Call WaitForClose()
@@ -542,6 +562,8 @@ Public Class InputDialog
         If cf IsNot Nothing Then
             currentKind = CallbackKind.SliderInput
             callback = cf
+        Else
+            currentKind = CallbackKind.None
         End If
         cSlider(True) = ch
         Call WaitForClose()
