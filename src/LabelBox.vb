@@ -130,7 +130,8 @@ Public Class LabelBox
     ''' <summary>画面再描画</summary>
     Public Sub Redraw()
 
-        ' Needs Image to be set, which SizeChanged provides; Graphics.FromImage throws on Nothing.
+        ' Needs Image to be set, which SizeChanged provides; nothing is drawn until then.
+        If Image Is Nothing Then Return
         Using g As Graphics = Graphics.FromImage(Image)
             If Me.Parent IsNot Nothing Then
                 ' The parent must be a PictureBox with an Image, or the cast or draw fails. The
@@ -182,7 +183,9 @@ Public Class LabelBox
 
     Private Sub PictureBox_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         If Image IsNot Nothing Then
+            Dim oldImage As System.Drawing.Image = Me.Image
             Me.Image = Nothing
+            oldImage.Dispose()
         End If
 
         ' A new bitmap is made on every resize. A width or height of 0 makes the Bitmap
