@@ -12,8 +12,8 @@ Public Class MainForm
 
     Private Sub Form1_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Call UiFonts.ReleaseAll()
-        [Shared].Config("left") = CStr(Me.Left)
-        [Shared].Config("top") = CStr(Me.Top)
+        [Shared].Config("left") = CStr(If(Me.WindowState = Windows.Forms.FormWindowState.Minimized, Me.RestoreBounds.Left, Me.Left))
+        [Shared].Config("top") = CStr(If(Me.WindowState = Windows.Forms.FormWindowState.Minimized, Me.RestoreBounds.Top, Me.Top))
         Call [Shared].Config.Save()
         Call SoundToolsNative.STEnd()
     End Sub
