@@ -117,7 +117,7 @@ Public Class ProductPanel
 
         ' HoverEntered and HoverLeft fire only when the hover state changes, so further movement
         ' inside the slot raises nothing.
-        If _left <= e.X AndAlso e.X < _left + _width AndAlso _top <= e.Y AndAlso e.Y <= _top + _height Then
+        If _left <= e.X AndAlso e.X < _left + _width AndAlso _top <= e.Y AndAlso e.Y < _top + _height Then
             If _isHovered = False Then
                 _isHovered = True
                 RaiseEvent HoverEntered(Index)
