@@ -479,7 +479,7 @@ Public Class ResourcePanel
     End Function
 
     ''' <summary>
-    ''' This returns "" when no row matches. Otherwise the field is passed through CInt and back
+    ''' This returns "" when no row matches or the field is not numeric. Otherwise the field is passed through CInt and back
     ''' to text, so "0400" comes back as "400".
     ''' </summary>
     Private Function GetNumberText(ByVal key As String, ByVal index As Integer) As String
@@ -487,7 +487,9 @@ Public Class ResourcePanel
 
         For Each row As FieldRow In 報告書データ
             If row.GetText(0) = key Then
-                result = CStr(CInt(row.GetText(index)))
+                If IsNumeric(row.GetText(index)) Then
+                    result = CStr(CInt(row.GetText(index)))
+                End If
                 Exit For
             End If
         Next
