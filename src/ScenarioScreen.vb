@@ -107,6 +107,7 @@ Public Class ScenarioScreen
 
         ' Reset here so that a Cancel from an earlier scene does not end this one at once.
         SkipFlg = False
+        GetImageFlg = False
 
         NowSceneID = SceneID
         Using g = Graphics.FromImage(Disp.Image)
@@ -149,7 +150,7 @@ Public Class ScenarioScreen
                                 NowBack = _s(1)
                             End If
                         Case "getimage"
-                            ' GetImageFlg stays set until a later "image" command, so Back keeps
+                            ' GetImageFlg stays set until a later "image" command or the next Play, so Back keeps
                             ' drawing GetImageBm instead of NowBack. The handler receives the
                             ' bitmap ByRef and may replace it.
                             GetImageFlg = True
