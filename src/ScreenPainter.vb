@@ -193,7 +193,6 @@ Module ScreenPainter
                                             posX -= 50
                                         Else
                                             filename &= "0"
-                                            行動番号 = 0
                                         End If
                                     ElseIf 行動位置 = LabelTables.TrapKind.BearTrap Then
                                         Exit Select
