@@ -409,7 +409,10 @@ Public Class SelectionGrid
         ' Handles Scroll handlers to the new bar.
         If Scroll IsNot Nothing Then
             MyBase.Controls.Remove(Scroll)
+            Dim oldBar As Image = Scroll.Image
+            Scroll.Image = Nothing
             Scroll.Dispose()
+            If oldBar IsNot Nothing Then oldBar.Dispose()
         End If
 
         Scroll = New Windows.Forms.PictureBox()
@@ -486,7 +489,11 @@ Public Class SelectionGrid
     ''' </summary>
     Private Sub ResetImage()
 
-        If IsNothing(Me.Image) = False Then Me.Image = Nothing
+        If IsNothing(Me.Image) = False Then
+            Dim oldImage As Image = Me.Image
+            Me.Image = Nothing
+            oldImage.Dispose()
+        End If
 
         Dim tmp_pb As Bitmap = Nothing
 
@@ -553,7 +560,7 @@ Public Class SelectionGrid
             ' The thumb is never made shorter than 10 pixels.
             If (Me.Height - 2) * v1 < 10 Then
                 tmp_slide.Size = New Size(_scrollBarWidth - 2, 10)
-                _scrollRatio = (Me.Height - 2 - tmp_slide.Height) / (rc - 2)
+                _scrollRatio = (Me.Height - 2 - tmp_slide.Height) / (rc - _rowCount)
             Else
                 tmp_slide.Size = New Size(_scrollBarWidth - 2, (Me.Height - 2) * v1)
                 _scrollRatio = (Me.Height - 2 - tmp_slide.Height) / (rc + 0 - _rowCount + 0)
@@ -809,7 +816,7 @@ Public Class SelectionGrid
             'ノーマル
             MiscTools.DrawTintedRectangle(g, New Point(L, T), New Size(_cellWidth, _cellHeight), _borderColor, _overlayAlpha)
 
-            RaiseEvent CellPainting(g, Index, ID, Selected, L, T, _cellWidth, _cellHeight)
+            RaiseEvent CellPainting(g, Index + (_scrollOffset * _columnCount), ID, Selected, L, T, _cellWidth, _cellHeight)
 
             If _showCellBorders = True Then
                 DrawCellBorder(g, L, T, Selected)
@@ -856,7 +863,7 @@ Public Class SelectionGrid
             For Column As Int32 = 0 To _columnCount - 1
                 ' Horizontally, column c covers (w+g)*c < X <= w*(c+1) + g*c, so with the
                 ' defaults column 1 is 86 to 165 and the gaps belong to no column.
-                If ((_cellWidth + _horizontalGap) * Column < e.X AndAlso _cellWidth * (Column + 1) + (_horizontalGap * Column) >= e.X) AndAlso ((_cellHeight + _verticalGap) * Row < e.Y AndAlso _cellHeight * (Row + 1) + (_verticalGap * Row) <> 0) Then
+                If ((_cellWidth + _horizontalGap) * Column < e.X AndAlso _cellWidth * (Column + 1) + (_horizontalGap * Column) >= e.X) AndAlso ((_cellHeight + _verticalGap) * Row < e.Y AndAlso _cellHeight * (Row + 1) + (_verticalGap * Row) >= e.Y) Then
                     nk = Row * _columnCount + Column + (_scrollOffset * _columnCount) + 1
 
                     ' Empty cells after the last item on the final page count as no item.
