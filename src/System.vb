@@ -328,10 +328,6 @@ Module GraphicsHelpers
                 End With
                 pw_getLenIndex += 1
             Next
-            Dim pw_rc As New StringFormat
-            pw_rc.Alignment = StringAlignment.Near
-            pw_rc.LineAlignment = StringAlignment.Center
-            pw_rc.FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.NoClip
             ' With drawOverflow False, a line wider than bounds is skipped entirely rather than
             ' clipped. Each line is tested on its own.
             If drawOverflow OrElse Not (bounds.Width < pw_totalLen) Then
