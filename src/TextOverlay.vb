@@ -235,6 +235,8 @@ Public Class TextOverlay : Inherits PictureBox
                 Dim r As String = mKObj.CurrentText
                 If IsNumeric(r) Then ShowNumberInput = CInt(r)
             End If
+			mKObj.DisposeResources()
+			mKObj = Nothing
 		End With
 	End Function
 	''パスの検証
