@@ -89,16 +89,14 @@ Public Class FileHelper
         Dim bs As Byte() = ReadAllBytes(path)
         Dim ms As New MemoryStream(bs)
         Dim dy2 As Bitmap = New Bitmap(ms)
-        Call ms.Close()
-        Call ms.Dispose()
+        ' The Bitmap reads from ms for as long as it lives, so ms is left open here.
         Return dy2
     End Function
 
     Public Function ReadAllText(ByVal path As String) As String
         Dim str As String = ""
-        ' Reads with Encoding.Default, the system ANSI code page, while the writers here use
-        ' Shift_JIS.
-        Using sr2 As New StreamReader(path, Encoding.Default)
+        ' Reads with Shift_JIS, the same encoding the writers here use.
+        Using sr2 As New StreamReader(path, Encoding.GetEncoding("shift_jis"))
             While sr2.EndOfStream = False
                 Dim s As String = sr2.ReadLine()
                 ' Lines are rejoined with CrLf and the final line break is dropped. Leading empty
