@@ -166,6 +166,31 @@ Public Class HorseTests
     End Sub
 
     <Fact>
+    Public Sub BreedingByStallionScoresEachMareAsTheDam()
+        game.NewGame()
+        Dim mare As ControllerSettings = [Shared].Turns.FindHorse(2)
+        game.Run(Sub()
+                     For i As Integer = 0 To 4
+                         mare(i) = (i = 0)
+                         mare.SetFlagB(i, False)
+                         mare.SetFlagC(i, False)
+                     Next
+                     mare.Range = 100
+                 End Sub)
+        Command(5)
+        Dim p = Panel("fHorseRating")
+        Pick(p, 0)
+        Ok(p)
+        Dim mating As Control = CType(GameFixture.Field(p, "fTargetHorse"), Control)
+        Dim score = Function() CInt(game.Get(Function() CType(GameFixture.Field(mating, "List"), GridBox).GetCellByHeader(RowOf(mating, 2), "相性")))
+        Dim young As Integer = score()
+        ' A dam with under 30 turns left adds 31 - Range for each of her traits.
+        game.Run(Sub() mare.Range = 25)
+        Ok(p)
+        Assert.Equal(young + 6, score())
+    End Sub
+
+    <Fact>
     Public Sub GoodsRouteStoresRouteAndGoodsAndRunsOn()
         game.NewGame()
         [Shared].Stats.AddStock(1, 10)
