@@ -327,10 +327,10 @@ Public Class ControllerSettings
 			rangeCounter.SetValue(value)
 		End Set
 	End Property
-	Public Sub IncreaseGain(ByVal amount As Integer)
+	Public Sub IncreaseRange(ByVal amount As Integer)
 		rangeCounter.Increment(amount)
 	End Sub
-	Public Sub DecreaseGain(ByVal amount As Integer)
+	Public Sub DecreaseRange(ByVal amount As Integer)
 		rangeCounter.Decrement(amount)
 	End Sub
 

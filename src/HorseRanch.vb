@@ -140,7 +140,7 @@ Partial Public Class HorseRanch
             ' This includes a foal born this turn. When a living horse's Range is 0, any route
             ' it holds is removed here, and the horse itself is removed after the loop.
             If svc.Counter = 0 Then
-                Call svc.DecreaseGain(1)
+                Call svc.DecreaseRange(1)
                 If svc.Range = 0 Then
                     If [Shared].Stats.HasContractFor(svc.PrimaryLevel) Then
                         Call [Shared].Stats.CancelContract([Shared].Stats.GetContractItem(svc.PrimaryLevel))
@@ -616,7 +616,7 @@ Partial Public Class HorseRanch
         If svp1.SecondaryLevel = svp2.SecondaryLevel AndAlso svp1.TertiaryLevel = svp2.TertiaryLevel AndAlso svp1.QuaternaryLevel = svp2.QuaternaryLevel Then
             ' When both parents have identical three levels that are not all 1, there is a 10%
             ' chance that each foal level at or below the parent's level (and under 10)
-            ' becomes the parent's level + 1. Each hit costs a DecreaseGain of 10 to 25, and
+            ' becomes the parent's level + 1. Each hit costs a DecreaseRange of 10 to 25, and
             ' setting flag skips the normal boost below.
             If svp1.SecondaryLevel > 1 OrElse svp1.TertiaryLevel > 1 OrElse svp1.QuaternaryLevel > 1 Then
                 If MiscTools.NextRandom(1, 100) <= 10 Then
@@ -629,14 +629,14 @@ Partial Public Class HorseRanch
                     If svm.QuaternaryLevel < 10 AndAlso svm.QuaternaryLevel <= svp1.QuaternaryLevel Then
                         svm.QuaternaryLevel = svp1.QuaternaryLevel + 1
                     End If
-                    svm.DecreaseGain(MiscTools.NextRandom(10, 25))
+                    svm.DecreaseRange(MiscTools.NextRandom(10, 25))
                     flag = True
                 End If
             End If
         End If
 
         ' For each level, the target is ceil(parent average) + 1, capped at 10. A foal below
-        ' the target has a 15% chance to jump to it, and each jump calls DecreaseGain(10 to
+        ' the target has a 15% chance to jump to it, and each jump calls DecreaseRange(10 to
         ' 25). For example, parents at 4 and 7 give ceil(5.5) + 1 = 7.
         If flag = False Then
             '通常適用のステータス上昇
@@ -649,7 +649,7 @@ Partial Public Class HorseRanch
             If svm.SecondaryLevel < vv Then
                 If MiscTools.NextRandom(1, 100) <= 15 Then
                     svm.SecondaryLevel = vv
-                    svm.DecreaseGain(MiscTools.NextRandom(10, 25))
+                    svm.DecreaseRange(MiscTools.NextRandom(10, 25))
                 End If
             End If
             vv = Math.Ceiling((svp1.TertiaryLevel + svp2.TertiaryLevel) / 2) + 1
@@ -659,7 +659,7 @@ Partial Public Class HorseRanch
             If svm.TertiaryLevel < vv Then
                 If MiscTools.NextRandom(1, 100) <= 15 Then
                     svm.TertiaryLevel = vv
-                    svm.DecreaseGain(MiscTools.NextRandom(10, 25))
+                    svm.DecreaseRange(MiscTools.NextRandom(10, 25))
                 End If
             End If
             vv = Math.Ceiling((svp1.QuaternaryLevel + svp2.QuaternaryLevel) / 2) + 1
@@ -669,7 +669,7 @@ Partial Public Class HorseRanch
             If svm.QuaternaryLevel < vv Then
                 If MiscTools.NextRandom(1, 100) <= 15 Then
                     svm.QuaternaryLevel = vv
-                    svm.DecreaseGain(MiscTools.NextRandom(10, 25))
+                    svm.DecreaseRange(MiscTools.NextRandom(10, 25))
                 End If
             End If
         End If
