@@ -65,10 +65,10 @@ Public Class BreedingPanel2
 
 
     ''' <summary>
-    ''' The id is cleared first so that hovering a cell the list rejects leaves no earlier horse
+    ''' The id is cleared first so that a click that leaves the row unchecked leaves no earlier horse
     ''' behind for OK.
     ''' </summary>
-    Private Sub OnCellHovered(G As Integer, F As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(G As Integer, F As Integer) Handles MyBase.RowClicked
         Me._horseId = 0
 
         If Me.List(G) = True Then
@@ -82,13 +82,13 @@ Public Class BreedingPanel2
     End Sub
 
     ''' <summary>
-    ''' Redraws the info for the last hovered horse, or nothing if none.
+    ''' Redraws the info for the last clicked horse, or nothing if none.
     ''' </summary>
-    Private Sub OnActivated() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
         Me.DrawHorseInfo(Me._horseId)
     End Sub
 
-    Private Sub OnRowSelected(G As Integer, F As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(G As Integer, F As Integer) Handles MyBase.RowHovered
         Dim e = CInt(Me.List.GetCellByHeader(G, "ID"))
         Me.DrawHorseInfo(e)
     End Sub

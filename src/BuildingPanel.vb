@@ -75,17 +75,17 @@ Public Class BuildingPanel
     End Sub
 
 
-    Private Sub cv_ItemListChange() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
         DrawBuilding(Me.buildingId)
     End Sub
 
 
-    Private Sub cv_ItemListLClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowClicked
         buildingId = 0
         OkButton.Enabled = False
 
         If Me.List(ans) Then
-            ' buildingId is kept even when the cost check fails. OK stays off, and Activated still
+            ' buildingId is kept even when the cost check fails. OK stays off, and RowLeft still
             ' previews this row.
             buildingId = Me.List.GetCellByHeader(ans, "ID")
             '建物工事可能かチェック
@@ -98,9 +98,9 @@ Public Class BuildingPanel
     End Sub
 
 
-    Private Sub cv_ItemListRClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowHovered
         Dim gid As Integer = Me.List.GetCellByHeader(ans, "ID")
-        ' Preview only; the building placed on OK is the one last hovered.
+        ' Preview only; the building placed on OK is the one last clicked.
         DrawBuilding(gid)
     End Sub
 

@@ -40,12 +40,12 @@ Public Class CannonPanel : Inherits ListPanelBase
     End Sub
 #End Region
 #Region "チップ選択"
-    Private Sub shubetsu_MouseEnterChip() Handles Me.Activated
+    Private Sub Me_RowLeft() Handles Me.RowLeft
 
 
     End Sub
 
-    Private Sub shubetsu_SelectedChip(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowSelected
+    Private Sub Me_RowHovered(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowHovered
 
     End Sub
 #End Region
@@ -53,7 +53,7 @@ Public Class CannonPanel : Inherits ListPanelBase
 
 
     ''ラジオボタン選択イベント
-    Private Sub shubetsu_SelectedRadio(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.CellHovered
+    Private Sub Me_RowClicked(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowClicked
         yunbato = 0
         OkButton.Enabled = False
         If Not List(_ID) = False Then

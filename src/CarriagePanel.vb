@@ -45,14 +45,14 @@ Public Class CarriagePanel : Inherits ListPanelBase
         Dismiss()
     End Sub
 
-    Private Sub shubetsu_MouseEnterChip() Handles Me.Activated
+    Private Sub Me_RowLeft() Handles Me.RowLeft
     End Sub
 #End Region
 #Region "ラジオボタン選択"
 
-    Private Sub arja_MouseEnterRadio(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowSelected
+    Private Sub Me_RowHovered(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowHovered
     End Sub
-    Private Sub arja_SelectedRadio(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.CellHovered
+    Private Sub Me_RowClicked(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowClicked
         yunkyo = 0
         OkButton.Enabled = False
         If List(_ID) = True Then

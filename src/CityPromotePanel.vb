@@ -53,11 +53,11 @@ Partial Public Class CityPromotePanel
         Dismiss()
     End Sub
 
-    Private Sub clickRow(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowHovered
 
     End Sub
 
-    Private Sub clickRow2(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowClicked
         '選択した、し低いを押せるか、決定
         With OkButton
             .Enabled = False
@@ -91,7 +91,7 @@ Partial Public Class CityPromotePanel
 
 #Region "描画"
     ''' <summary>
-    ''' clickRow2 が数えた選択都市数 hid と宣伝費用 MP を所持金と並べて描く
+    ''' Me_RowClicked が数えた選択都市数 hid と宣伝費用 MP を所持金と並べて描く
     ''' </summary>
     Private Sub drawCMGC()
         Using g As Graphics = CreateOverlayGraphics(True, 50)
@@ -99,7 +99,7 @@ Partial Public Class CityPromotePanel
         End Using
         Refresh()
     End Sub
-    Private Sub Panel_Activated() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
     End Sub
 #End Region
 

@@ -74,7 +74,7 @@ Public Class ContractPanel : Inherits ListPanelBase
 #End Region
 #Region "ラジオボタン選択"
 
-    Private Sub arja_SelectedRadio(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.CellHovered
+    Private Sub Me_RowClicked(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowClicked
         keiyaku = 0
         OkButton.Enabled = False
         If List(_ID) = True Then

@@ -27,7 +27,7 @@ Public Class DeliveryRequestPanel
         GraphicsHelpers.AddTextBlock(_messages, "納品依頼", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "fix")
         GraphicsHelpers.AddTextBlock(_messages, "命令書を一枚消費します", -10000, "", "", 20, 550, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
     End Sub
-    Private Sub Me_CellHovered(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.RowClicked
         fRequestId = 0
         OkButton.Enabled = False
         If List(index) Then

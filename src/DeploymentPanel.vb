@@ -183,7 +183,7 @@ Public Class DeploymentPanel : Inherits ListPanelBase
     End Sub
 #End Region
 #Region "チップ選択"
-    Private Sub shubetsu_MouseEnterChip() Handles Me.Activated
+    Private Sub Me_RowLeft() Handles Me.RowLeft
         ClearCanvas(shutsujin_spot)
 
         lblSetsumei.Text = ""
@@ -192,7 +192,7 @@ Public Class DeploymentPanel : Inherits ListPanelBase
         End If
     End Sub
 
-    Private Sub shubetsu_SelectedChip(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowSelected
+    Private Sub Me_RowHovered(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowHovered
         Dim tempa As Integer = CInt(List.GetCellByHeader(_ID, "ID"))
         ClearCanvas(tempa)
         lblSetsumei.Text = [Shared].Military.GetLineRankText(tempa)
@@ -233,7 +233,7 @@ Public Class DeploymentPanel : Inherits ListPanelBase
 #Region "エリア選択"
     '-----------------------------------------------------------------------------------------------
     ''ラジオボタン選択イベント
-    Private Sub arja_SelectedRadio(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.CellHovered
+    Private Sub Me_RowClicked(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowClicked
         shutsujin_spot = 0
         If Not List(_ID) = False AndAlso shutsujin_han_ID > 0 Then
             shutsujin_spot = CInt(List.GetCellByHeader(_ID, "ID"))

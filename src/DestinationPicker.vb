@@ -63,21 +63,21 @@ Public Class DestinationPicker
     End Sub
     ''決定処理
     Private Sub subEventKEY_kettei() Handles MyBase.OkClicked
-        ' The id sent is the one last set by the hover handler or by ShowDestinations.
+        ' The id sent is the one last set by the click handler or by ShowDestinations.
         RaiseEvent DestinationChanged(diCtID)
         Dismiss()
     End Sub
     'リストオブジェクトが操作されたときの反応
     '-----------------------------
-    Private Sub subEvent_listIn() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
 
     End Sub
-    Private Sub subEvent_DoubleClick(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowHovered
 
     End Sub
     ''選択状態の変更イベント
-    Private Sub subEvent_Selectchange(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.CellHovered
-        ' Cleared first so that hovering an unselected row leaves id 0 and OK disabled.
+    Private Sub Me_RowClicked(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowClicked
+        ' Cleared first so that a click that leaves the row unchecked leaves id 0 and OK disabled.
         diCtID = 0
         OkButton.Enabled = False
         If Me.List(id) = True Then

@@ -193,7 +193,7 @@ Public Class DistrictPanel
     End Sub
 
 
-    Private Sub cv_ItemListChange() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
         ' The list item ID doubles as the map cell number. IDs 1 to 13 light a cell; any other
         ' value shows a plain map.
         Call DrawMap(selectedId)
@@ -258,7 +258,7 @@ Public Class DistrictPanel
     End Sub
 
 
-    Private Sub cv_ItemListLClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowClicked
         ' Cleared first, so a row that fails the List check leaves no selection, hidden controls
         ' and an unhighlighted map.
         selectedId = 0
@@ -276,9 +276,9 @@ Public Class DistrictPanel
     End Sub
 
 
-    Private Sub cv_ItemListRClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowSelected
-        ' Right-click only previews the row on the map. selectedId keeps the hovered row, and the
-        ' next Activated redraws from it.
+    Private Sub Me_RowHovered(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowHovered
+        ' Hovering only previews the row on the map. selectedId keeps the clicked row, and the
+        ' next RowLeft redraws from it.
         Dim gid As Integer = Me.List.GetCellByHeader(ans, "ID")
         Call DrawMap(gid)
     End Sub

@@ -54,19 +54,19 @@ Partial Public Class DistrictPicker
         GraphicsHelpers.AddTextBlock(_messages, "区画選択", -10000, "", "", 20, 20, 300, 20, StringAlignment.Near, UiFonts.UiFont18Bold, "fix")
     End Sub
     ''リストが有効になった際のイベント
-    Private Sub subEventListRedraw() Handles MyBase.Activated
-        ' Re-marks the last hovered district when the list becomes active again.
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
+        ' Re-marks the last clicked district when the pointer leaves the list.
         subRefSentakSelect(kubw_ID)
     End Sub
     'リストオブジェクトが操作されたときの反応
     '-----------------------------
     ''リスト選択後イベント
-    Private Sub subEvent_DoubleClick(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowSelected
-        ' A double-click only moves the marker; the id that OK sends comes from the hover handler.
+    Private Sub Me_RowHovered(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowHovered
+        ' Hovering only moves the marker; the id that OK sends comes from the click handler.
         subRefSentakSelect(CInt(Me.List.GetCellByHeader(id, "ID")))
     End Sub
     ''選択状態の変更イベント
-    Private Sub subEvent_Selectchange(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowClicked
         kubw_ID = 0
         OkButton.Enabled = False
         If Me.List(id) = True Then

@@ -46,11 +46,11 @@ Public Class ExchangePanel
     End Sub
 
 
-    Private Sub cv_ItemListChange() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
     End Sub
 
 
-    Private Sub cv_ItemListLClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowClicked
         OkButton.Enabled = False
 
         If Me.List(ans) Then
@@ -71,7 +71,7 @@ Public Class ExchangePanel
     End Sub
 
 
-    Private Sub cv_ItemListRClick(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal ans As Integer, ByVal gr As Integer) Handles MyBase.RowHovered
     End Sub
 
 End Class

@@ -107,19 +107,19 @@ Public Class HorseCartReturnPicker
         Dismiss()
     End Sub
 
-    Private Sub subEvent_listIn() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
         subRefSentakSelect(0)
     End Sub
-    Private Sub subEvent_DoubleClick(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowHovered
         Dim idT As Integer = CInt(Me.List.GetCellByHeader(id, "ID"))
         subRefSentakSelect(idT)
     End Sub
     ''選択状態の変更イベント
-    Private Sub subEvent_Selectchange(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowClicked
         kubw_ID = 0
         OkButton.Enabled = False
 
-        ' OK is enabled if any row is selected, not only the hovered one; the first selected horse
+        ' OK is enabled if any row is selected, not only the clicked one; the first selected horse
         ' is the one whose info is drawn.
         For idx As Integer = 0 To Me.List.LastRowIndex
             If Me.List(idx) = True Then

@@ -56,7 +56,7 @@ Public Class HorseRenamePanel : Inherits ListPanelBase
     End Sub
 #End Region
 #Region "チップ選択"
-    Private Sub arja_MouseEnterRadio() Handles Me.Activated
+    Private Sub Me_RowLeft() Handles Me.RowLeft
         DrawHorseInfo(yunname)
     End Sub
 #End Region
@@ -64,14 +64,14 @@ Public Class HorseRenamePanel : Inherits ListPanelBase
 
 
     ''ラジオボタン選択イベント
-    Private Sub arja_SelectedRadio(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowSelected
+    Private Sub Me_RowHovered(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowHovered
         Dim yunno As Integer = CInt(Me.List.GetCellByHeader(_ID, "ID"))
         DrawHorseInfo(yunno)
 
 
     End Sub
 
-    Private Sub arja_SelectedRadio2(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.CellHovered
+    Private Sub Me_RowClicked(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowClicked
         txtName.Enabled = False
         yunname = 0
         If Me.List(_ID) = True Then

@@ -19,14 +19,14 @@ Public Class HorseSelectPanel
         RaiseEvent HorseChosen(fHouse)
         Call Dismiss()
     End Sub
-    Private Sub Me_Activated() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
         Call s駐馬(fHouse)
     End Sub
-    Private Sub Me_RowSelected(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.RowHovered
         Dim id As Integer = CInt(List.GetCellByHeader(index, "ID"))
         Call s駐馬(id)
     End Sub
-    Private Sub Me_CellHovered(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.RowClicked
         OkButton.Enabled = False
         fHouse = 0
         If List(index) Then

@@ -91,13 +91,13 @@ Public Class ImprovementPanel
 #End Region
 
 
-    Private Sub Panel_Activated() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
         ' Redraws with the current selection, so the preview returns to the chosen improvement
         ' after leaving a row.
         drawCMGC(SelectType)
     End Sub
 
-    Private Sub clickRow(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowHovered
 
         Dim ID As Integer = CInt(List.GetCellByHeader(Row, "ID"))
 
@@ -110,7 +110,7 @@ Public Class ImprovementPanel
     ''' Only the clicked row decides. SelectType stays nonzero only if that row is checked and its
     ''' BuildCost is at most Player.Materials; otherwise it is 0 and OK is disabled.
     ''' </summary>
-    Private Sub clickRow2(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowClicked
         '選択した、し低いを押せるか、決定
         SelectType = 0
 

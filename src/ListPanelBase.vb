@@ -1,13 +1,13 @@
 ''' <summary>
-''' Single-list base for the dialogs. A hover is re-raised as RowSelected, a click as CellHovered
-''' and leaving a row as Activated, and derived panels handle those names.
+''' Single-list base for the dialogs. A hover is re-raised as RowHovered, a click as RowClicked
+''' and leaving a row as RowLeft, and derived panels handle those names.
 ''' </summary>
 Public Class ListPanelBase
     Inherits TextOverlay
 
-    Public Event RowSelected As RowSelectedHandler
-    Public Event CellHovered As CellHoveredHandler
-    Public Event Activated As ActivatedHandler
+    Public Event RowHovered As RowHoveredHandler
+    Public Event RowClicked As RowClickedHandler
+    Public Event RowLeft As RowLeftHandler
 
     Protected WithEvents List As GridBox
 
@@ -44,11 +44,11 @@ Public Class ListPanelBase
     End Sub
 
     Private Sub List_CellHovered(ByVal Row As Integer, ByVal Col As Integer) Handles List.CellHovered
-        RaiseEvent RowSelected(Row, Col)
+        RaiseEvent RowHovered(Row, Col)
     End Sub
 
     Private Sub List_CellClicked(ByVal Row As Integer, ByVal Col As Integer) Handles List.CellClicked
-        RaiseEvent CellHovered(Row, Col)
+        RaiseEvent RowClicked(Row, Col)
 
         ' The cursor moves to OK only when the config flag is on, the clicked row reads True,
         ' checkbox mode is off, and OK is visible and enabled.
@@ -58,10 +58,10 @@ Public Class ListPanelBase
     End Sub
 
     Private Sub List_RowLeft() Handles List.RowLeft
-        RaiseEvent Activated()
+        RaiseEvent RowLeft()
     End Sub
 
-    Public Delegate Sub RowSelectedHandler(ByVal Row As Integer, ByVal Col As Integer)
-    Public Delegate Sub CellHoveredHandler(ByVal Row As Integer, ByVal Col As Integer)
-    Public Delegate Sub ActivatedHandler()
+    Public Delegate Sub RowHoveredHandler(ByVal Row As Integer, ByVal Col As Integer)
+    Public Delegate Sub RowClickedHandler(ByVal Row As Integer, ByVal Col As Integer)
+    Public Delegate Sub RowLeftHandler()
 End Class

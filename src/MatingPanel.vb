@@ -40,7 +40,7 @@ Public Class MatingPanel
         End With
         GraphicsHelpers.AddTextBlock(_messages, "交配", -10000, "", "", 20, 20, 300, 20, System.Drawing.StringAlignment.Near, UiFonts.UiFont18Bold, "fix")
     End Sub
-    Private Sub Me_CellHovered(ByVal IndexNumber As Integer, ByVal shift As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal IndexNumber As Integer, ByVal shift As Integer) Handles MyBase.RowClicked
         fTarget = 0
         If List(IndexNumber) Then
             OkButton.Enabled = True
@@ -49,11 +49,11 @@ Public Class MatingPanel
             OkButton.Enabled = False
         End If
     End Sub
-    Private Sub Me_Activated() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
         Call DrawHorse(fTarget)
     End Sub
 
-    Private Sub Me_RowSelected(ByVal IndexNumber As Integer, ByVal shift As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal IndexNumber As Integer, ByVal shift As Integer) Handles MyBase.RowHovered
         Dim id As Integer = CInt(List.GetCellByHeader(IndexNumber, "ID"))
         Call DrawHorse(id)
     End Sub

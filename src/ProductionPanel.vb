@@ -53,10 +53,10 @@ End Sub
 
 #End Region
 #Region "チップ選択"
-Private Sub shubetsu_MouseEnterChip() Handles Me.Activated
+Private Sub Me_RowLeft() Handles Me.RowLeft
     DrawPreview(naiyou)
 End Sub
-Private Sub shubetsu_SelectedChip(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowSelected
+Private Sub Me_RowHovered(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowHovered
     Dim naiyou As Integer
     naiyou = CInt(List.GetCellByHeader(_ID, "ID"))
     DrawPreview(naiyou)
@@ -64,7 +64,7 @@ End Sub
 #End Region
 #Region "ラジオボタン選択"
 ''ラジオボタン選択イベント
-Private Sub shubetsu_SelectedRadio(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.CellHovered
+Private Sub Me_RowClicked(ByVal _ID As Integer, ByVal yobi As Integer) Handles Me.RowClicked
     OkButton.Enabled = False
     naiyou = 0
     If List(_ID) = True Then

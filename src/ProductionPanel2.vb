@@ -163,14 +163,14 @@ Public Class ProductionPanel2
 
         Dismiss()
     End Sub
-    Private Sub scrolledM1(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.RowHovered
 
-        ' This local id1 hides the field. Scrolling only previews the row and leaves the id that
+        ' This local id1 hides the field. Hovering only previews the row and leaves the id that
         ' OK submits unchanged.
         Dim id1 As Integer = CInt(List.GetCellByHeader(obj, "ID"))
         SliderInit(id1)
     End Sub
-    Private Sub selectM1(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.RowClicked
 
         id1 = 0
         OkButton.Enabled = False
@@ -183,7 +183,7 @@ Public Class ProductionPanel2
 
         End If
 
-        ' For these three types the cursor moves to OK on every hover, even when no row was
+        ' For these three types the cursor moves to OK on every click, even when no row was
         ' accepted.
         Select Case typ1
             Case LabelTables.BuildingType.Shop, LabelTables.BuildingType.Canteen, LabelTables.BuildingType.Warehouse
@@ -195,9 +195,9 @@ Public Class ProductionPanel2
 
     End Sub
     ''' <summary>
-    ''' Redraws the preview for the current selection when the panel becomes active again.
+    ''' Redraws the preview for the current selection when the pointer leaves the list.
     ''' </summary>
-    Private Sub selectMove() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
         SliderInit(id1)
     End Sub
     Private Sub cSlider_ValueChanged(ByRef valuenum As Integer) Handles cSlider.ValueChanged

@@ -133,7 +133,7 @@ Public Class ReserveListPanel2
 
         Dismiss()
     End Sub
-    Private Sub selectM1(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.RowClicked
 
         ' Reset before the check so a row rejected by List(obj) leaves nothing selected and OK
         ' disabled.

@@ -179,14 +179,14 @@ Public Class SellPanel
 
         Dismiss()
     End Sub
-    Private Sub activatedM1() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
     End Sub
-    Private Sub scrolledM1(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.RowHovered
     End Sub
     ''' <summary>
-    ''' Any hover first clears the selection, so OK is enabled only while List(obj) accepts the row.
+    ''' Any click first clears the selection, so OK is enabled only while List(obj) accepts the row.
     ''' </summary>
-    Private Sub selectM1(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal obj As Integer, ByVal num As Integer) Handles MyBase.RowClicked
 
         id1 = 0
         OkButton.Enabled = False

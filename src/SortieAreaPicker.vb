@@ -53,18 +53,18 @@ Public Class SortieAreaPicker
     '-----------------------------
     ''決定イベント
     Private Sub subEvent_Kettei() Handles MyBase.OkClicked
-        ' SelectedAreaId still holds the last hovered area after the panel is dismissed.
+        ' SelectedAreaId still holds the last clicked area after the panel is dismissed.
         Dismiss()
     End Sub
-    Private Sub subEvent_listIn() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
 
     End Sub
-    Private Sub subEvent_DoubleClick(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowHovered
 
     End Sub
     ''選択状態の変更イベント
-    Private Sub subEvent_Selectchange(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.CellHovered
-        ' Hovering a row that is not selected sets the id back to 0 and disables OK.
+    Private Sub Me_RowClicked(ByVal id As Integer, ByVal idPOS As Integer) Handles MyBase.RowClicked
+        ' A click that leaves the row unchecked sets the id back to 0 and disables OK.
         id_Area = 0
         OkButton.Enabled = False
         If Me.List(id) = True Then

@@ -542,7 +542,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
         ShowTabList(tabnumber)
     End Sub
 
-    Private Sub ListPanel_Activated() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
 
         Dim 選択タブ名 As String = tabNames(selectedTab)
         Select Case 選択タブ名
@@ -555,7 +555,7 @@ Public Class StatisticsPanel : Inherits ListPanelBase
 
         End Select
     End Sub
-    Private Sub ListPanel_RowSelected(ByVal sender As Integer, ByVal e As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal sender As Integer, ByVal e As Integer) Handles MyBase.RowHovered
 
         Dim 選択タブ名 As String = tabNames(selectedTab)
         Select Case 選択タブ名

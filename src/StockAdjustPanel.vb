@@ -73,10 +73,10 @@ Public Class StockAdjustPanel
         Call Dismiss()
     End Sub
 
-    Private Sub Me_RowSelected(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal index As Integer, ByVal shift As Integer) Handles MyBase.RowHovered
     End Sub
 
-    Private Sub Me_CellHovered(ByVal index As Integer, ByVal value As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal index As Integer, ByVal value As Integer) Handles MyBase.RowClicked
         Dim amount As Integer = 0
         Dim disposeCount As Integer = CInt(List.GetCellByHeader(index, "処分数"))
         Dim stock As Integer = CInt(List.GetCellByHeader(index, "在庫"))
@@ -115,6 +115,6 @@ Public Class StockAdjustPanel
         End Select
     End Sub
 
-    Private Sub Me_Activated() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
     End Sub
 End Class

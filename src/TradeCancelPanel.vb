@@ -43,7 +43,7 @@ Public Class TradeCancelPanel
     ''' <summary>
     ''' Drawing with 0 first clears the previous item before the hovered row's ID is drawn.
     ''' </summary>
-    Private Sub clickRow(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowSelected
+    Private Sub Me_RowHovered(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowHovered
         Dim ID As Integer = CInt(List.GetCellByHeader(Row, "ID"))
 
         drawCMGC(0)  'Backgraundのcmgc更新用
@@ -55,7 +55,7 @@ Public Class TradeCancelPanel
     ''' OK stays enabled only while at least one row is checked; the scan stops at the first checked
     ''' row.
     ''' </summary>
-    Private Sub clickRow2(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.CellHovered
+    Private Sub Me_RowClicked(ByVal Row As Integer, ByVal Col As Integer) Handles MyBase.RowClicked
         '選択した、し低いを押せるか、決定
 
         With OkButton
@@ -74,7 +74,7 @@ Public Class TradeCancelPanel
     End Sub
 
 #Region "描画"
-    Private Sub Panel_Activated() Handles MyBase.Activated
+    Private Sub Me_RowLeft() Handles MyBase.RowLeft
         drawCMGC(0)  'Backgraundのcmgc更新用
     End Sub
 

@@ -49,8 +49,8 @@ Private Sub Entry() Handles MyBase.OkClicked
 	RaiseEvent OrdinanceSelected(Me._selectedId)
 	Call Dismiss()
 End Sub
-Private Sub Selected(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBase.CellHovered
-	' The selection is cleared first, so OK is enabled only while a selectable row is hovered.
+Private Sub Me_RowClicked(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBase.RowClicked
+	' The selection is cleared first, so OK is enabled only while the clicked row is checked.
 	Me._selectedId = 0
 	Me.OkButton.Enabled = False
 	If Me.List(Index) = True Then

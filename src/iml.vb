@@ -121,14 +121,14 @@ Public Sub New(ByVal e As PictureBox, ByVal md As ProductionMode)
 	GraphicsHelpers.AddTextBlock(_messages, "売却数が増えるほど原料費は安く、コストは減ります", -10000, "", "", 20, 570, 300, 20, StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
 	GraphicsHelpers.AddTextBlock(_messages, "原料費とコストは生産開始したときに確定します", -10000, "", "", 20, 590, 300, 20, StringAlignment.Near, UiFonts.UiFont14Bold, "fix")
 End Sub
-Private Sub pShowDetail() Handles MyBase.Activated
+Private Sub Me_RowLeft() Handles MyBase.RowLeft
 	Call pShowDetailList(Me._selectedId)
 End Sub
-Private Sub pShowRowDetail(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBase.RowSelected
+Private Sub Me_RowHovered(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBase.RowHovered
 	Dim nb As Integer = CInt(Me.List.GetCellByHeader(Index, "ID"))
 	Call pShowDetailList(nb)
 End Sub
-Private Sub pSelectRow(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBase.CellHovered
+Private Sub Me_RowClicked(ByVal Index As Integer, ByVal tag2 As Integer) Handles MyBase.RowClicked
 	' The selection is cleared first, so a row where List(Index) is False leaves OK disabled and
 	' _selectedId at 0.
 	Me._selectedId = 0
