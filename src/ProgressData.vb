@@ -7,65 +7,60 @@ Option Explicit On
 Public Class ProgressData
 
 #Region "トークン"
-        ''' <summary>
-        ''' Field names do not follow the properties: Population uses o_lvl_from_opn, Gold
-        ''' o_exp_from_opn, Food o_tamary_from_opn, Soldiers o_wheat_from_opn. Read the getter
-        ''' before renaming either side.
-        ''' </summary>
-        Private o_lvl_from_opn As BoundedCounter
-        Private o_exp_from_opn As BoundedCounter
-        Private o_tamary_from_opn As BoundedCounter
-        Private o_wheat_from_opn As BoundedCounter
-        Private o_carrot_from_opn As BoundedCounter
-        Private o_cabbage_from_opn As BoundedCounter
-        Private o_chicken_from_opn As BoundedCounter
-        Private o_chiness_cabbage_from_opn As BoundedCounter
-        Private o_grape_from_opn As BoundedCounter
-        Private o_malhana_from_opn As BoundedCounter
-        Private o_seaweed_from_opn As BoundedCounter
-        Private o_pumpkin_from_opn As BoundedCounter
+        Private populationCounter As BoundedCounter
+        Private goldCounter As BoundedCounter
+        Private foodCounter As BoundedCounter
+        Private soldiersCounter As BoundedCounter
+        Private moraleCounter As BoundedCounter
+        Private woodCounter As BoundedCounter
+        Private stoneCounter As BoundedCounter
+        Private unlockedCounter As BoundedCounter
+        Private rankCounter As BoundedCounter
+        Private happinessCounter As BoundedCounter
+        Private reserveCounter As BoundedCounter
+        Private turnsCounter As BoundedCounter
 #End Region
 #Region "プロパティ"
     Public Property Population() As Integer
         Get
             ' Every getter goes through CInt, so a stored value outside Integer range throws
             ' instead of returning.
-            Return CInt(o_lvl_from_opn.GetValue)
+            Return CInt(populationCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_lvl_from_opn.SetValue(value)
+            populationCounter.SetValue(value)
         End Set
     End Property
     Public Property Gold() As Integer
         Get
-            Return CInt(o_exp_from_opn.GetValue)
+            Return CInt(goldCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_exp_from_opn.SetValue(value)
+            goldCounter.SetValue(value)
         End Set
     End Property
     Public Property Food() As Integer
         Get
-            Return CInt(o_tamary_from_opn.GetValue)
+            Return CInt(foodCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_tamary_from_opn.SetValue(value)
+            foodCounter.SetValue(value)
         End Set
     End Property
     Public Property Soldiers() As Integer
         Get
-            Return CInt(o_wheat_from_opn.GetValue)
+            Return CInt(soldiersCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_wheat_from_opn.SetValue(value)
+            soldiersCounter.SetValue(value)
         End Set
     End Property
     Public Property Morale() As Integer
         Get
-            Return CInt(o_carrot_from_opn.GetValue)
+            Return CInt(moraleCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_carrot_from_opn.SetValue(value)
+            moraleCounter.SetValue(value)
         End Set
     End Property
     '<summary>
@@ -74,60 +69,60 @@ Public Class ProgressData
     Public Sub IncreaseMorale(ByVal num As Integer)
         ' Only Morale, Wood, Stone, Happiness, Reserve and Turns have Increase/Decrease.
         ' Population, Gold, Food, Soldiers and Rank change only through their setters.
-        o_carrot_from_opn.Increment(num)
+        moraleCounter.Increment(num)
     End Sub
     '<summary>
     '士気を減らします
     '</summary>
     Public Sub DecreaseMorale(ByVal num As Integer)
-        o_carrot_from_opn.Decrement(num)
+        moraleCounter.Decrement(num)
     End Sub
     Public Property Wood() As Integer
         Get
-            Return CInt(o_cabbage_from_opn.GetValue)
+            Return CInt(woodCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_cabbage_from_opn.SetValue(value)
+            woodCounter.SetValue(value)
         End Set
     End Property
     '<summary>
     '木材を増やします
     '</summary>
     Public Sub IncreaseWood(ByVal num As Integer)
-        o_cabbage_from_opn.Increment(num)
+        woodCounter.Increment(num)
     End Sub
     '<summary>
     '木材を減らします
     '</summary>
     Public Sub DecreaseWood(ByVal num As Integer)
-        o_cabbage_from_opn.Decrement(num)
+        woodCounter.Decrement(num)
     End Sub
     Public Property Stone() As Integer
         Get
-            Return CInt(o_chicken_from_opn.GetValue)
+            Return CInt(stoneCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_chicken_from_opn.SetValue(value)
+            stoneCounter.SetValue(value)
         End Set
     End Property
     '<summary>
     '石材を増やします
     '</summary>
     Public Sub IncreaseStone(ByVal num As Integer)
-        o_chicken_from_opn.Increment(num)
+        stoneCounter.Increment(num)
     End Sub
     '<summary>
     '石材を減らします
     '</summary>
     Public Sub DecreaseStone(ByVal num As Integer)
-        o_chicken_from_opn.Decrement(num)
+        stoneCounter.Decrement(num)
     End Sub
 
     Public Property IsUnlocked() As Boolean
         Get
             ' Only exactly 1 reads as True. Any other stored value, e.g. 2 loaded from a save
             ' string, reads as False. The setter writes only 0 or 1.
-            If o_chiness_cabbage_from_opn.GetValue = 1 Then
+            If unlockedCounter.GetValue = 1 Then
                 Return True
             Else
                 Return False
@@ -135,79 +130,79 @@ Public Class ProgressData
         End Get
         Set(value As Boolean)
             If value Then
-                o_chiness_cabbage_from_opn.SetValue(1)
+                unlockedCounter.SetValue(1)
             Else
-                o_chiness_cabbage_from_opn.SetValue(0)
+                unlockedCounter.SetValue(0)
             End If
         End Set
     End Property
     Public Property Rank() As Integer
         Get
-            Return CInt(o_grape_from_opn.GetValue)
+            Return CInt(rankCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_grape_from_opn.SetValue(value)
+            rankCounter.SetValue(value)
         End Set
     End Property
     Public Property Happiness() As Integer
         Get
-            Return CInt(o_malhana_from_opn.GetValue)
+            Return CInt(happinessCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_malhana_from_opn.SetValue(value)
+            happinessCounter.SetValue(value)
         End Set
     End Property
     '<summary>
     '幸福度を増やします
     '</summary>
     Public Sub IncreaseHappiness(ByVal num As Integer)
-        o_malhana_from_opn.Increment(num)
+        happinessCounter.Increment(num)
     End Sub
     '<summary>
     '幸福度を減らします
     '</summary>
     Public Sub DecreaseHappiness(ByVal num As Integer)
-        o_malhana_from_opn.Decrement(num)
+        happinessCounter.Decrement(num)
     End Sub
     Public Property Reserve() As Integer
         Get
-            Return CInt(o_seaweed_from_opn.GetValue)
+            Return CInt(reserveCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_seaweed_from_opn.SetValue(value)
+            reserveCounter.SetValue(value)
         End Set
     End Property
     '<summary>
     '備蓄を増やします
     '</summary>
     Public Sub IncreaseReserve(ByVal num As Integer)
-        o_seaweed_from_opn.Increment(num)
+        reserveCounter.Increment(num)
     End Sub
     '<summary>
     '備蓄を減らします
     '</summary>
     Public Sub DecreaseReserve(ByVal num As Integer)
-        o_seaweed_from_opn.Decrement(num)
+        reserveCounter.Decrement(num)
     End Sub
     Public Property Turns() As Integer
         Get
-            Return CInt(o_pumpkin_from_opn.GetValue)
+            Return CInt(turnsCounter.GetValue)
         End Get
         Set(value As Integer)
-            o_pumpkin_from_opn.SetValue(value)
+            turnsCounter.SetValue(value)
         End Set
     End Property
     '<summary>
     'ターン数を増やします
     '</summary>
     Public Sub IncreaseTurns(ByVal num As Integer)
-        o_pumpkin_from_opn.Increment(num)
+        turnsCounter.Increment(num)
     End Sub
     '<summary>
     'ターン数を減らします
     '</summary>
     Public Sub DecreaseTurns(ByVal num As Integer)
-        o_pumpkin_from_opn.Decrement(num)
+        turnsCounter.Decrement(num)
     End Sub
 #End Region
     ''' <summary>
@@ -216,18 +211,18 @@ Public Class ProgressData
     ''' </summary>
     Private Sub CreateCounters(ByRef sro As String)
         '生成
-        o_lvl_from_opn = New BoundedCounter(sro, 0, "")
-        o_exp_from_opn = New BoundedCounter(sro, 0, "")
-        o_tamary_from_opn = New BoundedCounter(sro, 0, "")
-        o_wheat_from_opn = New BoundedCounter(sro, 0, "")
-        o_carrot_from_opn = New BoundedCounter(sro, 0, "")
-        o_cabbage_from_opn = New BoundedCounter(sro, 0, "")
-        o_chicken_from_opn = New BoundedCounter(sro, 0, "")
-        o_chiness_cabbage_from_opn = New BoundedCounter(sro, 0, "")
-        o_grape_from_opn = New BoundedCounter(sro, 0, "")
-        o_malhana_from_opn = New BoundedCounter(sro, 0, "")
-        o_seaweed_from_opn = New BoundedCounter(sro, 0, "")
-        o_pumpkin_from_opn = New BoundedCounter(sro, 0, "")
+        populationCounter = New BoundedCounter(sro, 0, "")
+        goldCounter = New BoundedCounter(sro, 0, "")
+        foodCounter = New BoundedCounter(sro, 0, "")
+        soldiersCounter = New BoundedCounter(sro, 0, "")
+        moraleCounter = New BoundedCounter(sro, 0, "")
+        woodCounter = New BoundedCounter(sro, 0, "")
+        stoneCounter = New BoundedCounter(sro, 0, "")
+        unlockedCounter = New BoundedCounter(sro, 0, "")
+        rankCounter = New BoundedCounter(sro, 0, "")
+        happinessCounter = New BoundedCounter(sro, 0, "")
+        reserveCounter = New BoundedCounter(sro, 0, "")
+        turnsCounter = New BoundedCounter(sro, 0, "")
     End Sub
     Public Sub New(ByRef sro As String)
         CreateCounters(sro)
@@ -237,18 +232,18 @@ Public Class ProgressData
     ''' is stored as 0 or 1.
     ''' </summary>
     Public Function ToSaveString() As String
-        Return Join(New String() {CStr(o_lvl_from_opn.GetValue), _
-                                    CStr(o_exp_from_opn.GetValue), _
-                                    CStr(o_tamary_from_opn.GetValue), _
-                                    CStr(o_wheat_from_opn.GetValue), _
-                                    CStr(o_carrot_from_opn.GetValue), _
-                                    CStr(o_cabbage_from_opn.GetValue), _
-                                    CStr(o_chicken_from_opn.GetValue), _
-                                    CStr(o_chiness_cabbage_from_opn.GetValue), _
-                                    CStr(o_grape_from_opn.GetValue), _
-                                    CStr(o_malhana_from_opn.GetValue), _
-                                    CStr(o_seaweed_from_opn.GetValue), _
-                                    CStr(o_pumpkin_from_opn.GetValue)}, _
+        Return Join(New String() {CStr(populationCounter.GetValue), _
+                                    CStr(goldCounter.GetValue), _
+                                    CStr(foodCounter.GetValue), _
+                                    CStr(soldiersCounter.GetValue), _
+                                    CStr(moraleCounter.GetValue), _
+                                    CStr(woodCounter.GetValue), _
+                                    CStr(stoneCounter.GetValue), _
+                                    CStr(unlockedCounter.GetValue), _
+                                    CStr(rankCounter.GetValue), _
+                                    CStr(happinessCounter.GetValue), _
+                                    CStr(reserveCounter.GetValue), _
+                                    CStr(turnsCounter.GetValue)}, _
                                     ";")
     End Function
     Public Sub New(ByRef sro As String, ByVal strSource As String)
@@ -260,18 +255,18 @@ Public Class ProgressData
         Dim ary() As String = strSource.Split(";"c)
         ' Each UBound guard lets a shorter string load. E.g. "5;7" sets only the first two
         ' counters, and the rest keep their created values. Fields past the twelfth are ignored.
-        If UBound(ary) >= 0 Then o_lvl_from_opn.SetValue(CInt(ary(0)))
-        If UBound(ary) >= 1 Then o_exp_from_opn.SetValue(CInt(ary(1)))
-        If UBound(ary) >= 2 Then o_tamary_from_opn.SetValue(CInt(ary(2)))
-        If UBound(ary) >= 3 Then o_wheat_from_opn.SetValue(CInt(ary(3)))
-        If UBound(ary) >= 4 Then o_carrot_from_opn.SetValue(CInt(ary(4)))
-        If UBound(ary) >= 5 Then o_cabbage_from_opn.SetValue(CInt(ary(5)))
-        If UBound(ary) >= 6 Then o_chicken_from_opn.SetValue(CInt(ary(6)))
-        If UBound(ary) >= 7 Then o_chiness_cabbage_from_opn.SetValue(CInt(ary(7)))
-        If UBound(ary) >= 8 Then o_grape_from_opn.SetValue(CInt(ary(8)))
-        If UBound(ary) >= 9 Then o_malhana_from_opn.SetValue(CInt(ary(9)))
-        If UBound(ary) >= 10 Then o_seaweed_from_opn.SetValue(CInt(ary(10)))
-        If UBound(ary) >= 11 Then o_pumpkin_from_opn.SetValue(CInt(ary(11)))
+        If UBound(ary) >= 0 Then populationCounter.SetValue(CInt(ary(0)))
+        If UBound(ary) >= 1 Then goldCounter.SetValue(CInt(ary(1)))
+        If UBound(ary) >= 2 Then foodCounter.SetValue(CInt(ary(2)))
+        If UBound(ary) >= 3 Then soldiersCounter.SetValue(CInt(ary(3)))
+        If UBound(ary) >= 4 Then moraleCounter.SetValue(CInt(ary(4)))
+        If UBound(ary) >= 5 Then woodCounter.SetValue(CInt(ary(5)))
+        If UBound(ary) >= 6 Then stoneCounter.SetValue(CInt(ary(6)))
+        If UBound(ary) >= 7 Then unlockedCounter.SetValue(CInt(ary(7)))
+        If UBound(ary) >= 8 Then rankCounter.SetValue(CInt(ary(8)))
+        If UBound(ary) >= 9 Then happinessCounter.SetValue(CInt(ary(9)))
+        If UBound(ary) >= 10 Then reserveCounter.SetValue(CInt(ary(10)))
+        If UBound(ary) >= 11 Then turnsCounter.SetValue(CInt(ary(11)))
 
     End Sub
 End Class
