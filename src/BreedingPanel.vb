@@ -14,7 +14,7 @@ Partial Public Class BreedingPanel
 
 
     '選択が変わったとき：牡馬と牝馬がそろったときだけ交配ボタンを押せるようにし、二頭を描き直す
-    Private Sub dfg()
+    Private Sub OnSelectionChanged()
         OkButton.Enabled = (stallionId > 0 AndAlso mareId > 0)
         Call DrawHorses(stallionId, mareId)
     End Sub
@@ -110,7 +110,7 @@ Partial Public Class BreedingPanel
         Else
             stallionId = 0
         End If
-        dfg()
+        OnSelectionChanged()
     End Sub
 
 
@@ -128,7 +128,7 @@ Partial Public Class BreedingPanel
         Else
             Me.mareId = 0
         End If
-        dfg()
+        OnSelectionChanged()
     End Sub
 
     Private Sub cv_FemaleListLClick2() Handles MyBase.SecondaryActivated

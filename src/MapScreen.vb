@@ -1098,115 +1098,115 @@ Public Class MapScreen
         End If
     End Sub
 
-    Private Sub Explore(tt As LabelTables.UnitAction, map As PlayerStatus, Optional nana As Boolean = False, Optional bbb As Integer = 1)
-        Dim hajime As Collection = [Shared].Military.GetUnitsByGroup([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
-        Dim ginza As SettingsRecord = [Shared].Military.FindUnit([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
+    Private Sub Explore(action As LabelTables.UnitAction, map As PlayerStatus, Optional inDungeon As Boolean = False, Optional repeatCount As Integer = 1)
+        Dim members As Collection = [Shared].Military.GetUnitsByGroup([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
+        Dim unit As SettingsRecord = [Shared].Military.FindUnit([Shared].Kingdom.GetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03))
         [Shared].Military.SetCurrentUnitId(map.Stat12)
         ' Channel12 is multiplied by the repeat count, so a double exploration doubles it. A
         ' starving unit (Channel17 above zero) gets 2 whatever the count and is counted under
         ' Hunger.
-        ginza.Channel12 = [Shared].Military.CalcPersonCapacity(map.Stat02, ginza.Channel6, nana) * bbb
-        If ginza.Channel17 > 0 Then
-            ginza.Channel12 = 2
+        unit.Channel12 = [Shared].Military.CalcPersonCapacity(map.Stat02, unit.Channel6, inDungeon) * repeatCount
+        If unit.Channel17 > 0 Then
+            unit.Channel12 = 2
             [Shared].Military.AddParameter(LabelTables.StatKey.Hunger, 1)
         End If
-        Dim rena As String = [Shared].Kingdom.GetLandName([Shared].Kingdom.CurrentMapId, map.Stat03)
-        Dim sand1 As Integer = [Shared].Kingdom.GetRemainingCapacity(map.Stat02, map.Stat03)
+        Dim area As String = [Shared].Kingdom.GetLandName([Shared].Kingdom.CurrentMapId, map.Stat03)
+        Dim rate As Integer = [Shared].Kingdom.GetRemainingCapacity(map.Stat02, map.Stat03)
 
-        Dim fuyana As MapScreen2.EncounterMode = MapScreen2.EncounterMode.Field
-        Dim rrr As Integer = 0
-        ' For field exploration, rrr is the current area and sand1 comes from GetRemainingCapacity. For a dungeon,
-        ' rrr is the dungeon id at the tile's Stat16/Stat15, sand1 comes from GetMemberRank, and the place
+        Dim mode As MapScreen2.EncounterMode = MapScreen2.EncounterMode.Field
+        Dim targetId As Integer = 0
+        ' For field exploration, targetId is the current area and rate comes from GetRemainingCapacity. For a dungeon,
+        ' targetId is the dungeon id at the tile's Stat16/Stat15, rate comes from GetMemberRank, and the place
         ' name becomes "迷宮".
-        If nana = False Then
-            rrr = [Shared].Kingdom.CurrentMapId
+        If inDungeon = False Then
+            targetId = [Shared].Kingdom.CurrentMapId
             [Shared].Military.AddParameter(LabelTables.StatKey.ExploreCount, 1)
         Else
-            rrr = [Shared].Military.FindMemberId([Shared].Kingdom.CurrentMapId, map.Stat16, map.Stat15)
-            [Shared].Military.IncrementMemberRetry(rrr)
-            rena = "迷宮"
-            fuyana = MapScreen2.EncounterMode.Dungeon
-            sand1 = [Shared].Military.GetMemberRank(rrr)
+            targetId = [Shared].Military.FindMemberId([Shared].Kingdom.CurrentMapId, map.Stat16, map.Stat15)
+            [Shared].Military.IncrementMemberRetry(targetId)
+            area = "迷宮"
+            mode = MapScreen2.EncounterMode.Dungeon
+            rate = [Shared].Military.GetMemberRank(targetId)
         End If
 
-        Dim kainou As EightFieldRecord = fSearch.gpl(rrr, fuyana, ginza, hajime, rena, sand1, map.Stat03)
+        Dim result As EightFieldRecord = fSearch.RunExploration(targetId, mode, unit, members, area, rate, map.Stat03)
 
         [Shared].Sounds.PlayTrack("エリア")
         ' A set Flag is the defeat path. It is counted under StatKey.WipeoutCount and the tile's unit
         ' slot is cleared to 0.
-        If kainou.Flag = False Then
+        If result.Flag = False Then
             ' Food changes by the net of Field2 + Field7 against Field3. A gain is capped at
             ' Channel9, the maximum shown in the unit tip.
-            If kainou.Field2 + kainou.Field7 > kainou.Field3 Then
-                ginza.IncrementChannel5(kainou.Field2 + kainou.Field7 - kainou.Field3)
-                If ginza.Channel5 > ginza.Channel9 Then ginza.Channel5 = ginza.Channel9
-            ElseIf kainou.Field2 + kainou.Field7 < kainou.Field3 Then
-                ginza.DecrementChannel5(kainou.Field3 - kainou.Field2 - kainou.Field7)
+            If result.Field2 + result.Field7 > result.Field3 Then
+                unit.IncrementChannel5(result.Field2 + result.Field7 - result.Field3)
+                If unit.Channel5 > unit.Channel9 Then unit.Channel5 = unit.Channel9
+            ElseIf result.Field2 + result.Field7 < result.Field3 Then
+                unit.DecrementChannel5(result.Field3 - result.Field2 - result.Field7)
             End If
 
-            ginza.IncrementChannel16(kainou.Field5)
+            unit.IncrementChannel16(result.Field5)
             ' The cap is the same GetUnitCapacity plus Strength sum the unit tip shows after Channel16,
             ' so collected resources never exceed the displayed limit.
-            If [Shared].Military.GetUnitCapacity(ginza.Channel1) + [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.Strength) < ginza.Channel16 Then ginza.Channel16 = [Shared].Military.GetUnitCapacity(ginza.Channel1) + [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.Strength)
+            If [Shared].Military.GetUnitCapacity(unit.Channel1) + [Shared].Military.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.Strength) < unit.Channel16 Then unit.Channel16 = [Shared].Military.GetUnitCapacity(unit.Channel1) + [Shared].Military.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.Strength)
 
             ' The charge grows with both the area value and the repeat count. With GetRegionDifficulty returning
             ' 3, a single run gives 2*3*1+1-1 = 6 and a double run gives 2*3*2+2-1 = 13. A dungeon
-            ' run adds bbb more, giving 7 and 15.
-            Dim qw As Integer = 2 * [Shared].Kingdom.GetRegionDifficulty(map.Stat02) * bbb + bbb - 1
-            If fuyana = MapScreen2.EncounterMode.Dungeon Then qw += bbb
-            [Shared].Military.AddLineExp(ginza.Channel0, qw, bbb)
+            ' run adds repeatCount more, giving 7 and 15.
+            Dim experience As Integer = 2 * [Shared].Kingdom.GetRegionDifficulty(map.Stat02) * repeatCount + repeatCount - 1
+            If mode = MapScreen2.EncounterMode.Dungeon Then experience += repeatCount
+            [Shared].Military.AddLineExp(unit.Channel0, experience, repeatCount)
 
-            ginza.DecrementChannel4([Shared].Military.CalcSkillPower(tt, map.Stat07, map.Stat17, map.Stat02))
+            unit.DecrementChannel4([Shared].Military.CalcSkillPower(action, map.Stat07, map.Stat17, map.Stat02))
             ' The EncounterRateDown trait is multiplied by the repeat count. It is applied to the
-            ' area through AddPlotProgress or to the dungeon through SetMemberRank, matching what rrr holds.
-            Dim hisa As Integer = [Shared].Military.CalcEquipmentBonus(ginza.Channel0, LabelTables.Trait.EncounterRateDown) * bbb
-            If hisa > 0 Then
-                If nana = False Then
-                    [Shared].Kingdom.AddPlotProgress(rrr, map.Stat03, hisa)
+            ' area through AddPlotProgress or to the dungeon through SetMemberRank, matching what targetId holds.
+            Dim rateDown As Integer = [Shared].Military.CalcEquipmentBonus(unit.Channel0, LabelTables.Trait.EncounterRateDown) * repeatCount
+            If rateDown > 0 Then
+                If inDungeon = False Then
+                    [Shared].Kingdom.AddPlotProgress(targetId, map.Stat03, rateDown)
                 Else
-                    [Shared].Military.SetMemberRank(rrr, hisa)
+                    [Shared].Military.SetMemberRank(targetId, rateDown)
                 End If
             End If
-            Dim fumei As String = ""
+            Dim message As String = ""
             ' Only field exploration gets a result message from ApplyExploration. Dungeon runs go to the horse
             ' handling instead.
-            If fuyana = MapScreen2.EncounterMode.Field Then
-                fumei = [Shared].Kingdom.ApplyExploration(map.Stat03, kainou.Field1)
-            ElseIf kainou.Field6 > 0 Then
+            If mode = MapScreen2.EncounterMode.Field Then
+                message = [Shared].Kingdom.ApplyExploration(map.Stat03, result.Field1)
+            ElseIf result.Field6 > 0 Then
                 ' Config("catch") holds the Tag of the clicked catch option label, 0 to 3. Value 3
                 ' defers to the dungeon's own policy from GetMemberKind.
                 Select Case CInt([Shared].Config("catch"))
                     Case 0
-                        [Shared].Turns.AddHorseFromMaze(kainou.Field6)
+                        [Shared].Turns.AddHorseFromMaze(result.Field6)
                     Case 1
                         If [Shared].Turns.IsFull() = True Then
                             '満員なので、逃がす
                         Else
-                            [Shared].Turns.AddHorseFromMaze(kainou.Field6)
+                            [Shared].Turns.AddHorseFromMaze(result.Field6)
                         End If
                     Case 2
                         'なし
                     Case 3
-                        Select Case [Shared].Military.GetMemberKind(rrr)
+                        Select Case [Shared].Military.GetMemberKind(targetId)
                             Case LabelTables.CapturePolicy.CaptureWhenFree
                                 If [Shared].Turns.IsFull() = False Then
-                                    [Shared].Turns.AddHorseFromMaze(kainou.Field6)
+                                    [Shared].Turns.AddHorseFromMaze(result.Field6)
                                 End If
                             Case LabelTables.CapturePolicy.CaptureWhenFull
-                                [Shared].Turns.AddHorseFromMaze(kainou.Field6)
+                                [Shared].Turns.AddHorseFromMaze(result.Field6)
                         End Select
                 End Select
             End If
-            If fumei <> "" Then
-                ShowMessage(fumei)
+            If message <> "" Then
+                ShowMessage(message)
             End If
         Else
-            ' On defeat, a horse reported in Field6 always goes to fhf whatever the catch setting.
+            ' On defeat, a horse reported in Field6 always goes to the ranch (AddHorseFromMaze) whatever the catch setting.
             ' The branch above follows Config("catch") instead.
-            If kainou.Field6 > 0 Then
-                [Shared].Turns.AddHorseFromMaze(kainou.Field6)
+            If result.Field6 > 0 Then
+                [Shared].Turns.AddHorseFromMaze(result.Field6)
             End If
-            [Shared].Military.DismissUnit(ginza.Channel0)
+            [Shared].Military.DismissUnit(unit.Channel0)
             [Shared].Kingdom.SetPlotLevel([Shared].Kingdom.CurrentMapId, map.Stat03, 0)
             [Shared].Military.AddParameter(LabelTables.StatKey.WipeoutCount, 1)
         End If

@@ -641,7 +641,7 @@ Public Class MapScreen2
 	''' ・戦闘に勝つと、解体(FoodGain)×10% で倒した数の食料、剥ぎ取り(Scavenge)×10% で倒した数の資源。
 	''' ・モンスター表(部分20)にレベルの列がないので、レベル(GetLevel)は数(1からレベル+1、最大5)にだけ効く。
 	''' </remarks>
-	Public Function gpl(ByVal targetID As Integer, ByVal mode As EncounterMode, ByVal setting As SettingsRecord, ByVal members As Collection, ByVal area As String, ByVal rate As Integer, ByVal tile As Integer) As EightFieldRecord
+	Public Function RunExploration(ByVal targetID As Integer, ByVal mode As EncounterMode, ByVal setting As SettingsRecord, ByVal members As Collection, ByVal area As String, ByVal rate As Integer, ByVal tile As Integer) As EightFieldRecord
 		Dim ret As New EightFieldRecord([Shared].TrialTitle)
 
 		eMode = mode

@@ -29,7 +29,7 @@ Partial Public Class OptionSet
     Private _flag14 As BoundedCounter
     Private _flag15 As BoundedCounter
 
-    Private Sub fzl(ByRef key As String)
+    Private Sub InitializeCounters(ByRef key As String)
         _intValue1 = New BoundedCounter(key, 0, "")
         _intValue2 = New BoundedCounter(key, 0, "")
         _intValue3 = New BoundedCounter(key, 0, "")
@@ -60,9 +60,9 @@ Partial Public Class OptionSet
     ''' </summary>
     Public Sub LoadCsv(ByVal line As String)
         Dim key As String = "体験版　僕は王国行政官プラス"
-        ' fzl receives the same constant key as the other loaders. It runs before any SetValue
+        ' InitializeCounters receives the same constant key as the other loaders. It runs before any SetValue
         ' below.
-        fzl(key)
+        InitializeCounters(key)
         ' A row with fewer than 22 fields throws IndexOutOfRangeException partway through. The
         ' counters before the missing column have already been set by then. A non-numeric field
         ' fails in CInt the same way.

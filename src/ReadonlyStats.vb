@@ -5,7 +5,7 @@ Partial Public Class ReadonlyStats
     Private _valueC As BoundedCounter
     Private _valueD As BoundedCounter
 
-    Private Sub fxs(ByRef key As String)
+    Private Sub InitializeCounters(ByRef key As String)
         _valueA = New BoundedCounter(key, 0, "")
         _valueB = New BoundedCounter(key, 0, "")
         _valueC = New BoundedCounter(key, 0, "")
@@ -14,9 +14,9 @@ Partial Public Class ReadonlyStats
 
     Public Sub LoadCsv(ByVal line As String)
         Dim key As String = "体験版　僕は王国行政官プラス"
-        ' fxs receives the same constant key the other loaders use. The counters are written right
+        ' InitializeCounters receives the same constant key the other loaders use. The counters are written right
         ' after it, so it stays first.
-        fxs(key)
+        InitializeCounters(key)
         ' Only the first four fields are used, e.g. "1,2,3,4". A shorter row throws
         ' IndexOutOfRangeException.
         Dim list As String() = line.Split(","c)

@@ -654,7 +654,7 @@ Public Class AreaTests
                      Next
                  End Sub)
         closedResults = 0
-        RunClosingResults(Sub() result = CType(GameFixture.Field(Area, "fSearch"), MapScreen2).gpl(20, MapScreen2.EncounterMode.Field, u, members, "平地", 100, 17))
+        RunClosingResults(Sub() result = CType(GameFixture.Field(Area, "fSearch"), MapScreen2).RunExploration(20, MapScreen2.EncounterMode.Field, u, members, "平地", 100, 17))
         Assert.Equal(1, closedResults)
         Assert.True(result.Flag)
         Assert.True([Shared].Military.GetParameter(LabelTables.StatKey.BattleCount) > battles)
