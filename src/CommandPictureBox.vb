@@ -252,11 +252,7 @@ Public Class PictureListBox
     Private Sub PictureListBox_SizeChanged(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.SizeChanged
 
         ' Redraw draws onto this canvas, so Image must exist before LoadRows or any mouse move.
-        If Not MyBase.Image Is Nothing Then
-            Dim oldImage As System.Drawing.Image = MyBase.Image
-            MyBase.Image = Nothing
-            oldImage.Dispose()
-        End If
+        GraphicsHelpers.ReleaseImage(Me)
 
         'Bitmapの作成
         Dim canvas As New System.Drawing.Bitmap(Me.Width, Me.Height)

@@ -687,11 +687,7 @@ Public Class ImageSlider
 
         ' The backing bitmap is rebuilt at the new size on every resize. New Bitmap throws if
         ' Width or Height is not positive.
-        If Me.Image IsNot Nothing Then
-            Dim oldImage As Image = Me.Image
-            Me.Image = Nothing
-            oldImage.Dispose()
-        End If
+        GraphicsHelpers.ReleaseImage(Me)
         Dim buf_bitmap_tra As New Bitmap(Me.Width, Me.Height)
         'SetResolutionメソッドは必須
         buf_bitmap_tra.SetResolution(96.012F, 96.012F)

@@ -471,11 +471,7 @@ Public Class GridBox
 
         End If
 
-        If Not IsNothing(Me.Image) Then
-            Dim oldImage As Image = Me.Image
-            Me.Image = Nothing
-            oldImage.Dispose()
-        End If
+        GraphicsHelpers.ReleaseImage(Me)
 
         Dim bmp As Bitmap = New Bitmap(width, height)
         '水平解像度と垂直解像度を設定する
@@ -484,11 +480,7 @@ Public Class GridBox
 
         Me.ClientSize = New Size(bmp.Width, bmp.Height)
 
-        If Not IsNothing(Me.ScrollBar.Image) Then
-            Dim oldThumb As Image = Me.ScrollBar.Image
-            Me.ScrollBar.Image = Nothing
-            oldThumb.Dispose()
-        End If
+        GraphicsHelpers.ReleaseImage(Me.ScrollBar)
         Dim bmp2 As Bitmap = New Bitmap(Me.scrollbarW - 2, bmp.Height - 2)
         'ビットマップに対応するGraphicsの取得
         Using g As Graphics = Graphics.FromImage(bmp2)

@@ -182,11 +182,7 @@ Public Class LabelBox
 
 
     Private Sub PictureBox_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
-        If Image IsNot Nothing Then
-            Dim oldImage As System.Drawing.Image = Me.Image
-            Me.Image = Nothing
-            oldImage.Dispose()
-        End If
+        GraphicsHelpers.ReleaseImage(Me)
 
         ' A new bitmap is made on every resize. A width or height of 0 makes the Bitmap
         ' constructor throw.

@@ -409,10 +409,8 @@ Public Class SelectionGrid
         ' Handles Scroll handlers to the new bar.
         If Scroll IsNot Nothing Then
             MyBase.Controls.Remove(Scroll)
-            Dim oldBar As Image = Scroll.Image
-            Scroll.Image = Nothing
+            GraphicsHelpers.ReleaseImage(Scroll)
             Scroll.Dispose()
-            If oldBar IsNot Nothing Then oldBar.Dispose()
         End If
 
         Scroll = New Windows.Forms.PictureBox()
@@ -489,11 +487,7 @@ Public Class SelectionGrid
     ''' </summary>
     Private Sub ResetImage()
 
-        If IsNothing(Me.Image) = False Then
-            Dim oldImage As Image = Me.Image
-            Me.Image = Nothing
-            oldImage.Dispose()
-        End If
+        GraphicsHelpers.ReleaseImage(Me)
 
         Dim tmp_pb As Bitmap = Nothing
 

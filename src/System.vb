@@ -1,6 +1,17 @@
 Imports System.Runtime.InteropServices
 Module GraphicsHelpers
 
+    ''' <summary>
+    ''' Takes the bitmap out of a picture box and disposes it, so a control that rebuilds its
+    ''' canvas does not leave the old one to the finalizer.
+    ''' </summary>
+    Public Sub ReleaseImage(ByVal box As PictureBox)
+        If box.Image Is Nothing Then Exit Sub
+        Dim oldImage As Image = box.Image
+        box.Image = Nothing
+        oldImage.Dispose()
+    End Sub
+
     Public Function ReduceByPercent(ByVal baseValue As Integer, ByVal amount As Integer, ByVal percent As Integer, Optional ByVal useLarger As Boolean = True) As Integer
         Dim temp As Integer
         Dim temp2 As Integer
