@@ -286,6 +286,9 @@ Public Class InputDialog
         Disp.Image.Dispose()
         cList.Dispose()
         Disp.Dispose()
+        For Each f As Font In {inputFont, cancelFont, okFont}
+            If f IsNot Nothing Then f.Dispose()
+        Next
         MyBase.Finalize()
     End Sub
 #End Region
@@ -402,6 +405,17 @@ Public Class InputDialog
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' Gives the control a new font of the given size, kept in held, and disposes the font that
+    ''' held kept from an earlier layout. DisposeResources disposes the last one.
+    ''' </summary>
+    Private Sub SetFont(ByVal c As Control, ByRef held As Font, ByVal size As Single)
+        Dim oldFont As Font = held
+        held = New Font("MS UI Gothic", size)
+        c.Font = held
+        If oldFont IsNot Nothing Then oldFont.Dispose()
+    End Sub
+
 #Region "テキスト入力"
     Private Sub LayoutTextBox()
         Dim n As Integer = 0
@@ -409,10 +423,7 @@ Public Class InputDialog
         Dim edge As Point = GetDialogLocation()
         Dim t As TextBox = cText
         t.Visible = True
-        Dim oldInputFont As Font = inputFont
-        inputFont = New Font("MS UI Gothic", InputFontSize)
-        t.Font = inputFont
-        If oldInputFont IsNot Nothing Then oldInputFont.Dispose()
+        SetFont(t, inputFont, InputFontSize)
         t.Text = ""
         n = TextBoxLeft + edge.X
         n2 = TextBoxTop + edge.Y
@@ -436,10 +447,7 @@ Public Class InputDialog
         Dim b As Label = lblCancel
         b.Visible = ShowCancel
         If b.Visible Then
-            Dim oldCancelFont As Font = cancelFont
-            cancelFont = New Font("MS UI Gothic", LabelFontSize)
-            b.Font = cancelFont
-            If oldCancelFont IsNot Nothing Then oldCancelFont.Dispose()
+            SetFont(b, cancelFont, LabelFontSize)
             b.Size = New Size(CancelWidth, CancelHeight)
             b.ForeColor = LabelColor
             n = CancelLeft + edge.X
@@ -457,10 +465,7 @@ Public Class InputDialog
         With okLabel
             .Visible = True
             .Size = New Size(OkWidth, OkHeight)
-            Dim oldOkFont As Font = okFont
-            okFont = New Font("MS UI Gothic", LabelFontSize)
-            .Font = okFont
-            If oldOkFont IsNot Nothing Then oldOkFont.Dispose()
+            SetFont(okLabel, okFont, LabelFontSize)
             .Text = OkText
             .Enabled = False
             .ForeColor = LabelColor
