@@ -12,8 +12,10 @@ Public Class MainForm
 
     Private Sub Form1_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Call UiFonts.ReleaseAll()
-        [Shared].Config("left") = CStr(If(Me.WindowState = Windows.Forms.FormWindowState.Minimized, Me.RestoreBounds.Left, Me.Left))
-        [Shared].Config("top") = CStr(If(Me.WindowState = Windows.Forms.FormWindowState.Minimized, Me.RestoreBounds.Top, Me.Top))
+        ' A minimized window is saved where it will be restored, not at its off-screen place.
+        Dim place As Rectangle = If(Me.WindowState = FormWindowState.Minimized, Me.RestoreBounds, Me.Bounds)
+        [Shared].Config("left") = CStr(place.Left)
+        [Shared].Config("top") = CStr(place.Top)
         Call [Shared].Config.Save()
         Call SoundToolsNative.STEnd()
     End Sub
