@@ -83,6 +83,8 @@ Public Class HorseRenamePanel : Inherits ListPanelBase
 
 
         End If
+        ' OK follows the name check again, so a deselected row also turns it off.
+        txtName_TextChanged(txtName, EventArgs.Empty)
     End Sub
 #End Region
 #Region "馬車馬名変更"

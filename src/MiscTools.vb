@@ -910,7 +910,10 @@ Friend Module MiscTools
         ' The region must lie inside img or LockBits throws. img is only read; the caller owns the
         ' returned bitmap.
         Dim bmpDat As System.Drawing.Imaging.BitmapData = img.LockBits(New Rectangle(PosX, PosY, R, L), Imaging.ImageLockMode.ReadOnly, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
-        Runtime.InteropServices.Marshal.Copy(bmpDat.Scan0, Bytes, 0, Bytes.Length)
+        ' The locked rows lie Stride bytes apart (the whole image's row), so each is copied on its own.
+        For yi As Integer = 0 To L - 1
+            Runtime.InteropServices.Marshal.Copy(IntPtr.Add(bmpDat.Scan0, yi * bmpDat.Stride), Bytes, yi * R * 4, R * 4)
+        Next
         img.UnlockBits(bmpDat)
 
         Dim i As Integer = 0
@@ -1029,7 +1032,7 @@ Friend Module MiscTools
     ''' デスクトップキャプチャ対象のビットマップを返します
     ''' </summary>
     Public Function CaptureControl(ByRef ctrl As Control) As Bitmap
-        Dim B As Rectangle = ctrl.RectangleToScreen(ctrl.Bounds)
+        Dim B As Rectangle = ctrl.RectangleToScreen(ctrl.ClientRectangle)
 
         Dim bmp As New Bitmap(B.Width, B.Height)
 

@@ -936,12 +936,10 @@ Public Class PartyState
                 ' strength 20 then adds 9.
                 Dim growth As Double = (level / 10) * (person.ScoreValue18 / 5)
                 Dim rate As Double = growth * (MiscTools.NextRandom(10 + level, 40 + level) / 20)
-                ' At line level above 0 the Foot and Spear combo bonuses are included here and
-                ' added again after the status effects, so indexes 0 and 1 carry them twice.
-                Dim bonus0 As Integer = CInt(Fix(strength * rate) + Me.SumTreasureBonus(LabelTables.PolicyBonus.FormationAttackUp))
+                Dim bonus0 As Integer = CInt(Fix(strength * rate))
                 equipment(0) += bonus0
                 rate = growth * (MiscTools.NextRandom(10 + level, 40 + level) / 20)
-                Dim bonus1 As Integer = CInt(Fix(strength * rate) + Me.SumTreasureBonus(LabelTables.PolicyBonus.FormationDefenseUp))
+                Dim bonus1 As Integer = CInt(Fix(strength * rate))
                 equipment(1) += bonus1
                 rate = growth * (MiscTools.NextRandom(10 + level, 40 + level) / 20)
                 Dim bonus3 As Integer = CInt(Fix(strength * rate))
@@ -2633,6 +2631,8 @@ Public Class PartyState
                 End If
             Next
         Next
+        Clipboard.Clear()
+        Clipboard.SetText(report)
     End Sub
 
     Public Sub ExportPersonStatsToClipboard()

@@ -489,7 +489,7 @@ Public Class VillageState
                 End If
 
             ElseIf (ti.Stat21 = 0 AndAlso ti.Stat05 > 0 AndAlso ti.Stat08 > 0 AndAlso ti.Stat19 = 0) Then
-                If ([Shared].Events.FindFaction(ti.Stat08).Value2 = [Shared].FromLegacyKind(CType(ti.Stat05, FacilityKind))) Then
+                If ([Shared].Events.FindFaction(ti.Stat08).Value2 = [Shared].ToLegacyKind(CType(ti.Stat05, MapSpotType))) Then
                     Dim k As QuadRecord = [Shared].Events.FindScenario(ti.Stat08)
                     food += k.Value4
                 End If
@@ -664,7 +664,7 @@ Public Class VillageState
                     End With
                 ElseIf (.Stat05 > 0 AndAlso .Stat08 > 0 AndAlso .Stat19 = 0) Then
                     With [Shared].Events.FindFaction(.Stat08)
-                        If (.Value2 = [Shared].FromLegacyKind(CType(tile.Stat05, FacilityKind))) Then
+                        If (.Value2 = [Shared].ToLegacyKind(CType(tile.Stat05, MapSpotType))) Then
                             With [Shared].Events.FindScenario(tile.Stat08)
                                 food += .Value4
                             End With
@@ -820,7 +820,7 @@ Public Class VillageState
             ka = GetNeighborId(regionId, Direction.Left)
         ElseIf (za.Stat16 = 1 AndAlso za.Stat15 > 1 AndAlso za.Stat15 < 7) Then
             ka = GetNeighborId(regionId, Direction.Up)
-        ElseIf (za.Stat15 = 6) Then
+        ElseIf (za.Stat15 = 7) Then
             ka = GetNeighborId(regionId, Direction.Right)
         ElseIf (za.Stat16 = 5 AndAlso za.Stat15 > 1 AndAlso za.Stat15 < 7) Then
             ka = GetNeighborId(regionId, Direction.Down)
@@ -1562,7 +1562,7 @@ next1:
                     If (idleOnly = True AndAlso tile.Stat21 = 0) Then
                         plot = tile.Stat03
                         Exit For
-                    Else
+                    ElseIf (idleOnly = False) Then
                         plot = tile.Stat03
                         Exit For
                     End If

@@ -4480,7 +4480,7 @@ Partial Public Class WorkshopManager
         For Each ibA As FourCounterSet In stockRecords
 
             Dim koyu As GoodsCategory = CType([Shared].Events.FindFaction(ibA.Counter1).Value19, GoodsCategory)
-            If koyu <> GoodsCategory.Weapon AndAlso
+            If ibA.Flag = True AndAlso koyu <> GoodsCategory.Weapon AndAlso
                 koyu <> GoodsCategory.Armor Then
                 kosuZ += 1
             End If

@@ -275,6 +275,19 @@ Public Class AreaTests
             [Shared].Kingdom.GetRoadDirection(road.Value1, road.Value2, x, y)
             Assert.True(x > 0 AndAlso y > 0, road.Value1 & "-" & road.Value2)
         Next
+        ' A road's tile on an area's west or east edge (column 1 or 7) leads on to the area beyond.
+        Dim across As Integer = 0
+        For Each road As PairRecord In [Shared].Events.GetCosts()
+            For Each ends In {Tuple.Create(road.Value1, road.Value2), Tuple.Create(road.Value2, road.Value1)}
+                Dim x, y As Integer
+                [Shared].Kingdom.GetRoadDirection(ends.Item1, ends.Item2, x, y)
+                If x = 1 OrElse x = 7 Then
+                    Assert.Equal(ends.Item2, game.Get(Function() [Shared].Kingdom.FindMoveTarget(ends.Item1, (y - 1) * 7 + x)))
+                    across += 1
+                End If
+            Next
+        Next
+        Assert.Equal(2, across)
     End Sub
 
     <Fact>
@@ -330,6 +343,46 @@ Public Class AreaTests
         Assert.False(game.Get(Function() CType(GameFixture.Field(Area, "fStarting"), Control).Visible))
         Assert.Equal(funds, [Shared].Player.Funds)
         Assert.Equal(1, [Shared].Military.CountActiveUnits())
+    End Sub
+
+    <Fact>
+    Public Sub ATreasureCombosFormationBonusIsAddedOnceToARecruitsAttack()
+        game.NewGame()
+        Dim combo As NamedTripleRecord = [Shared].Events.FindBonus(1)
+        Dim original As String = combo.FirstValue & "," & combo.Label & "," & combo.SecondValue & "," & combo.ThirdValue
+        Dim person As Integer = [Shared].Events.GetArmors().Cast(Of NamedScoreRecord)().First().ScoreValue1
+        ' The attack (stat 0) of an equipment that CreateEquipment makes, from the same random draws each time.
+        Dim attack As Func(Of Integer) = Function() game.Get(Function()
+                                                                  GetType(MiscTools).GetField("r", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, New Random(1))
+                                                                  GameFixture.Invoke([Shared].Military, "CreateEquipment", person, 99, 1)
+                                                                  Dim made = CType(GameFixture.Field([Shared].Military, "equipments"), Collection)
+                                                                  Return CType(made(made.Count), ExtendedRecord)(0)
+                                                              End Function)
+        Try
+            ' The person's line above level 0, and the combo made one of formation attack.
+            game.Run(Sub()
+                         CType(GameFixture.Field([Shared].Military, "lines"), Collection)("ID" & person).Counter2 = 5
+                         combo.LoadRecord(combo.FirstValue & "," & combo.Label & "," & CInt(LabelTables.PolicyBonus.FormationAttackUp) & "," & combo.ThirdValue)
+                     End Sub)
+            Dim without As Integer = attack()
+            game.Run(Sub()
+                         For Each t As NamedPairRecord In [Shared].Events.GetEffects()
+                             If t.SecondValue = combo.FirstValue Then [Shared].Military.CollectTreasure(t.FirstValue)
+                         Next
+                     End Sub)
+            Assert.Equal(without + combo.ThirdValue, attack())
+        Finally
+            game.Run(Sub() combo.LoadRecord(original))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ACityStillBeingBuiltIsNotTakenAsAnIdleOne()
+        game.NewGame()
+        Dim home As Integer = [Shared].Kingdom.CurrentMapId
+        game.Run(Sub() Plot(City()).Stat21 = 2)
+        Assert.Equal(0, game.Get(Function() [Shared].Kingdom.FindFarmColumn(home, True)))
+        Assert.Equal(18, City())
     End Sub
 
     <Fact>
@@ -506,6 +559,12 @@ Public Class AreaTests
         game.NewGame()
         OpenArea()
         Dim tile As Integer = game.Get(Function() Enumerable.Range(1, 35).First(Function(t) [Shared].Kingdom.FindPlot(20, t).Stat08 = 64))
+        Dim income As Func(Of Integer) = Function() game.Get(Function()
+                                                                  [Shared].Kingdom.RecalculateIncome()
+                                                                  Return [Shared].Kingdom.Income
+                                                              End Function)
+        Dim food As Integer = income()
+        Dim yield As Integer = game.Get(Function() [Shared].Kingdom.GetTotalYield())
         game.Run(Sub()
                      ' A finished mine on the salt, staffed by one farmer, and a city that knows the town.
                      Plot(tile).Flag14 = True
@@ -514,6 +573,10 @@ Public Class AreaTests
                      [Shared].Satisfaction.AssignCitizenId(New QuadCounter([Shared].TrialTitle) With {.ValueB = LabelTables.Occupation.Farmer, .ValueD = Plot(tile).Stat01})
                      [Shared].Player.BoostCityScore(1, 10)
                  End Sub)
+        ' The salt's food (part 8) counts in the town's income and in the areas' yield.
+        Dim salt As Integer = [Shared].Events.FindScenario(64).Value4
+        Assert.Equal(food + salt, income())
+        Assert.Equal(yield + salt, game.Get(Function() [Shared].Kingdom.GetTotalYield()))
         ClickAction(tile, LabelTables.UnitAction.Contract)
         Dim panel = GameFixture.Field(Area, "fContract")
         ClickCell(CType(GameFixture.Field(panel, "List"), GridBox), 0)

@@ -83,6 +83,10 @@ Public Class HorseTests
         game.Run(Sub() box.Text = "")
         Assert.False(OkEnabled(p))
         game.Run(Sub() box.Text = "Kaze")
+        ' Unchecking the horse turns OK off again, and checking it turns OK back on for the name typed.
+        Pick(p, 0)
+        Assert.False(OkEnabled(p))
+        Pick(p, 0)
         Ok(p)
         Assert.Equal("Kaze", [Shared].Turns.GetHorseName(id))
     End Sub

@@ -254,6 +254,27 @@ Public Class NegotiationTests
     End Sub
 
     <Fact>
+    Public Sub DeliveryRequestsComeOnceTenOfTheGoodsInStockAreDeveloped()
+        game.NewGame()
+        Dim items = [Shared].Events.GetResearches().Cast(Of ItemRecord)().ToList()
+        Dim generate As Func(Of Integer) = Function() game.Get(Function()
+                                                                    GameFixture.Invoke([Shared].Stats, "GenerateQuests", New Collection)
+                                                                    Return [Shared].Stats.QuestCount()
+                                                                End Function)
+        game.Run(Sub()
+                     For Each item As ItemRecord In items
+                         [Shared].Stats.AddStock(item.Id, 100)
+                     Next
+                     For Each item As ItemRecord In items.Take(9)
+                         [Shared].Stats.MarkAvailable(item.Id)
+                     Next
+                 End Sub)
+        Assert.Equal(0, generate())
+        game.Run(Sub() [Shared].Stats.MarkAvailable(items(9).Id))
+        Assert.True(generate() > 0)
+    End Sub
+
+    <Fact>
     Public Sub FormationUpgradeSpendsAnOrbAndAnOrderOrIsRefusedWithoutAnOrb()
         game.NewGame()
         Dim panel = GameFixture.Field(Menu, "fLineUpgrade")
